@@ -106,7 +106,7 @@ Partial Public Class FrmStateUploadExams
 
         ' A failed check leaves the function without Return True, so it yields False after showing
         ' the message.
-        If Not checkNetConnection("http://www.google.com") Then
+        If Not checkNetConnection(My.Settings.InternetCheckAddress) Then
             uMsgI("Check your internet connection.")
             Exit Function
         End If

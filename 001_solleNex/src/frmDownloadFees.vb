@@ -1127,7 +1127,7 @@ Public Class frmDownloadFees
                           " AND InstallmentId = " & installmentId &
                           " AND FineDate <= " & sqlDate(fineDate, True) &
                           " ORDER BY FineDate DESC", conVal, sqlTran)
-        If dt.Rows.Count > 0 Then Return dt(0)("Amount")
+        If dt.Rows.Count > 0 Then Return dt.Rows(0)("Amount")
 
     End Function
 
@@ -1418,7 +1418,7 @@ Public Class frmDownloadFees
     " WHERE courseId = " & courseId & " AND " &
     " MonthId = " & monthId & " AND FineDate <= " &
     sqlDate(fineDate, True) & " ORDER BY FineDate DESC", conVal, sqlTran)
-        If dt.Rows.Count > 0 Then Return uNullNum(dt(0)("Amount"))
+        If dt.Rows.Count > 0 Then Return uNullNum(dt.Rows(0)("Amount"))
     End Function
 
     ''' <summary>

@@ -94,7 +94,7 @@ Partial Public Class frmFeesUploadData
                             End If
 
                             PrevStudentId = Val(dgvUploadData.Rows(iCnt).Cells(0).Value)
-                            Due = (dtPaid(PpRow5)("Due"))
+                            Due = (dtPaid.Rows(PpRow5)("Due"))
                             ' A negative due is written as 0, so no negative amount reaches the
                             ' file.
                             If Due < 0 Then
@@ -111,7 +111,7 @@ Partial Public Class frmFeesUploadData
                                 If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg, Nothing) = "TRUE" Then
                                     If TotalFine = 0 Then
                                         If Due > 0 Then
-                                            Fine = getFine(dtPaid(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
+                                            Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
                                             TotalFine = Fine
                                             InstallAmount = Due + Fine
                                         Else
@@ -122,7 +122,7 @@ Partial Public Class frmFeesUploadData
                                     End If
                                 Else
                                     If Due > 0 Then
-                                        Fine = getFine(dtPaid(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
+                                        Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
                                         InstallAmount = Due + Fine
                                     Else
                                         InstallAmount = Due
@@ -136,10 +136,10 @@ Partial Public Class frmFeesUploadData
 
                             ' A negative id keeps its sign in front of the prefix. Installation
                             ' "12" with id -7 gives -127, and id 7 gives 127.
-                            If dtPaid(PpRow5)("InstallmentId") < 0 Then
-                                Print(intFileNo, """OfflineInstallmentId"":" & -(txtInstllationId.Text) & Math.Abs(dtPaid(PpRow5)("InstallmentId")) & ",")
+                            If dtPaid.Rows(PpRow5)("InstallmentId") < 0 Then
+                                Print(intFileNo, """OfflineInstallmentId"":" & -(txtInstllationId.Text) & Math.Abs(dtPaid.Rows(PpRow5)("InstallmentId")) & ",")
                             Else
-                                Print(intFileNo, ("""OfflineInstallmentId"":" + txtInstllationId.Text) & dtPaid(PpRow5)("InstallmentId") & ",")
+                                Print(intFileNo, ("""OfflineInstallmentId"":" + txtInstllationId.Text) & dtPaid.Rows(PpRow5)("InstallmentId") & ",")
                             End If
 
                             Print(intFileNo, """InstallmentDue"":" + formatToCurrency(Due) + ",")
@@ -154,7 +154,7 @@ Partial Public Class frmFeesUploadData
                             End If
 
                             ' Returns this installment's amounts split by payee account.
-                            strQry = designAmountToPaidSplitQry(Val(dgvUploadData.Rows(iCnt).Cells(0).Value.ToString), dtPaid(PpRow5)("installmentId"))
+                            strQry = designAmountToPaidSplitQry(Val(dgvUploadData.Rows(iCnt).Cells(0).Value.ToString), dtPaid.Rows(PpRow5)("installmentId"))
 
                             dtVendors = getDataTable(strQry, Nothing, Nothing)
 
@@ -170,7 +170,7 @@ Partial Public Class frmFeesUploadData
 
                             strQry2 = "SELECT QRY1.AccountMerchantCode From (" & strQry1 & ") as QRY2 GROUP BY AccountMerchantCode "
                             StrQryMerchant = "SELECT COUNT(QRY2.AccountMerchantCode) as TOTCOUNT From (" & strQry2 & ")"
-                            TotalCount = getDataTable(StrQryMerchant, Nothing, Nothing)(0)("TOTCOUNT")
+                            TotalCount = getDataTable(StrQryMerchant, Nothing, Nothing).Rows(0)("TOTCOUNT")
 
                             ' This picks one fine payee account, either for this section or for
                             ' all sections (SectionId null). Rows(PpRow) below throws if no such
@@ -193,16 +193,16 @@ Partial Public Class frmFeesUploadData
                                 ' to its amount. CheckCount 2 then records that the fine is
                                 ' already placed, so no separate fine entry is written.
                                 If dtMerchants.Rows(PpRow)("AccountMerchantCode") <> dtVendors.Rows(SubRow)("AccountMerchantCode") Then
-                                    Print(intFileNo, """VendorCode"":""" & dtVendors(SubRow)("AccountMerchantCode") & """,")
-                                    vVendorAmount = uNullNum(dtVendors(SubRow)("SumOfAmount"))
+                                    Print(intFileNo, """VendorCode"":""" & dtVendors.Rows(SubRow)("AccountMerchantCode") & """,")
+                                    vVendorAmount = uNullNum(dtVendors.Rows(SubRow)("SumOfAmount"))
                                     Print(intFileNo, """VendorAmount"":" + formatToCurrency(vVendorAmount) + ",")
-                                    If Not IsDBNull(dtVendors(SubRow)("IFSC")) Then
-                                        Print(intFileNo, """IFSC"":""" & dtVendors(SubRow)("IFSC") & """,")
+                                    If Not IsDBNull(dtVendors.Rows(SubRow)("IFSC")) Then
+                                        Print(intFileNo, """IFSC"":""" & dtVendors.Rows(SubRow)("IFSC") & """,")
                                     Else
                                         Print(intFileNo, """IFSC"":null,")
                                     End If
-                                    If Not IsDBNull(dtVendors(SubRow)("accountNo")) Then
-                                        Print(intFileNo, """AccountNo"":""" & dtVendors(SubRow)("accountNo") & """,")
+                                    If Not IsDBNull(dtVendors.Rows(SubRow)("accountNo")) Then
+                                        Print(intFileNo, """AccountNo"":""" & dtVendors.Rows(SubRow)("accountNo") & """,")
                                     Else
                                         Print(intFileNo, """AccountNo"":null,")
                                     End If
@@ -210,16 +210,16 @@ Partial Public Class frmFeesUploadData
                                     Print(intFileNo, """PosMachineCode"":null")
 
                                 Else
-                                    Print(intFileNo, """VendorCode"":""" + replaceJson(dtVendors(SubRow)("AccountMerchantCode")) & """,")
-                                    vVendorAmount = dtVendors(SubRow)("SumOfAmount") + Fine
+                                    Print(intFileNo, """VendorCode"":""" + replaceJson(dtVendors.Rows(SubRow)("AccountMerchantCode")) & """,")
+                                    vVendorAmount = dtVendors.Rows(SubRow)("SumOfAmount") + Fine
                                     Print(intFileNo, """VendorAmount"":" + formatToCurrency(vVendorAmount) + ",")
-                                    If Not IsDBNull(dtVendors(SubRow)("IFSC")) Then
-                                        Print(intFileNo, """IFSC"":""" & dtVendors(SubRow)("IFSC") & """,")
+                                    If Not IsDBNull(dtVendors.Rows(SubRow)("IFSC")) Then
+                                        Print(intFileNo, """IFSC"":""" & dtVendors.Rows(SubRow)("IFSC") & """,")
                                     Else
                                         Print(intFileNo, """IFSC"":null,")
                                     End If
-                                    If Not IsDBNull(dtVendors(SubRow)("accountNo")) Then
-                                        Print(intFileNo, """AccountNo"":""" & dtVendors(SubRow)("accountNo") & """,")
+                                    If Not IsDBNull(dtVendors.Rows(SubRow)("accountNo")) Then
+                                        Print(intFileNo, """AccountNo"":""" & dtVendors.Rows(SubRow)("accountNo") & """,")
                                     Else
                                         Print(intFileNo, """AccountNo"":null,")
                                     End If
@@ -252,15 +252,15 @@ Partial Public Class frmFeesUploadData
                             If CheckCount = 1 Then
                                 If PpRow >= dtMerchants.Rows.Count - 1 And (Fine > 0 And chkFine.Checked = True) Then
                                     Print(intFileNo, "{")
-                                    Print(intFileNo, """VendorCode"":""" + replaceJson(dtMerchants(PpRow)("AccountMerchantCode")) & """,")
+                                    Print(intFileNo, """VendorCode"":""" + replaceJson(dtMerchants.Rows(PpRow)("AccountMerchantCode")) & """,")
                                     Print(intFileNo, """VendorAmount"":" + formatToCurrency(Fine) + ",")
-                                    If Not IsDBNull(dtMerchants(PpRow)("IFSC")) Then
-                                        Print(intFileNo, """IFSC"":""" & dtMerchants(PpRow)("IFSC") & """,")
+                                    If Not IsDBNull(dtMerchants.Rows(PpRow)("IFSC")) Then
+                                        Print(intFileNo, """IFSC"":""" & dtMerchants.Rows(PpRow)("IFSC") & """,")
                                     Else
                                         Print(intFileNo, """IFSC"":null,")
                                     End If
-                                    If Not IsDBNull(dtMerchants(PpRow)("accountNo")) Then
-                                        Print(intFileNo, """AccountNo"":""" & dtMerchants(PpRow)("accountNo") & """,")
+                                    If Not IsDBNull(dtMerchants.Rows(PpRow)("accountNo")) Then
+                                        Print(intFileNo, """AccountNo"":""" & dtMerchants.Rows(PpRow)("accountNo") & """,")
                                     Else
                                         Print(intFileNo, """AccountNo"":null,")
                                     End If
@@ -306,7 +306,7 @@ Partial Public Class frmFeesUploadData
                             End If
 
                             PrevStudentId = Val(dgvUploadData.Rows(iCnt).Cells(0).Value)
-                            Due = (dtPaid(PpRow5)("Due"))
+                            Due = (dtPaid.Rows(PpRow5)("Due"))
 
                             If Due < 0 Then
                                 Due = 0.0
@@ -319,7 +319,7 @@ Partial Public Class frmFeesUploadData
                                 If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg, Nothing) = "TRUE" Then
                                     If TotalFine = 0 Then
                                         If Due > 0 Then
-                                            Fine = getFine(dtPaid(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
+                                            Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
                                             TotalFine = Fine
                                             InstallAmount = Due + Fine
                                         Else
@@ -330,7 +330,7 @@ Partial Public Class frmFeesUploadData
                                     End If
                                 Else
                                     If Due > 0 Then
-                                        Fine = getFine(dtPaid(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
+                                        Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
                                         InstallAmount = Due + Fine
                                     Else
                                         InstallAmount = Due
@@ -342,10 +342,10 @@ Partial Public Class frmFeesUploadData
 
                             Print(intFileNo, "{")
 
-                            If dtPaid(PpRow5)("InstallmentId") < 0 Then
-                                Print(intFileNo, """OfflineInstallmentId"":" & -(txtInstllationId.Text) & Math.Abs(dtPaid(PpRow5)("InstallmentId")) & ",")
+                            If dtPaid.Rows(PpRow5)("InstallmentId") < 0 Then
+                                Print(intFileNo, """OfflineInstallmentId"":" & -(txtInstllationId.Text) & Math.Abs(dtPaid.Rows(PpRow5)("InstallmentId")) & ",")
                             Else
-                                Print(intFileNo, ("""OfflineInstallmentId"":" + txtInstllationId.Text) & Math.Abs(dtPaid(PpRow5)("InstallmentId")) & ",")
+                                Print(intFileNo, ("""OfflineInstallmentId"":" + txtInstllationId.Text) & Math.Abs(dtPaid.Rows(PpRow5)("InstallmentId")) & ",")
                             End If
 
                             Print(intFileNo, """InstallmentDue"":" + formatToCurrency(Due) + ",")

@@ -77,7 +77,7 @@ Partial Public Class frmFeesUploadData
 
                             ' row is never changed from 0, so only the student's first bus-stop
                             ' row sets the fee query.
-                            strSql = busFeesToPay(.Rows(i).Cells(0).Value, tblAdmnss(row).Item("BusStopId"))
+                            strSql = busFeesToPay(.Rows(i).Cells(0).Value, tblAdmnss.Rows(row).Item("BusStopId"))
                             tblFullInstalls = getDataTable(strSql)
 
                             Dim r As Long = 0
@@ -103,8 +103,8 @@ Partial Public Class frmFeesUploadData
                                 End If
 
                                 admnNo = (Val(.Rows(i).Cells(0).Value))
-                                Challanrecord = tblFullInstalls(r).Item("Paid")
-                                InstallmentTot = tblFullInstalls(r).Item("Amount")
+                                Challanrecord = tblFullInstalls.Rows(r).Item("Paid")
+                                InstallmentTot = tblFullInstalls.Rows(r).Item("Amount")
 
                                 ' Paid is capped at Amount so an overpayment never makes the net
                                 ' negative. Example: Amount 1500 with Paid 1800 gives a net of 0.
@@ -124,14 +124,14 @@ Partial Public Class frmFeesUploadData
                                     If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg) = "TRUE" Then
                                         If InstallmentParcialAmount = 0 Then
                                             If installmentNet > 0 Then
-                                                InstalmentFine = getBusFine(tblFullInstalls(r).Item("MonthId"), .Rows(i).Cells(7).Value)
+                                                InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(7).Value)
                                                 InstallmentParcialAmount = InstalmentFine
                                                 installmentNet = InstallmentTot - Challanrecord + InstalmentFine
                                             End If
                                         End If
                                     Else
                                         If installmentNet > 0 Then
-                                            InstalmentFine = getBusFine(tblFullInstalls(r).Item("MonthId"), .Rows(i).Cells(7).Value)
+                                            InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(7).Value)
                                             installmentNet = InstallmentTot - Challanrecord + InstalmentFine
                                         End If
                                     End If
@@ -144,16 +144,16 @@ Partial Public Class frmFeesUploadData
                                 ' digits stay joined: installation 12 with MonthId 3 gives 123,
                                 ' and with MonthId -3 gives -123. The unary minus turns the text
                                 ' into a number before it is concatenated.
-                                If tblFullInstalls(r).Item("MonthId") < 0 Then
-                                    Print(fnum, """OfflineInstallmentId""" & ":" & -txtInstllationId.Text & Math.Abs(tblFullInstalls(r).Item("MonthId")) & ",")
+                                If tblFullInstalls.Rows(r).Item("MonthId") < 0 Then
+                                    Print(fnum, """OfflineInstallmentId""" & ":" & -txtInstllationId.Text & Math.Abs(tblFullInstalls.Rows(r).Item("MonthId")) & ",")
                                 Else
-                                    Print(fnum, """OfflineInstallmentId""" & ":" & txtInstllationId.Text & tblFullInstalls(r).Item("MonthId") & ",")
+                                    Print(fnum, """OfflineInstallmentId""" & ":" & txtInstllationId.Text & tblFullInstalls.Rows(r).Item("MonthId") & ",")
                                 End If
 
                                 ' A positive Due from the fee query takes precedence over the
                                 ' computed balance, which leaves out the fine.
-                                If tblFullInstalls(r).Item("Due") > 0 Then
-                                    Print(fnum, """InstallmentDue""" & ":" & formatToCurrency(tblFullInstalls(r).Item("Due")) & ",")
+                                If tblFullInstalls.Rows(r).Item("Due") > 0 Then
+                                    Print(fnum, """InstallmentDue""" & ":" & formatToCurrency(tblFullInstalls.Rows(r).Item("Due")) & ",")
                                 Else
                                     Print(fnum, """InstallmentDue""" & ":" & formatToCurrency(installmentAmount) & ",")
                                 End If
@@ -170,7 +170,7 @@ Partial Public Class frmFeesUploadData
                                     ' The first section found for the student decides the merchant
                                     ' accounts. A student with no course row leaves this table
                                     ' empty, and the row lookup throws.
-                                    SectionId = tblUnregStudSect(0)("SectionId")
+                                    SectionId = tblUnregStudSect.Rows(0)("SectionId")
 
                                     ' A merchant row with no SectionId applies to every section.
                                     ' TOP 1 keeps one fee account here, and the next query keeps
@@ -185,7 +185,7 @@ Partial Public Class frmFeesUploadData
                                         strSql1 = "SELECT AccountMerchantId FROM(SELECT unAccountMerchant.AccountMerchantId FROM unAccountMerchant INNER JOIN unAccountMerchantFees ON unAccountMerchant.AccountMerchantId = unAccountMerchantFees.AccountMerchantId WHERE unAccountMerchantFees.BusFees = 'Y' And (SectionId Is Null or SectionId=" & SectionId & " ) UNION ALL SELECT unAccountMerchant.AccountMerchantId FROM unAccountMerchant INNER JOIN unAccountMerchantFees ON unAccountMerchant.AccountMerchantId = unAccountMerchantFees.AccountMerchantId WHERE unAccountMerchantFees.BusFine = 'Y' And (SectionId Is Null or SectionId=" & SectionId & ")) AS QR1 GROUP BY AccountMerchantId"
                                     End If
                                     Dim stSql As String = "SELECT COUNT(AccountMerchantId) as TOTCOUNT From (" & strSql1 & ")"
-                                    Dim totrows As Integer = getDataTable(stSql)(0)("TOTCOUNT")
+                                    Dim totrows As Integer = getDataTable(stSql).Rows(0)("TOTCOUNT")
 
                                     Print(fnum, """Vendors""" & ":")
                                     Print(fnum, "[")
@@ -202,36 +202,36 @@ Partial Public Class frmFeesUploadData
                                         ' busvehicle is never assigned, so it always points to the
                                         ' first fine-account row.
                                         If tblFinePayable.Rows.Count = 0 OrElse tblBusFees.Rows(totvehicle).Item("AccountMerchantCode") <> tblFinePayable.Rows(busvehicle).Item("AccountMerchantCode") Then
-                                            Print(fnum, """VendorCode""" & ":" & """" & tblBusFees(totvehicle).Item("AccountMerchantCode") & """,")
-                                            If tblFullInstalls(r).Item("Due") > 0 Then
-                                                Print(fnum, """VendorAmount""" & ":" & formatToCurrency(tblFullInstalls(r).Item("Due")) & ",")
+                                            Print(fnum, """VendorCode""" & ":" & """" & tblBusFees.Rows(totvehicle).Item("AccountMerchantCode") & """,")
+                                            If tblFullInstalls.Rows(r).Item("Due") > 0 Then
+                                                Print(fnum, """VendorAmount""" & ":" & formatToCurrency(tblFullInstalls.Rows(r).Item("Due")) & ",")
                                             Else
                                                 Print(fnum, """VendorAmount""" & ":" & formatToCurrency(installmentAmount) & ",")
                                             End If
-                                            If tblBusFees(totvehicle).Item("IFSC") = "" Then
+                                            If tblBusFees.Rows(totvehicle).Item("IFSC") = "" Then
                                                 Print(fnum, """IFSC""" & ":null,")
                                             Else
-                                                Print(fnum, """IFSC""" & ":" & """" & uNullStr(tblBusFees(totvehicle).Item("IFSC")) & """,")
+                                                Print(fnum, """IFSC""" & ":" & """" & uNullStr(tblBusFees.Rows(totvehicle).Item("IFSC")) & """,")
                                             End If
-                                            If tblBusFees(totvehicle).Item("accountNo") = "" Then
+                                            If tblBusFees.Rows(totvehicle).Item("accountNo") = "" Then
                                                 Print(fnum, """AccountNo""" & ":" & """null"",")
                                             Else
-                                                Print(fnum, """AccountNo""" & ":" & """" & uNullStr(tblBusFees(totvehicle).Item("accountNo")) & """,")
+                                                Print(fnum, """AccountNo""" & ":" & """" & uNullStr(tblBusFees.Rows(totvehicle).Item("accountNo")) & """,")
                                             End If
                                             Print(fnum, """PosMachineCode""" & ":null")
                                         Else
-                                            Print(fnum, """VendorCode""" & ":" & """" & uNullStr(tblBusFees(totvehicle).Item("AccountMerchantCode")) & """,")
+                                            Print(fnum, """VendorCode""" & ":" & """" & uNullStr(tblBusFees.Rows(totvehicle).Item("AccountMerchantCode")) & """,")
                                             InstlmentFineRcd = installmentNet
                                             Print(fnum, """VendorAmount""" & ":" & formatToCurrency(InstlmentFineRcd) & ",")
-                                            If tblBusFees(totvehicle).Item("IFSC") = "" Then
+                                            If tblBusFees.Rows(totvehicle).Item("IFSC") = "" Then
                                                 Print(fnum, """IFSC""" & ":null,")
                                             Else
-                                                Print(fnum, """IFSC""" & ":" & """" & uNullStr(tblBusFees(totvehicle).Item("IFSC")) & """,")
+                                                Print(fnum, """IFSC""" & ":" & """" & uNullStr(tblBusFees.Rows(totvehicle).Item("IFSC")) & """,")
                                             End If
-                                            If tblBusFees(totvehicle).Item("accountNo") = "" Then
+                                            If tblBusFees.Rows(totvehicle).Item("accountNo") = "" Then
                                                 Print(fnum, """AccountNo""" & ":null,")
                                             Else
-                                                Print(fnum, """AccountNo""" & ":" & """" & uNullStr(tblBusFees(totvehicle).Item("accountNo")) & """,")
+                                                Print(fnum, """AccountNo""" & ":" & """" & uNullStr(tblBusFees.Rows(totvehicle).Item("accountNo")) & """,")
                                             End If
                                             Print(fnum, """PosMachineCode""" & ":null")
                                             vehicleCount = 2
@@ -260,17 +260,17 @@ Partial Public Class frmFeesUploadData
                                 If vehicleCount = 1 Then
                                     If (tblFinePayable.Rows.Count > 0 And InstalmentFine > 0 And chkFine.Checked) Then
                                         Print(fnum, "{")
-                                        Print(fnum, """VendorCode""" & ":" & """" & uNullStr(tblFinePayable(busvehicle).Item("AccountMerchantCode")) & """,")
+                                        Print(fnum, """VendorCode""" & ":" & """" & uNullStr(tblFinePayable.Rows(busvehicle).Item("AccountMerchantCode")) & """,")
                                         Print(fnum, """VendorAmount""" & ":" & uNullStr(formatToCurrency(InstalmentFine)) & ",")
-                                        If tblFinePayable(busvehicle).Item("IFSC") = "" Then
+                                        If tblFinePayable.Rows(busvehicle).Item("IFSC") = "" Then
                                             Print(fnum, """IFSC""" & ":null,")
                                         Else
-                                            Print(fnum, """IFSC""" & ":" & """" & uNullStr(tblFinePayable(busvehicle).Item("IFSC")) & """,")
+                                            Print(fnum, """IFSC""" & ":" & """" & uNullStr(tblFinePayable.Rows(busvehicle).Item("IFSC")) & """,")
                                         End If
-                                        If tblFinePayable(busvehicle).Item("accountNo") = "" Then
+                                        If tblFinePayable.Rows(busvehicle).Item("accountNo") = "" Then
                                             Print(fnum, """AccountNo""" & ":null,")
                                         Else
-                                            Print(fnum, """AccountNo""" & ":" & """" & uNullStr(tblFinePayable(busvehicle).Item("accountNo")) & """,")
+                                            Print(fnum, """AccountNo""" & ":" & """" & uNullStr(tblFinePayable.Rows(busvehicle).Item("accountNo")) & """,")
                                         End If
                                         Print(fnum, """PosMachineCode""" & ":null")
                                         ' busvehicle stays 0 and this block needs at least one
@@ -298,7 +298,7 @@ Partial Public Class frmFeesUploadData
                         Else
 
                             Dim InstallmentParcialAmount As Double = 0
-                            strSql = busFeesToPay(Val(.Rows(i).Cells(0).Value), tblAdmnss(row).Item("BusStopId"))
+                            strSql = busFeesToPay(Val(.Rows(i).Cells(0).Value), tblAdmnss.Rows(row).Item("BusStopId"))
 
                             tblFullInstalls = getDataTable(strSql)
 
@@ -312,8 +312,8 @@ Partial Public Class frmFeesUploadData
                                         Print(fnum, "},")
                                     End If
                                 End If
-                                Challanrecord = tblFullInstalls(r).Item("Paid")
-                                InstallmentTot = tblFullInstalls(r).Item("Amount")
+                                Challanrecord = tblFullInstalls.Rows(r).Item("Paid")
+                                InstallmentTot = tblFullInstalls.Rows(r).Item("Amount")
                                 InstalmentFine = 0
                                 If Challanrecord > InstallmentTot Then
                                     Challanrecord = InstallmentTot
@@ -325,14 +325,14 @@ Partial Public Class frmFeesUploadData
                                     If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg) = "TRUE" Then
                                         If InstallmentParcialAmount = 0 Then
                                             If installmentNet > 0 Then
-                                                InstalmentFine = getBusFine(tblFullInstalls(r).Item("MonthId"), .Rows(i).Cells(7).Value)
+                                                InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(7).Value)
                                                 InstallmentParcialAmount = InstalmentFine
                                             End If
                                             installmentNet = InstallmentTot - Challanrecord + InstalmentFine
                                         End If
                                     Else
                                         If installmentNet > 0 Then
-                                            InstalmentFine = getBusFine(tblFullInstalls(r).Item("MonthId"), .Rows(i).Cells(7).Value.ToString())
+                                            InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(7).Value.ToString())
                                         End If
                                         installmentNet = InstallmentTot - Challanrecord + InstalmentFine
                                     End If
@@ -348,14 +348,14 @@ Partial Public Class frmFeesUploadData
                                 recordfound = True
 
                                 Print(fnum, "{")
-                                If tblFullInstalls(r).Item("MonthId") < 0 Then
-                                    Print(fnum, """OfflineInstallmentId""" & ":" & -txtInstllationId.Text & Math.Abs(mdlDatabase.uNullNum(tblFullInstalls(r).Item("MonthId"))) & ",")
+                                If tblFullInstalls.Rows(r).Item("MonthId") < 0 Then
+                                    Print(fnum, """OfflineInstallmentId""" & ":" & -txtInstllationId.Text & Math.Abs(mdlDatabase.uNullNum(tblFullInstalls.Rows(r).Item("MonthId"))) & ",")
                                 Else
-                                    Print(fnum, """OfflineInstallmentId""" & ":" & txtInstllationId.Text & mdlDatabase.uNullNum(tblFullInstalls(r).Item("MonthId")) & ",")
+                                    Print(fnum, """OfflineInstallmentId""" & ":" & txtInstllationId.Text & mdlDatabase.uNullNum(tblFullInstalls.Rows(r).Item("MonthId")) & ",")
                                 End If
 
-                                If tblFullInstalls(r).Item("Due") > 0 Then
-                                    Print(fnum, """InstallmentDue""" & ":" & formatToCurrency(tblFullInstalls(r).Item("Due")) & ",")
+                                If tblFullInstalls.Rows(r).Item("Due") > 0 Then
+                                    Print(fnum, """InstallmentDue""" & ":" & formatToCurrency(tblFullInstalls.Rows(r).Item("Due")) & ",")
                                 Else
                                     Print(fnum, """InstallmentDue""" & ":" & formatToCurrency(installmentAmount) & ",")
                                 End If

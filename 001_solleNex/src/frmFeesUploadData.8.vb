@@ -130,7 +130,7 @@ Partial Public Class frmFeesUploadData
         DtSection = getDataTable(strSection)
         ' Expects at least one section row for the student; with none, reading row 0 raises an
         ' exception. The value is kept in the form-level SectionId and overwritten on every call.
-        SectionId = DtSection(0)("SectionId")
+        SectionId = DtSection.Rows(0)("SectionId")
         ' Both schedule selects return FeesId, FeesName, GroupId, Amount, InstallmentId,
         ' InstallmentName, InstallmentOrder, FeesOrder and Narration in this order, because they
         ' are combined by position with UNION ALL.
@@ -231,7 +231,7 @@ Partial Public Class frmFeesUploadData
 
         dtTemp = getDataTable(strQry)
         If dtTemp.Rows.Count > 0 Then
-            getAdmissionTypeId = dtTemp(0)("AdmissionTypeId")
+            getAdmissionTypeId = dtTemp.Rows(0)("AdmissionTypeId")
         Else
             ' Default admission type when none is recorded for the student.
             getAdmissionTypeId = 1
@@ -245,7 +245,7 @@ Partial Public Class frmFeesUploadData
 
         dtTemp = getDataTable(strQry)
         If dtTemp.Rows.Count > 0 Then
-            getCourseId = dtTemp(0)("CourseId")
+            getCourseId = dtTemp.Rows(0)("CourseId")
         Else
             getCourseId = -1
         End If
@@ -266,7 +266,7 @@ Partial Public Class frmFeesUploadData
          " AND FineDate <= " + sqlDate(tempDateObj, True) + " ORDER BY FineDate DESC"
 
         dtAmount = getDataTable(strFineQry)
-        If dtAmount.Rows.Count > 0 Then getBusFine = uNullNum(dtAmount(0)("Amount"))
+        If dtAmount.Rows.Count > 0 Then getBusFine = uNullNum(dtAmount.Rows(0)("Amount"))
 
     End Function
 
@@ -281,7 +281,7 @@ Partial Public Class frmFeesUploadData
          " unFineSettingDet.SettingId" +
          " WHERE courseId = " & courseId & " AND InstallmentId = " & installmentId &
          " AND FineDate <= " + sqlDate(tempDateObj, True) + " ORDER BY FineDate DESC", conSchool)
-        If dtAmount.Rows.Count > 0 Then getFine = (dtAmount(0)("Amount"))
+        If dtAmount.Rows.Count > 0 Then getFine = (dtAmount.Rows(0)("Amount"))
 
     End Function
 
@@ -451,7 +451,7 @@ Partial Public Class frmFeesUploadData
         Do While i < dtTemp.Rows.Count
             If strSelectedMonth <> "" Then strSelectedMonth = strSelectedMonth + ", "
             strSelectedMonth = strSelectedMonth +
-                                uNullStr(dtTemp(i)("MonthId"))
+                                uNullStr(dtTemp.Rows(i)("MonthId"))
             i += 1
         Loop
 

@@ -219,7 +219,7 @@ Partial Public Class frmSchoolUploadData
 
     End Function
 
-    Private Sub btnUpload_Click(sender As Object, e As EventArgs)
+    Private Sub btnUpload_Click(sender As Object, e As EventArgs) Handles btnUpload.Click
 
         Try
             If isUploadable() = True Then

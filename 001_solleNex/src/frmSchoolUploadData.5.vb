@@ -177,9 +177,9 @@ Partial Public Class frmSchoolUploadData
                     Print(filewrite, Chr(34) + "OfflineId" + Chr(34) + ":" + txtInstllationId.Text + .Rows(i).Cells(0).Value.ToString + ",") 'OfflineId
                     Print(filewrite, Chr(34) + "Name" + Chr(34) + ":" + Chr(34) + replaceJson(.Rows(i).Cells(5).Value.ToString.Trim) + Chr(34) + ",") 'Name
                     Print(filewrite, Chr(34) + "Gender" + Chr(34) + ":" + Chr(34) + replaceJson(.Rows(i).Cells(7).Value.ToString) + Chr(34) + ",") 'Gendar
-                    ' The cell must hold a date CDate can convert; it is written as yyyy-MM-dd,
+                    ' The cell holds the dd-MM-yyyy text viewStudents wrote; it is written as yyyy-MM-dd,
                     ' e.g. 5 March 2010 as "2010-03-05".
-                    Print(filewrite, Chr(34) + "Dob" + Chr(34) + ":" + Chr(34) + CDate(.Rows(i).Cells(8).Value).ToString("yyyy-MM-dd") + Chr(34) + ",") 'DOB
+                    Print(filewrite, Chr(34) + "Dob" + Chr(34) + ":" + Chr(34) + Date.ParseExact(.Rows(i).Cells(8).Value, "dd-MM-yyyy", Nothing).ToString("yyyy-MM-dd") + Chr(34) + ",") 'DOB
                     Print(filewrite, Chr(34) + "AdmissionNo" + Chr(34) + ":" + Chr(34) + replaceJson(.Rows(i).Cells(3).Value.ToString) + Chr(34) + ",") 'Admission No
                     Print(filewrite, Chr(34) + "GuradianOfflineUsername" + Chr(34) + ":" + Chr(34) + removeSplCharactes(.Rows(i).Cells(36).Value.ToString.Trim) + Chr(34) + ",") 'GuradianOfflineUsername
                     Print(filewrite, Chr(34) + "GuradianOfflinePassword" + Chr(34) + ":" + Chr(34) + replaceJson(.Rows(i).Cells(37).Value.ToString) + Chr(34) + ",") 'GuradianOfflinePassword

@@ -60,7 +60,7 @@ Partial Public Class frmSchoolUploadData
                     Print(intRowCount, Chr(34) & "ShortName" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(4).Value.ToString) & Chr(34) & ",")
                     Print(intRowCount, Chr(34) & "Email" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(8).Value.ToString) & Chr(34) & ",")
                     Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(5).Value.ToString & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "Dob" & Chr(34) & ":" & Chr(34) & CDate(.Rows(RowIndex).Cells(6).Value).ToString("yyyy-MM-dd") & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "Dob" & Chr(34) & ":" & Chr(34) & Date.ParseExact(.Rows(RowIndex).Cells(6).Value, "dd-MM-yyyy", Nothing).ToString("yyyy-MM-dd") & Chr(34) & ",")
                     Print(intRowCount, Chr(34) & "SectionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(9).Value.ToString & ",")
 
                     'filtering the class teachers
@@ -289,7 +289,7 @@ Partial Public Class frmSchoolUploadData
         comm.Dispose()
     End Sub
 
-    Private Sub btnRefresh_Click(sender As Object, e As EventArgs)
+    Private Sub btnRefresh_Click(sender As Object, e As EventArgs) Handles btnRefresh.Click
         Try
             Me.Cursor = Cursors.WaitCursor
             refreshForm()
@@ -368,7 +368,7 @@ Partial Public Class frmSchoolUploadData
         End Try
     End Sub
 
-    Private Sub rbtSiblings_Click(sender As Object, e As EventArgs)
+    Private Sub rbtSiblings_Click(sender As Object, e As EventArgs) Handles rbtSiblings.Click
         Try
             If IsNothing(ActiveControl) = False Then
                 If ActiveControl.Name = "rbtSiblings" Then
@@ -523,7 +523,7 @@ Partial Public Class frmSchoolUploadData
         Next
     End Sub
 
-    Private Sub dgvToeSSOnlineData_CellClick(sender As Object, e As DataGridViewCellEventArgs)
+    Private Sub dgvToeSSOnlineData_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvToeSSOnlineData.CellClick
 
     End Sub
 End Class

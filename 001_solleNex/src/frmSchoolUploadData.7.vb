@@ -5,7 +5,7 @@ Partial Public Class frmSchoolUploadData
     ''' Index counts the entries of strarray to store. Above zero, the checked Ids become the custom
     ''' entry for cmbString. At zero nothing is stored and the combo drops back to -9999.
     ''' </summary>
-    Private Sub btnCustomOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnCustomOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCustomOK.Click
         Try
             customOKk()
             ' In each branch, contentDelete runs before customAdd, and the parent's Tag is rebuilt
@@ -71,7 +71,7 @@ Partial Public Class frmSchoolUploadData
         End Try
     End Sub
 
-    Private Sub cboCourse_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cboCourse_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboCourse.SelectedIndexChanged
         Try
             ' Acting only when this combo is the active control keeps SelectedValue changes made
             ' in code, while focus is elsewhere, from re-running this handler.
@@ -119,7 +119,7 @@ Partial Public Class frmSchoolUploadData
         End Try
     End Sub
 
-    Private Sub cboDivision_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cboDivision_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboDivision.SelectedIndexChanged
         Try
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = "cboDivision" Then
@@ -274,7 +274,7 @@ Partial Public Class frmSchoolUploadData
         End If
     End Sub
 
-    Private Sub btnCustomCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnCustomCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCustomCancel.Click
         pnlCustom.Visible = False
         uEnableControls(True, dgvToeSSOnlineData, cboCourse, cboDivision, cboSection, btnView, rbtMasters, rbtStudents, btnUpload, rbtStaffs, rbtSiblings, btnRefresh, rbtNewUpload, rbtReupload)
         Dim flag As Integer
@@ -395,7 +395,7 @@ Partial Public Class frmSchoolUploadData
         End If
     End Sub
 
-    Private Sub chkCustomSelectAll_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkCustomSelectAll_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkCustomSelectAll.CheckedChanged
         Try
             If Not IsNothing(Me.ActiveControl) Then
                 ' Checked changes made in code while focus is elsewhere do not tick or untick the

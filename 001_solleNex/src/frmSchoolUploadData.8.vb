@@ -41,7 +41,7 @@ Partial Public Class frmSchoolUploadData
     ''' <summary>
     ''' List item check box change event
     ''' </summary>
-    Private Sub lstCustom_ItemCheck(sender As Object, e As ItemCheckEventArgs)
+    Private Sub lstCustom_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles lstCustom.ItemCheck
 
         Try
 
@@ -95,7 +95,7 @@ Partial Public Class frmSchoolUploadData
         ' With no division id no query runs and the result is False.
         If strDivisionId <> "" Then
 
-            ' A new upload looks for students with no IsInsertedeSSOnline value. A re-upload looks
+            ' A new upload looks for students with no IsInsertedTELVILIOOnline value. A re-upload looks
             ' for students that have one. Both skip rows whose TerminationStatus is not 0.
             If rbtNewUpload.Checked = True Then
                 If cboCourse.SelectedValue <> -9999L Then
@@ -107,19 +107,19 @@ Partial Public Class frmSchoolUploadData
                         strCmd = "SELECT AdmissionNo FROM Students WHERE " &
                         "CourseId IN (" & cboCourse.Tag & ") AND " &
                         "" & "DivisionID IN (" & strDivisionId & ") " &
-                        "AND IsInsertedeSSOnline Is Null AND TerminationStatus = 0"
+                        "AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = 0"
 
                     Else
                         strCmd = "SELECT AdmissionNo FROM Students WHERE " &
                         "CourseId =" & cboCourse.SelectedValue & " AND " &
                         "DivisionID IN (" & strDivisionId & ") " &
-                        "AND IsInsertedeSSOnline Is Null AND TerminationStatus = 0"
+                        "AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = 0"
                     End If
 
                 Else
                     strCmd = "SELECT AdmissionNo FROM Students WHERE " &
                     "DivisionId IN (" & strDivisionId & ") AND " &
-                    "IsInsertedeSSOnline Is Null AND TerminationStatus = 0"
+                    "IsInsertedTELVILIOOnline Is Null AND TerminationStatus = 0"
                 End If
 
             End If
@@ -132,19 +132,19 @@ Partial Public Class frmSchoolUploadData
                         strCmd = "SELECT AdmissionNo FROM Students WHERE " &
                         "CourseId IN (" & cboCourse.Tag & ") AND " &
                         "" & "DivisionID IN (" & strDivisionId & ") " &
-                        "AND IsInsertedeSSOnline Is Not Null AND TerminationStatus = 0"
+                        "AND IsInsertedTELVILIOOnline Is Not Null AND TerminationStatus = 0"
 
                     Else
                         strCmd = "SELECT AdmissionNo FROM Students WHERE " &
                         "CourseId =" & cboCourse.SelectedValue & " AND " &
                         "DivisionID IN (" & strDivisionId & ") " &
-                        "AND IsInsertedeSSOnline Is Not Null AND TerminationStatus = 0"
+                        "AND IsInsertedTELVILIOOnline Is Not Null AND TerminationStatus = 0"
                     End If
 
                 Else
                     strCmd = "SELECT AdmissionNo FROM Students WHERE " &
                     "DivisionId IN (" & strDivisionId & ") AND " &
-                    "IsInsertedeSSOnline Is Not Null AND TerminationStatus = 0"
+                    "IsInsertedTELVILIOOnline Is Not Null AND TerminationStatus = 0"
                 End If
 
             End If

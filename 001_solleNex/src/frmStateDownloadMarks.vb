@@ -1464,7 +1464,7 @@ errHandler:
         Try
             For ctr = 0 To lstCustom.Items.Count - 1
                 If ctr = e.Index Then
-                    If e.NewValue = vbUnchecked Then
+                    If e.NewValue = CheckState.Unchecked Then
                         ' chkLod suppresses the mass uncheck in chkCustomSelectAll_CheckedChanged.
                         chkLod = 1
                         chkCustomSelectAll.Checked = False

@@ -275,7 +275,7 @@ Partial Public Class frmUASUploadExams
 
     Public Function isNetwork() As Boolean
 
-        If checkNetConnection("http://www.google.com") = False Then
+        If checkNetConnection(My.Settings.InternetCheckAddress) = False Then
             uMsgI("Check your internet connection.")
             ' Leaving here makes the function return its default, False.
             Exit Function

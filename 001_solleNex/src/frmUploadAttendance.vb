@@ -708,13 +708,13 @@ Public Class frmUploadAttendance
                         If othersDt.Rows.Count > 0 Then
                             ' Grouping by division and admission number gives one row per
                             ' division; the first row's division and its earliest date are used.
-                            Dim divId As Long = CLng(othersDt(k).Item("DivisionId").ToString)
+                            Dim divId As Long = CLng(othersDt.Rows(k).Item("DivisionId").ToString)
                             Dim dv As DataView
                             dv = othersDt.DefaultView
                             dv.RowFilter = " DivisionId = " & divId
                             othersDt = dv.ToTable
                             If othersDt.Rows.Count > 0 Then
-                                minFirstAttDate = othersDt(0).Item("MinOfAttDate")
+                                minFirstAttDate = othersDt.Rows(0).Item("MinOfAttDate")
                             End If
                         End If
                         isFirst = False
@@ -798,9 +798,9 @@ Public Class frmUploadAttendance
                                 othersDt = getDataTable(strOthers, Nothing, Nothing)
                                 i = 0
                                 While i < othersDt.Rows.Count
-                                    Dim date1 As Date = CDate(Format(othersDt(i).Item("AttDate"), "yyyy-MM-dd"))
-                                    strAfterNoon = uNullStr(othersDt(i).Item("AfterNoon"))
-                                    strNoon = uNullStr(othersDt(i).Item("ForNoon"))
+                                    Dim date1 As Date = CDate(Format(othersDt.Rows(i).Item("AttDate"), "yyyy-MM-dd"))
+                                    strAfterNoon = uNullStr(othersDt.Rows(i).Item("AfterNoon"))
+                                    strNoon = uNullStr(othersDt.Rows(i).Item("ForNoon"))
                                     Print(filenum, "{")
                                     Print(filenum, """Day"":""" & Format(date1, "yyyy-MM-dd") & """,")
                                     Print(filenum, """Forenoon"":""" & strNoon & """,")
@@ -867,7 +867,7 @@ Public Class frmUploadAttendance
                      & " WHERE  StudentAttendanceMaster.AttDate BETWEEN " & sqlDate(fromDate, True) & " AND " & sqlDate(ToDate, True) & " AND StudentAttendanceDetails.AdmissionNo = " & Admno & " GROUP BY StudentAttendanceDetails.AdmissionNo"
         dtTable = getDataTable(sql, Nothing, Nothing)
         If dtTable.Rows.Count > 0 Then
-            totalAbsent = dtTable(0).Item("AbsentDays").ToString
+            totalAbsent = dtTable.Rows(0).Item("AbsentDays").ToString
         Else
             totalAbsent = 0
         End If

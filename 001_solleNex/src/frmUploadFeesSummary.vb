@@ -2392,7 +2392,7 @@ Public Class frmUploadFeesSummary
         Dim dt As New DataTable
         dt = getDataTable(qry, conSchool, tranObj)
         If dt.Rows.Count > 0 Then
-            getCourseId = dt(0)("CourseId")
+            getCourseId = dt.Rows(0)("CourseId")
         Else
             getCourseId = -1
         End If

@@ -520,7 +520,7 @@ Module mdlGeneral
     End Function
 
     Public Function isNetwork() As Boolean
-        If Not checkNetConnection("http://www.google.com") Then
+        If Not checkNetConnection(My.Settings.InternetCheckAddress) Then
             uMsgE("Check your internet connection.")
             Exit Function
         End If
@@ -783,7 +783,7 @@ Module mdlGeneral
     Public Function CheckForInternetConnection() As Boolean
         Try
             Using client As WebClient = New WebClient()
-                Using netStream As Stream = client.OpenRead("http://www.google.com")
+                Using netStream As Stream = client.OpenRead(My.Settings.InternetCheckAddress)
                     Return True
                 End Using
             End Using

@@ -1,0 +1,84 @@
+Imports System.Reflection
+
+''' <summary>
+''' Starts the program on a fresh copy of the sample data (stubs/mkdata.sh) as the school ERP
+''' starts it, and answers the dialogs that block a job: message boxes and the portal login.
+''' tests/run sets REPO_ROOT, PORTAL_URL and PORTAL_STATE.
+''' </summary>
+Module TestEnv
+    Public ReadOnly RepoRoot As String = Environment.GetEnvironmentVariable("REPO_ROOT")
+    Public ReadOnly PortalUrl As String = Environment.GetEnvironmentVariable("PORTAL_URL")
+    Public ReadOnly PortalState As String = Environment.GetEnvironmentVariable("PORTAL_STATE")
+    Public Const PortalPassword As String = "secret"
+    Public Const DataPath As String = "C:/LORRATRA/DATA/"
+    Private runNo As Integer
+
+    Public ReadOnly Property Forms As Global.solleNex.My.MyProject.MyForms
+        Get
+            Return Global.solleNex.My.MyProject.Forms
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A new working folder with its own data, the internet probe pointed at the portal stand-in,
+    ''' and Menu loaded on it. Returns the working folder.
+    ''' </summary>
+    Public Function StartProgram() As String
+        For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
+            frm.Close()
+        Next
+        runNo += 1
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "solleNexTests", Process.GetCurrentProcess().Id & "_" & runNo)
+        Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        Dim p As Process = Process.Start(New ProcessStartInfo("bash", """" & RepoRoot & "/stubs/mkdata.sh"" " & DataPath) With {.UseShellExecute = False})
+        p.WaitForExit()
+        Global.solleNex.My.MySettings.Default("InternetCheckAddress") = PortalUrl
+        Forms.Menu.Show()
+        Application.DoEvents()
+        Return folder
+    End Function
+
+    ''' <summary>
+    ''' Runs an action that may block in message boxes or the login form: each message box is
+    ''' answered with the first of its buttons that gives one of the answers (Yes, then OK), and
+    ''' the login gets the password (when one is given). Returns the texts of the message boxes.
+    ''' </summary>
+    Public Function Answering(action As Action, Optional password As String = Nothing, Optional answer As DialogResult = DialogResult.Yes) As List(Of String)
+        Dim texts As New List(Of String)
+        Dim timer As New Timer With {.Interval = 150}
+        AddHandler timer.Tick,
+            Sub()
+                For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
+                    If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible AndAlso frm.Tag Is Nothing Then
+                        frm.Tag = "answered"
+                        texts.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
+                        Dim buttons = AllControls(frm).OfType(Of Button)()
+                        Dim btn As Button = If(buttons.FirstOrDefault(Function(b) b.DialogResult = answer), buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK))
+                        frm.BeginInvoke(Sub() If btn IsNot Nothing Then btn.PerformClick() Else frm.Close())
+                    ElseIf TypeOf frm Is Global.solleNex.frmUserLogin AndAlso frm.Visible AndAlso password IsNot Nothing AndAlso frm.Tag Is Nothing Then
+                        Dim login As Global.solleNex.frmUserLogin = frm
+                        login.Tag = "answered"
+                        login.txtPassword.Text = password
+                        login.BeginInvoke(Sub() login.btnOK.PerformClick())
+                    End If
+                Next
+            End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Stop()
+        End Try
+        Return texts
+    End Function
+
+    Private Function AllControls(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
+
+    ''' <summary>A query on a database of the data folder, through the program's own connections.</summary>
+    Public Function Query(sql As String, Optional register As Boolean = False) As DataTable
+        Return Global.solleNex.mdlDatabase.getDataTable(sql, If(register, Global.solleNex.mdlConnection.conReg, Global.solleNex.mdlConnection.conSchool))
+    End Function
+End Module
