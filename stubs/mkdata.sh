@@ -9,6 +9,8 @@ here=$(cd "$(dirname "$0")" && pwd)
 db="$here/../001_solleNex/db"
 mkdir -p "$1/LinkedFiles"
 rm -f "$1/Register.mdb" "$1/School2024.mdb"
-cat "$db/Register.sql" "$here/sample/Register.sql" | sqlite3 -bail "$1/Register.mdb"
-cat "$db/School.sql" "$here/sample/School.sql" | sqlite3 -bail "$1/School2024.mdb"
+# Each job's own sample rows stand in sample/Register-<job>.sql and sample/School-<job>.sql.
+rows() { cat "$db/$1.sql" "$here/sample/$1.sql"; for f in "$here/sample/$1"-*.sql; do [ ! -f "$f" ] || cat "$f"; done; }
+rows Register | sqlite3 -bail "$1/Register.mdb"
+rows School | sqlite3 -bail "$1/School2024.mdb"
 cp -R "$here/sample/LinkedFiles/." "$1/LinkedFiles/"

@@ -36,6 +36,7 @@ Module TestEnv
         Global.solleNex.My.MySettings.Default("InternetCheckAddress") = PortalUrl
         Forms.Menu.Show()
         Application.DoEvents()
+        Global.solleNex.mdlDatabase.setParams("TELVILIO_ONLINE_BASEADDRESS", PortalUrl, Global.solleNex.mdlConnection.conReg)
         Return folder
     End Function
 
