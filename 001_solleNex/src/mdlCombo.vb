@@ -16,14 +16,14 @@ Module mdlCombo
 
     ''' <summary>
     ''' Binds the combo to "SELECT idExpr, textExpr FROM fromClause" as columns Id and Description,
-    ''' the asked-for placeholder rows first. The rows are ordered by orderExpr when given, else by
-    ''' the column number sortCol, in sortDir.
+    ''' the asked-for placeholder rows first. The rows are ordered by orderExpr when given (selected
+    ''' too, as DISTINCT and UNION need), else by the column number sortCol, in sortDir.
     ''' </summary>
     Public Sub ucboFillBySort(ByVal idExpr As String, ByVal textExpr As String, ByVal fromClause As String, ByVal cbo As ComboBox, ByVal con As OleDb.OleDbConnection,
                               ByVal addAll As Boolean, ByVal addCustom As Boolean, ByVal addSelect As Boolean, ByVal addBlank As Boolean, ByVal addNonBlank As Boolean,
                               ByVal sortCol As String, ByVal sortDir As String, ByVal orderExpr As String, Optional ByVal tran As OleDb.OleDbTransaction = Nothing)
-        Dim strSql As String = "SELECT " & idExpr & " AS Id, " & textExpr & " AS Description FROM " & fromClause &
-            " ORDER BY " & IIf(Trim(orderExpr) = "", sortCol, orderExpr) & " " & sortDir
+        Dim strSql As String = "SELECT " & idExpr & " AS Id, " & textExpr & " AS Description" & IIf(Trim(orderExpr) = "", "", ", " & orderExpr) &
+            " FROM " & fromClause & " ORDER BY " & IIf(Trim(orderExpr) = "", sortCol, orderExpr) & " " & sortDir
         Dim rows As DataTable = getDataTable(strSql, con, tran)
         Dim tbl As New DataTable
         tbl.Columns.Add("Id", GetType(Long))
