@@ -165,14 +165,10 @@ Partial Public Class frmSchoolUploadData
                     .Rows(i).Cells(3).Value = tbl.Rows(i)("StudentAdmissionNo")
 
                 End If
-                ' Rows without a serial number get a plain text cell in column 2, so only one
-                ' checkbox appears per student.
-                If .Rows(i).Cells(1).Value Is Nothing Then
-                    .Rows(i).Cells(2) = New DataGridViewTextBoxCell
-                    .Rows(i).Cells(2).Value = ""
-                Else
-                    .Rows(i).Cells(2) = New DataGridViewCheckBoxCell
-                End If
+                ' Rows without a serial number get a read-only check cell in column 2, so only one
+                ' checkbox can be ticked per student. The cell is not replaced: Mono's cell
+                ' collection inserts on assignment and would shift the later columns.
+                .Rows(i).Cells(2).ReadOnly = .Rows(i).Cells(1).Value Is Nothing
 
                 .Rows(i).Cells(8).Value = tbl.Rows(i)("RelativeAdmissionNo")
                 .Rows(i).Cells(9).Value = tbl.Rows(i)("SibAdmissionNO")

@@ -51,7 +51,9 @@ Namespace Global.System.Data.OleDb
             Next
             FilePath = FindFile(source)
             JetSql.Register()
-            Dim con As New SqliteConnection("Data Source=" & FilePath & ";FailIfMissing=True")
+            ' Mono.Data.Sqlite sets the journal mode on open (Delete by default), which fails on a file
+            ' another connection has read; the write-ahead log is kept instead.
+            Dim con As New SqliteConnection("Data Source=" & FilePath & ";FailIfMissing=True;Journal Mode=Wal")
             Try
                 con.Open()
             Catch ex As SqliteException

@@ -45,6 +45,7 @@ var app = WebApplication.Create(args);
 string state = app.Configuration["State"] ?? "portal-state", password = app.Configuration["Password"] ?? "";
 object gate = new();
 
+app.MapGet("/", () => "telviLio Online portal stand-in"); // the program's internet probe opens this
 app.MapPost("/api/{op}", async (string op, HttpRequest http) => {
     var body = (await JsonNode.ParseAsync(http.Body))?.AsObject() ?? new JsonObject();
     lock (gate) return Handle(op, body);

@@ -47,19 +47,18 @@ Module TestEnv
     ''' </summary>
     Public Function Answering(action As Action, Optional password As String = Nothing, Optional answer As DialogResult = DialogResult.Yes) As List(Of String)
         Dim texts As New List(Of String)
+        Dim answered As New HashSet(Of Form)
         Dim timer As New Timer With {.Interval = 150}
         AddHandler timer.Tick,
             Sub()
                 For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
-                    If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible AndAlso frm.Tag Is Nothing Then
-                        frm.Tag = "answered"
+                    If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible AndAlso answered.Add(frm) Then
                         texts.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
                         Dim buttons = AllControls(frm).OfType(Of Button)()
                         Dim btn As Button = If(buttons.FirstOrDefault(Function(b) b.DialogResult = answer), buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK))
                         frm.BeginInvoke(Sub() If btn IsNot Nothing Then btn.PerformClick() Else frm.Close())
-                    ElseIf TypeOf frm Is Global.solleNex.frmUserLogin AndAlso frm.Visible AndAlso password IsNot Nothing AndAlso frm.Tag Is Nothing Then
+                    ElseIf TypeOf frm Is Global.solleNex.frmUserLogin AndAlso frm.Visible AndAlso password IsNot Nothing AndAlso answered.Add(frm) Then
                         Dim login As Global.solleNex.frmUserLogin = frm
-                        login.Tag = "answered"
                         login.txtPassword.Text = password
                         login.BeginInvoke(Sub() login.btnOK.PerformClick())
                     End If
