@@ -5,9 +5,10 @@
 ''' process on itself; XUNIT_CONSOLE names xunit.console.exe.
 ''' </summary>
 Module TestMain
-    Function Main() As Integer
+    Sub Main()
         Dim self As String = Reflection.Assembly.GetExecutingAssembly().Location
-        Return AppDomain.CurrentDomain.ExecuteAssembly(Environment.GetEnvironmentVariable("XUNIT_CONSOLE"),
-            {self, "-noshadow", "-appdomains", "denied", "-parallel", "none"}.Concat(Split(Environment.GetEnvironmentVariable("XUNIT_ARGS") & "", " ").Where(Function(a) a <> "")).ToArray())
-    End Function
+        ' Exit at once: Mono's finalizers fail on forms left open at shutdown.
+        Environment.Exit(AppDomain.CurrentDomain.ExecuteAssembly(Environment.GetEnvironmentVariable("XUNIT_CONSOLE"),
+            {self, "-noshadow", "-appdomains", "denied", "-parallel", "none"}.Concat(Split(Environment.GetEnvironmentVariable("XUNIT_ARGS") & "", " ").Where(Function(a) a <> "")).ToArray()))
+    End Sub
 End Module
