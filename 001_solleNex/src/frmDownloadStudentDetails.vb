@@ -225,7 +225,7 @@ Public Class frmDownloadStudentDetails
                                 FTransOpen = False
                                 ' The download folder is deleted only after the commit, so after
                                 ' any failure its files stay for the next run.
-                                If FileIO.FileSystem.DirectoryExists(downloadFolder) Then
+                                If Dir(downloadFolder, FileAttribute.Directory) <> "" Then
 
                                     FileIO.FileSystem.DeleteDirectory(downloadFolder, FileIO.DeleteDirectoryOption.DeleteAllContents)
                                 End If

@@ -160,9 +160,9 @@ Public Class frmSchoolUploadPhoto
         cboSection.Tag = ""
         cboCourse.DataSource = Nothing
         fillSection()
-        cboCourse.SelectedItem = -9999L
+        cboCourse.SelectedValue = -9999L
         cboCourse.Tag = ""
-        cboDivision.SelectedItem = -9999L
+        cboDivision.SelectedValue = -9999L
         cboDivision.Tag = ""
 
         ' Staff are filtered by section only, so Course and Division are disabled in staff mode.
@@ -1082,7 +1082,7 @@ Public Class frmSchoolUploadPhoto
                 Do While i < dt.Rows.Count
 
                     'Check photo exist in harddisk
-                    If File.Exists(staffPhotoPath & "SF" & dt.Rows(i)("StaffId")) = True Then
+                    If Dir(staffPhotoPath & "SF" & dt.Rows(i)("StaffId")) <> "" Then
                         If j >= .Rows.Count Then
                             .Rows.Add()
                         End If
@@ -1208,19 +1208,21 @@ Public Class frmSchoolUploadPhoto
 
                     ' In guardian mode the folder is picked per row from the relation. A Father
                     ' relation reads the father folder and a Mother relation reads the mother
-                    ' folder.
+                    ' folder. Any other relation has no photo.
                     If rbtGuardian.Checked Then
                         If UCase(dt.Rows(i)("GRelation")) = "FATHER" Then
                             strPhotoPath = fatherPhotoPath
                         ElseIf UCase(dt.Rows(i)("GRelation")) = "MOTHER" Then
                             strPhotoPath = motherPhotoPath
+                        Else
+                            strPhotoPath = ""
                         End If
                     End If
 
                     strAdmissionNo = dt.Rows(i)("AdmissionNo").ToString()
 
                     'Check photo exist in harddisk
-                    If File.Exists(strPhotoPath & strAdmissionNo) = True Then
+                    If Dir(strPhotoPath & strAdmissionNo) <> "" Then
                         If j >= .Rows.Count Then
                             .Rows.Add()
                         End If
@@ -1382,10 +1384,10 @@ Public Class frmSchoolUploadPhoto
     ''' </summary>
     Private Sub deleteDirectory(path As String)
 
-        If Directory.Exists(path) Then
-            Dim filePaths = Directory.GetFiles(path)
+        If Dir(path) <> "" Then
+            Dim filePaths = My.Computer.FileSystem.GetFiles(path)
             For Each filePath In filePaths
-                File.Delete(filePath)
+                My.Computer.FileSystem.DeleteFile(filePath)
             Next
         End If
 
