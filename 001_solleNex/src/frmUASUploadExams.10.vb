@@ -308,7 +308,7 @@ Partial Public Class frmUASUploadExams
     End Function
     ''' <summary>
     ''' Returns True only when no active student in the chosen course and divisions is missing
-    ''' IsInsertedeSSOnline. Returns False when there are no division ids.
+    ''' IsInsertedTELVILIOOnline. Returns False when there are no division ids.
     ''' </summary>
     Private Function isStudentsUploded() As Boolean
         Dim dbCommand As New OleDbCommand
@@ -321,12 +321,12 @@ Partial Public Class frmUASUploadExams
         If strDivisionID <> "" Then
             If cboCourse.SelectedValue <> -9999 Then
                 If cboCourse.SelectedValue = -9998 Then
-                    strStudentSQL = "SELECT AdmissionNo FROM Students WHERE CourseId IN (" & cboCourse.Tag & ") AND DivisionID IN (" & strDivisionID & ") AND IsInsertedeSSOnline Is Null AND TerminationStatus = 0"
+                    strStudentSQL = "SELECT AdmissionNo FROM Students WHERE CourseId IN (" & cboCourse.Tag & ") AND DivisionID IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = 0"
                 Else
-                    strStudentSQL = "SELECT AdmissionNo FROM Students WHERE CourseId =" & cboCourse.SelectedValue & " AND DivisionID IN (" & strDivisionID & ") AND IsInsertedeSSOnline Is Null AND TerminationStatus = 0"
+                    strStudentSQL = "SELECT AdmissionNo FROM Students WHERE CourseId =" & cboCourse.SelectedValue & " AND DivisionID IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = 0"
                 End If
             Else
-                strStudentSQL = "SELECT AdmissionNo FROM Students WHERE DivisionId IN (" & strDivisionID & ") AND IsInsertedeSSOnline Is Null AND TerminationStatus = 0"
+                strStudentSQL = "SELECT AdmissionNo FROM Students WHERE DivisionId IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = 0"
             End If
             dbStudent = New OleDbCommand(strStudentSQL, conSchool)
             dbRead = dbStudent.ExecuteReader

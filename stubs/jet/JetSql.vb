@@ -9,9 +9,11 @@
 '   -(comparison)                (comparison): SQLite's true is 1, so Sum(-(x='A')) counts up
 '   /                            floating-point division, as Jet always divides
 '   &                            || (string concatenation)
+'   5AND                         5 AND (Jet reads a number directly followed by AND or OR as two words)
 '   IsNull(x)                    a function giving -1 / 0; IIf and Abs are SQLite's own
 '   CStr(x)                      a function giving the value as text
 '   TOP n / TOP (100) PERCENT    LIMIT n at the end of that SELECT / no limit
+'   (SELECT ...) as a statement or a UNION side   SELECT * FROM (SELECT ...)
 '   CREATE TABLE, ADD COLUMN     text columns get COLLATE NOCASE (Jet compares text without case);
 '                                NOT NULL is dropped from an added column (SQLite refuses it)
 '   ADD / DROP CONSTRAINT, ALTER COLUMN   skipped: SQLite cannot change an existing table's
@@ -69,6 +71,8 @@ Namespace Global.System.Data.OleDb
                     t(i) = If(u = "TRUE", "(-1)", "0")
                 ElseIf s = "&" Then
                     t(i) = "||"
+                ElseIf Char.IsDigit(s(0)) AndAlso Text.RegularExpressions.Regex.IsMatch(s, "^[0-9.]+(AND|OR)$", Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+                    t(i) = Text.RegularExpressions.Regex.Replace(s, "^[0-9.]+", "$0 ")
                 ElseIf s = "/" Then
                     t(i) = "*1.0/"
                 ElseIf u = "ISNULL" AndAlso w(i + 1) = "(" Then
@@ -80,6 +84,8 @@ Namespace Global.System.Data.OleDb
                     t(k) &= " COLLATE NOCASE"
                 ElseIf ddl AndAlso w(0) = "ALTER" AndAlso u = "NOT" AndAlso w(i + 1) = "NULL" Then
                     t(i) = ""
+                ElseIf s = "(" AndAlso w(i + 1) = "SELECT" AndAlso {"", "UNION", "ALL"}.Contains(w(i - 1)) Then
+                    t(i) = "SELECT * FROM ("
                 End If
             Next
             For i = 0 To t.Count - 1

@@ -42,7 +42,7 @@ Module TestEnv
 
     ''' <summary>
     ''' Runs an action that may block in message boxes or the login form: each message box is
-    ''' answered with the first of its buttons that gives one of the answers (Yes, then OK), and
+    ''' answered with the button of the answer (Yes unless told), else OK, and
     ''' the login gets the password (when one is given). Returns the texts of the message boxes.
     ''' </summary>
     Public Function Answering(action As Action, Optional password As String = Nothing, Optional answer As DialogResult = DialogResult.Yes) As List(Of String)
@@ -55,7 +55,8 @@ Module TestEnv
                     If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible AndAlso answered.Add(frm) Then
                         texts.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
                         Dim buttons = AllControls(frm).OfType(Of Button)()
-                        Dim btn As Button = If(buttons.FirstOrDefault(Function(b) b.DialogResult = answer), buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK))
+                        ' Mono's message box buttons carry no DialogResult: they are told by their text.
+                        Dim btn As Button = If(buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = answer.ToString()), buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK"))
                         frm.BeginInvoke(Sub() If btn IsNot Nothing Then btn.PerformClick() Else frm.Close())
                     ElseIf TypeOf frm Is Global.solleNex.frmUserLogin AndAlso frm.Visible AndAlso password IsNot Nothing AndAlso answered.Add(frm) Then
                         Dim login As Global.solleNex.frmUserLogin = frm
