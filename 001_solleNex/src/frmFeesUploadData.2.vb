@@ -217,7 +217,7 @@ Partial Public Class frmFeesUploadData
         ' Rebuilds courses, and through fillCourse the divisions, from the section value now
         ' selected.
         fillCourse()
-        cboCourse.SelectedItem = -9999L
+        cboCourse.SelectedValue = -9999L
         cboCourse.Tag = ""
 
     End Sub

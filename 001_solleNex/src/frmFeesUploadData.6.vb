@@ -168,8 +168,8 @@ Partial Public Class frmFeesUploadData
                                       " WHERE unAccountMerchantFees.FeesFine = 'Y' and (SectionId Is Null Or SectionId= " & SectionId & ")) AS QRY1 GROUP BY AccountMerchantCode"
                             End If
 
-                            strQry2 = "SELECT QRY1.AccountMerchantCode From (" & strQry1 & ") as QRY2 GROUP BY AccountMerchantCode "
-                            StrQryMerchant = "SELECT COUNT(QRY2.AccountMerchantCode) as TOTCOUNT From (" & strQry2 & ")"
+                            strQry2 = "SELECT QRY1.AccountMerchantCode From (" & strQry1 & ") as QRY1 GROUP BY AccountMerchantCode "
+                            StrQryMerchant = "SELECT COUNT(QRY2.AccountMerchantCode) as TOTCOUNT From (" & strQry2 & ") AS QRY2"
                             TotalCount = getDataTable(StrQryMerchant, Nothing, Nothing).Rows(0)("TOTCOUNT")
 
                             ' This picks one fine payee account, either for this section or for

@@ -99,8 +99,8 @@ Public Class frmUploadFeesSummary
         strBucketName = getParams("TELVILIO_ONLINE_S3PATH", conReg, Nothing)
         pnlCustom.Visible = False
         chkCustomSelectAll.Checked = False
-        initGrid()
         rbtGeneralFees.Checked = True
+        initGrid()
 
     End Sub
 
@@ -946,7 +946,7 @@ Public Class frmUploadFeesSummary
                             ' including one with no receipts, so all of them get the flag after a
                             ' successful upload.
                             If strStudentId <> "" Then strStudentId += ","
-                            strStudentId += .Rows(intRowIndx).Cells(0).Value
+                            strStudentId &= .Rows(intRowIndx).Cells(0).Value
                             dvBillDetails = New DataView(dtGeneralFees)
                             Dim strAdmissionNo As Object = .Rows(intRowIndx).Cells(0).Value
                             ' The filter compares AdmissionNo as a number, so the grid value must
@@ -1200,7 +1200,7 @@ Public Class frmUploadFeesSummary
                                 ' Only students that produced an object are added, and
                                 ' updateStudents marks exactly this list.
                                 If strStudentId <> "" Then strStudentId += ","
-                                strStudentId += .Rows(intRowIndx).Cells(0).Value
+                                strStudentId &= .Rows(intRowIndx).Cells(0).Value
 
                                 Print(fileNum, Chr(34) & "InstallmentDetails" & Chr(34) & ":[")
                                 For intCol = 0 To dt.Rows.Count - 1
@@ -1387,7 +1387,7 @@ Public Class frmUploadFeesSummary
                                     ' appears three times. The repeated numbers do not change the
                                     ' result of the IN list in updateStudents.
                                     If strStudentId <> "" Then strStudentId += ","
-                                    strStudentId += .Rows(intRowIndx).Cells(0).Value
+                                    strStudentId &= .Rows(intRowIndx).Cells(0).Value
                                     Print(fileNum, Chr(34) & "InstallmentName" & Chr(34) & ":" & Chr(34) & replaceJson(dtBusFees.Rows(fees)("BusMonthName").ToString.Trim) & Chr(34) & ",")
 
                                     Print(fileNum, Chr(34) & "BusName" & Chr(34) & ":" & Chr(34) & replaceJson(dvFeesDetails(0)("BusName").ToString.Trim) & Chr(34) & ",")
@@ -1469,7 +1469,7 @@ Public Class frmUploadFeesSummary
                             Exit For
                         Else
                             If strStudentId <> "" Then strStudentId += ","
-                            strStudentId += .Rows(intRowIndx).Cells(0).Value
+                            strStudentId &= .Rows(intRowIndx).Cells(0).Value
                             dvBillDetails = New DataView(dtBusFees)
                             Dim strAdmissionNo As Object = .Rows(intRowIndx).Cells(0).Value
                             dvBillDetails.RowFilter = "AdmissionNo=" & strAdmissionNo & ""
