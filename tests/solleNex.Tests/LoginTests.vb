@@ -12,6 +12,18 @@ Public Class LoginTests
     End Sub
 
     <Fact>
+    Public Sub DownloadWithoutTheFlagRunsOnceThePasswordIsConfirmed()
+        Forms.Menu.mnuSchoolDownloadAttendance.PerformClick()
+        Dim frm = Forms.frmDownloadAttendance
+        Dim texts = Answering(Sub() frm.btnDownload.PerformClick(), "wrong")
+        Assert.Contains("Invalid password", String.Join(" ", texts))
+        Assert.Equal("Ž‰†…~", getParams(FlagKey, conReg))
+        texts = Answering(Sub() frm.btnDownload.PerformClick(), PortalPassword)
+        Assert.Equal({"No attendance details to download "}, texts)
+        Assert.Equal(PortalPassword, Global.solleNex.mdlStart.isAuthenticatedUser)
+    End Sub
+
+    <Fact>
     Public Sub EmptyPasswordIsRefusedAndTheFormStaysOpen()
         Dim login = Forms.frmUserLogin
         login.Show()

@@ -43,14 +43,17 @@ Module TestEnv
     ''' <summary>
     ''' Runs an action that may block in message boxes or the login form: each message box is
     ''' answered with the button of the answer (Yes unless told), else OK, and
-    ''' the login gets the password (when one is given). Returns the texts of the message boxes.
+    ''' the login gets the password (when one is given; a login shown again is cancelled). Returns
+    ''' the texts of the message boxes.
     ''' </summary>
     Public Function Answering(action As Action, Optional password As String = Nothing, Optional answer As DialogResult = DialogResult.Yes) As List(Of String)
         Dim texts As New List(Of String)
         Dim answered As New HashSet(Of Form)
+        Dim logins As Integer
         Dim timer As New Timer With {.Interval = 150}
         AddHandler timer.Tick,
             Sub()
+                answered.RemoveWhere(Function(f) TypeOf f Is Global.solleNex.frmUserLogin AndAlso Not f.Visible)
                 For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
                     If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible AndAlso answered.Add(frm) Then
                         texts.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
@@ -60,8 +63,9 @@ Module TestEnv
                         frm.BeginInvoke(Sub() If btn IsNot Nothing Then btn.PerformClick() Else frm.Close())
                     ElseIf TypeOf frm Is Global.solleNex.frmUserLogin AndAlso frm.Visible AndAlso password IsNot Nothing AndAlso answered.Add(frm) Then
                         Dim login As Global.solleNex.frmUserLogin = frm
+                        logins += 1
                         login.txtPassword.Text = password
-                        login.BeginInvoke(Sub() login.btnOK.PerformClick())
+                        login.BeginInvoke(Sub() If logins = 1 Then login.btnOK.PerformClick() Else login.btnCancel.PerformClick())
                     End If
                 Next
             End Sub
