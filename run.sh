@@ -11,6 +11,7 @@ BIN="$ROOT/001_solleNex/src/bin/Debug/net48"
 sed -i 's|<value>http://www.google.com</value>|<value>http://127.0.0.1:5080/</value>|' "$BIN/solleNex.exe.config"
 mkdir -p "$ROOT/run" && cd "$ROOT/run"
 [ -f C:/LORRATRA/DATA/Register.mdb ] || bash "$ROOT/stubs/mkdata.sh" C:/LORRATRA/DATA
+[ -d portal ] || cp -R "$ROOT/stubs/sample/portal" portal  # data waiting online for download
 if ! curl -s -o /dev/null http://127.0.0.1:5080/; then
   dotnet "$ROOT/stubs/portal/bin/Debug/net10.0/portal.dll" --urls http://127.0.0.1:5080 --State "$ROOT/run/portal" --Password secret > portal.log 2>&1 &
   for i in $(seq 50); do curl -s -o /dev/null http://127.0.0.1:5080/ && break; sleep 0.2; done

@@ -246,9 +246,9 @@ Public Class frmUploadAttendance
         cboSection.Tag = ""
         cboCourse.DataSource = Nothing
         fillSection()
-        cboCourse.SelectedItem = -9999L
+        cboCourse.SelectedValue = -9999L
         cboCourse.Tag = ""
-        cboDivision.SelectedItem = -9999L
+        cboDivision.SelectedValue = -9999L
         cboDivision.Tag = ""
     End Sub
     Private Sub fillSection()
@@ -739,10 +739,8 @@ Public Class frmUploadAttendance
                         currentMonthDate = CDate(minFirstAttDate)
                         MonthNumber = 1
                         While currentMonthDate <= dtpAttendance.Value
-                            ' The text puts the day first, so CDate reads it as the 1st of the
-                            ' month only under a day-first short date culture. uLastDateFromaDate
-                            ' builds its date the same way.
-                            monthFirstAttDate = CDate("01/" & Month(currentMonthDate) & "/" & Year(currentMonthDate))
+                            ' The 1st of the month; uLastDateFromaDate builds its date the same way.
+                            monthFirstAttDate = DateSerial(Year(currentMonthDate), Month(currentMonthDate), 1)
                             MonthLastAttDate = CDate(uLastDateFromaDate(currentMonthDate))
                             ' The last month is cut at the as-on date, so its counts stop there.
                             If CDate(MonthLastAttDate) > dtpAttendance.Value Then
@@ -878,7 +876,7 @@ Public Class frmUploadAttendance
         Dim year As Integer
         month = DatePart("m", dt)
         year = DatePart("yyyy", dt)
-        dte = DateAdd("m", 1, "01/" & month & "/" & year)
+        dte = DateAdd("m", 1, DateSerial(year, month, 1))
         dte = DateAdd("d", -1, dte)
         uLastDateFromaDate = dte
     End Function
