@@ -254,7 +254,7 @@ Public Class frmDownloadAttendance
             Cursor = Cursors.WaitCursor
             If isDownload() Then
                 ' Only when this stored parameter matches is the download run directly. Otherwise
-                ' the login dialog opens and nothing is downloaded in this click.
+                ' the login dialog opens, and its OK runs the download.
                 If getParams("TELVILIO_ONLINE_ISAUTHENTICATEDUSER", conReg) = "z†‰‰|z‹" Then
                     frmUserLogin.strFormName = Me.Name
                     Call downLoad()
