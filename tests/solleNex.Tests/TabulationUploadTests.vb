@@ -33,6 +33,9 @@ Public Class TabulationUploadTests
         Assert.Equal({71, 72, 73}, json("Parts").Select(Function(p) CInt(p("OfflineId"))).ToArray())
         Assert.Equal(0, CInt(Query("SELECT (SELECT Count(*) FROM USAPartMaster WHERE IsInsertedeSSOnline IS NULL) + (SELECT Count(*) FROM USASubjectMaster WHERE IsInsertedeSSOnline IS NULL) + (SELECT Count(*) FROM USAToolMaster WHERE IsInsertedeSSOnline IS NULL) + (SELECT Count(*) FROM USACourseSubject WHERE IsInsertedeSSOnline IS NULL)").Rows(0)(0)))
         Assert.Equal(0, frm.dgvToeSSOnlineData.Rows.Count)
+        Forms.Menu.mnuUASUploadExams.PerformClick()
+        Dim parts = Forms.frmUASUploadExams.cboPart.Items.Cast(Of DataRowView).Where(Function(r) CLng(r("Id")) > 0).Select(Function(r) CStr(r("Description")))
+        Assert.Equal({"Part I Scholastic", "Part II Co-Scholastic"}, parts)
     End Sub
 
     <Fact>

@@ -14,7 +14,6 @@ Public Class UASTests
 
     Public Sub New()
         StartProgram()
-        Forms.frmUserLogin.Tag = Nothing ' a login answered in an earlier test is hidden, not disposed
         ' Courses, divisions, staff and students are on the portal (Student > Upload Data), and so
         ' are the UAS masters (UAS > Upload Data).
         For Each table In {"Courses", "Divisions", "Staffs", "Students"}
