@@ -3,7 +3,8 @@ Imports System.Data.OleDb
 ''' <summary>
 ''' UAS > Upload Data: sends the UAS parts, subjects, tools and course subjects to telviLio Online
 ''' and marks them IsInsertedeSSOnline, so that UAS Upload Exams and Download Marks can offer
-''' them. New Upload lists the rows not yet sent, Reupload those already sent.
+''' them. New Upload lists the rows not yet sent, Reupload those already sent. frmStateTabUpload
+''' does the same for the State tabulation masters.
 ''' </summary>
 Partial Public Class frmUASUploadData
     Inherits System.Windows.Forms.Form
@@ -41,6 +42,13 @@ Partial Public Class frmUASUploadData
             errorTrap(ex.Message, "Item")
         End Try
     End Sub
+
+    ''' <summary>The tabulation type: the portal's tabulationTypeCode and the fileActionKey prefix.</summary>
+    Protected Overridable ReadOnly Property tabulationType As String
+        Get
+            Return "UAS"
+        End Get
+    End Property
 
     Private Sub refreshForm()
         txtInstllationId.Text = getParams("INSTALLATION-ID", conReg, Nothing)
@@ -124,7 +132,7 @@ Partial Public Class frmUASUploadData
     ''' One block per master group, a bold heading row followed by its records. New Upload lists
     ''' the rows whose IsInsertedeSSOnline is Null, Reupload those where it is set.
     ''' </summary>
-    Private Sub viewMasters()
+    Protected Overridable Sub viewMasters()
         Dim strFilter As String = IIf(rbtNewUpload.Checked, " Is Null", " Is Not Null")
         Dim tblCourseSubjects As DataTable
 
@@ -145,7 +153,7 @@ Partial Public Class frmUASUploadData
         addGroup("CourseSubjects", "Course Subjects", tblCourseSubjects)
     End Sub
 
-    Private Sub addGroup(strTable As String, strHeading As String, tbl As DataTable)
+    Protected Sub addGroup(strTable As String, strHeading As String, tbl As DataTable)
         Dim intRow, i As Integer
         If tbl.Rows.Count = 0 Then Exit Sub
         With dgvToeSSOnlineData
@@ -204,7 +212,7 @@ Partial Public Class frmUASUploadData
                 If isUploadable() Then
                     Me.Cursor = Cursors.WaitCursor
                     generate_Json_Masters()
-                    If uploadtoeSSOnline(IIf(rbtNewUpload.Checked, "UAS_MASTER_INSERT", "UAS_MASTER_UPDATE")) = True Then
+                    If uploadtoeSSOnline(tabulationType & IIf(rbtNewUpload.Checked, "_MASTER_INSERT", "_MASTER_UPDATE")) = True Then
                         updateMasters()
                         UpdateParams("z†‰‰|z‹")
                         Me.Cursor = Cursors.Default
@@ -250,7 +258,7 @@ Partial Public Class frmUASUploadData
         Dim strCurrentTable As String = ""
         Dim strInst As String = txtInstllationId.Text
 
-        strFileName = strInst + "_uasmaster" + CStr(Int(100000000.0 * Rnd() + 1)) + ".json"
+        strFileName = strInst + "_" + LCase(tabulationType) + "master" + CStr(Int(100000000.0 * Rnd() + 1)) + ".json"
         filewrite = FreeFile()
         FileOpen(filewrite, uploadFolder + strFileName, OpenMode.Output)
         Print(filewrite, "{")
@@ -274,7 +282,7 @@ Partial Public Class frmUASUploadData
                     Print(filewrite, Chr(34) + "SubjectId" + Chr(34) + ":" + strInst + dr.Cells(cxSubjectId).Value.ToString)
                 Else
                     Print(filewrite, Chr(34) + "Name" + Chr(34) + ":" + Chr(34) + replaceJson(dr.Cells(cxName).Value.ToString) + Chr(34) + ",")
-                    If strCurrentTable = "Parts" Then
+                    If strCurrentTable = "Parts" And CStr(dr.Cells(cxSort).Value) <> "" Then
                         Print(filewrite, Chr(34) + "OfflineId" + Chr(34) + ":" + strInst + dr.Cells(cxId).Value.ToString + ",")
                         Print(filewrite, Chr(34) + "SortOrder" + Chr(34) + ":" + CStr(uNullNum(dr.Cells(cxSort).Value)))
                     Else
@@ -306,7 +314,7 @@ Partial Public Class frmUASUploadData
         clsUpload.fileActionKey = fileActionKey
         clsUpload.fileName = strFileName
         clsUpload.isNewUpload = rbtNewUpload.Checked
-        clsUpload.tabulationTypeCode = "UAS"
+        clsUpload.tabulationTypeCode = tabulationType
         clsUpload.password = isAuthenticatedUser
         retValue = clsUpload.UploadSchoolData()
         strOnlineResponse = clsUpload.onlineResponse
@@ -314,18 +322,21 @@ Partial Public Class frmUASUploadData
         Return retValue <> 0
     End Function
 
+    ''' <summary>The statement that marks one row of a master group sent; its id is the parameter.</summary>
+    Protected Overridable Function updateSql(strTable As String) As String
+        Select Case strTable
+            Case "Parts" : Return "UPDATE USAPartMaster SET IsInsertedeSSOnline = 'Y' WHERE PartId = ?"
+            Case "Subjects" : Return "UPDATE USASubjectMaster SET IsInsertedeSSOnline = 'Y' WHERE SubjectId = ?"
+            Case "Tools" : Return "UPDATE USAToolMaster SET IsInsertedeSSOnline = 'Y' WHERE ToolId = ?"
+            Case Else : Return "UPDATE USACourseSubject SET IsInsertedeSSOnline = 'Y' WHERE CourseSubjectId = ?"
+        End Select
+    End Function
+
     Private Sub updateMasters()
         Dim comm As OleDbCommand
-        Dim strSQL As String
         For Each dr As DataGridViewRow In dgvToeSSOnlineData.Rows
             If isTicked(dr) Then
-                Select Case dr.Cells(cxTable).Value.ToString
-                    Case "Parts" : strSQL = "UPDATE USAPartMaster SET IsInsertedeSSOnline = 'Y' WHERE PartId = ?"
-                    Case "Subjects" : strSQL = "UPDATE USASubjectMaster SET IsInsertedeSSOnline = 'Y' WHERE SubjectId = ?"
-                    Case "Tools" : strSQL = "UPDATE USAToolMaster SET IsInsertedeSSOnline = 'Y' WHERE ToolId = ?"
-                    Case Else : strSQL = "UPDATE USACourseSubject SET IsInsertedeSSOnline = 'Y' WHERE CourseSubjectId = ?"
-                End Select
-                comm = New OleDbCommand(strSQL, conSchool)
+                comm = New OleDbCommand(updateSql(dr.Cells(cxTable).Value.ToString), conSchool)
                 comm.Parameters.AddWithValue("Id", CLng(dr.Cells(cxId).Value))
                 comm.ExecuteNonQuery()
                 comm.Dispose()
