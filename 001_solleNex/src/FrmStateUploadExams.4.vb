@@ -184,12 +184,12 @@ Partial Public Class FrmStateUploadExams
         Dim strSQL As String
         If cboCourse.SelectedValue <> -9999L Then
             If cboCourse.SelectedValue = -9998L Then            'Combo Course Custom
-                strSQL = "SELECT AdmissionNo FROM Students WHERE " & "CourseId IN (" & cboCourse.Tag & ") AND DivisionID IN (" & strDivisionID & ") AND IsInsertedeSSOnline Is Null AND TerminationStatus = False"
+                strSQL = "SELECT AdmissionNo FROM Students WHERE " & "CourseId IN (" & cboCourse.Tag & ") AND DivisionID IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = False"
             Else
-                strSQL = "SELECT AdmissionNo FROM Students WHERE " & "CourseId =" & cboCourse.SelectedValue & " AND DivisionID IN (" & strDivisionID & ") AND IsInsertedeSSOnline Is Null AND TerminationStatus = False"
+                strSQL = "SELECT AdmissionNo FROM Students WHERE " & "CourseId =" & cboCourse.SelectedValue & " AND DivisionID IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = False"
             End If
         Else
-            strSQL = "SELECT AdmissionNo FROM Students WHERE " & "DivisionId IN (" & strDivisionID & ") AND IsInsertedeSSOnline Is Null AND TerminationStatus = False"
+            strSQL = "SELECT AdmissionNo FROM Students WHERE " & "DivisionId IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = False"
         End If
 
         cmd = New OleDb.OleDbCommand(strSQL, conSchool)
@@ -198,7 +198,7 @@ Partial Public Class FrmStateUploadExams
         dr = cmd.ExecuteReader()
 
         ' Only the first row matters: one active student in the selected divisions without
-        ' IsInsertedeSSOnline set makes the result False.
+        ' IsInsertedTELVILIOOnline set makes the result False.
         Do While dr.Read()
             isStudentsUploded = False
             Exit Do

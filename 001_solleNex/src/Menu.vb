@@ -49,12 +49,13 @@ Public Class Menu
             gInstallationId = getParams("INSTALLATION-ID", conReg)
             geSSSchoolId = maskDigits(getParams("TELVILIO_ONLINE_SCHOOL_ID", conReg))
 
-            ' In STATE mode the report cards are uploaded and the application quits. DoEvents
-            ' first lets pending window messages, such as painting, run.
+            ' In STATE mode the report cards are uploaded and the application quits (End: under
+            ' Mono, Application.Exit inside Load disposes the main form before it is shown, and the
+            ' run loop then throws). DoEvents first lets pending window messages, such as painting, run.
             If gTabulationType = "STATE" Then
                 Application.DoEvents()
                 frmStateTabReportCard.uploadReportCard()
-                Application.Exit()
+                End
             End If
 
         Catch ex As Exception

@@ -128,7 +128,6 @@ Public Class frmStateTabReportCard
 
     Private Function uploadtoeSSOnline(ByVal fileActionKey As String) As Boolean
         Dim objeSSOnlineUpload As New telviLioOnline.UploadData()
-        Dim strArr() As String
         Dim strInstallationId, strOnlineSchoolId As String
         Dim strOnlineBaseAddress As String = getParams("TELVILIO_ONLINE_BASEADDRESS", conReg, Nothing)
         Dim strOnlineBucketName As String = getParams("TELVILIO_ONLINE_S3PATH", conReg, Nothing)
@@ -136,10 +135,7 @@ Public Class frmStateTabReportCard
         strOnlineSchoolId = getParams("TELVILIO_ONLINE_SCHOOL_ID", conReg, Nothing)
         ' Takes the first file in this installation's JSON folder. An empty folder makes the (0)
         ' index throw, and upload reports that through errorTrap.
-        strArr = Directory.GetFiles("C:\LORRATRA\TOWEB\ESSONLINE\UPLOADS\" & strInstallationId & "\UAS\JSON_REPORTCARDS")(0).Split("\"c)
-        ' Index 8 is the file name only while the folder depth stays fixed: C:(0) LORRATRA(1)
-        ' TOWEB(2) ESSONLINE(3) UPLOADS(4) id(5) UAS(6) JSON_REPORTCARDS(7) file(8).
-        strJsonFileName = strArr(8)
+        strJsonFileName = Path.GetFileName(My.Computer.FileSystem.GetFiles("C:\LORRATRA\TOWEB\ESSONLINE\UPLOADS\" & strInstallationId & "\UAS\JSON_REPORTCARDS")(0))
         With objeSSOnlineUpload
             .schoolId = strOnlineSchoolId
             ' CInt throws if the stored installation id is not numeric.
