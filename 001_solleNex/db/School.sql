@@ -31,8 +31,7 @@ CREATE TABLE Students (AdmissionNo INTEGER PRIMARY KEY, AdmissionNoActual TEXT C
   IsMotherPhotoInsertedTELVILIOOnline TEXT COLLATE NOCASE, IsGuardianPhotoInsertedTELVILIOOnline TEXT COLLATE NOCASE,
   IsFeesSummaryInsertedTELVILIOOnline TEXT COLLATE NOCASE, IsDetailedFeesSummaryInsertedTELVILIOOnline TEXT COLLATE NOCASE,
   IsBusFeesSummaryInsertedTELVILIOOnline TEXT COLLATE NOCASE, IsDetailedBusFeesSummaryInsertedTELVILIOOnline TEXT COLLATE NOCASE,
-  IsStudentProfileSyncedTELVILIOOnline TEXT COLLATE NOCASE, IsStudentPhotoSyncedTELVILIOOnline TEXT COLLATE NOCASE,
-  IsInsertedeSSOnline TEXT COLLATE NOCASE);
+  IsStudentProfileSyncedTELVILIOOnline TEXT COLLATE NOCASE, IsStudentPhotoSyncedTELVILIOOnline TEXT COLLATE NOCASE);
 -- Students removed by the ERP; frmPatch gives it the same flags as Students.
 CREATE TABLE del_Students (AdmissionNo INTEGER,
   IsInsertedTELVILIOOnline TEXT COLLATE NOCASE, IsAttendanceInsertedTELVILIOOnline TEXT COLLATE NOCASE,
