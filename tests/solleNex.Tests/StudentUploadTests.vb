@@ -3,7 +3,6 @@
 ''' Reupload, the filters, and what the portal answers.
 ''' </summary>
 Public Class StudentUploadTests
-    Private Const SchoolId As String = "TLVSCH-2024-0000-0000-0000-0101"
     Private ReadOnly frm As Global.solleNex.frmSchoolUploadData
 
     Public Sub New()
@@ -31,9 +30,8 @@ Public Class StudentUploadTests
         End Get
     End Property
 
-    Private Shared Function Received(folder As String) As Newtonsoft.Json.Linq.JToken
-        Dim files = New DirectoryInfo(Path.Combine(PortalState, SchoolId, "uploads", folder)).GetFiles()
-        Return Newtonsoft.Json.Linq.JToken.Parse(File.ReadAllText(files.OrderBy(Function(f) f.LastWriteTime).Last().FullName))
+    Private Shared Function Uploaded(key As String) As Newtonsoft.Json.Linq.JToken
+        Return Newtonsoft.Json.Linq.JToken.Parse(Received(key))
     End Function
 
     <Fact>
@@ -43,7 +41,7 @@ Public Class StudentUploadTests
         Click(frm.btnView)
         Assert.Equal(31, Grid.Rows.Count)
         Assert.Contains("Uploaded Successfully", Click(frm.btnUpload, PortalPassword))
-        Dim sections = Received("MASTER_INSERT")("Sections")
+        Dim sections = Uploaded("MASTER_INSERT")("Sections")
         Assert.Equal({71, 72}, sections.Select(Function(s) CInt(s("OfflineId"))).ToArray())
         Assert.Equal(0, CInt(Query("SELECT Count(*) FROM Divisions WHERE IsInsertedTELVILIOOnline IS NULL").Rows(0)(0)))
         Assert.Equal({"No Data"}, Click(frm.btnView))
@@ -51,7 +49,7 @@ Public Class StudentUploadTests
         Click(frm.btnView)
         Assert.Equal(31, Grid.Rows.Count)
         Click(frm.btnUpload)
-        Assert.NotNull(Received("MASTER_UPDATE")("Divisions"))
+        Assert.NotNull(Uploaded("MASTER_UPDATE")("Divisions"))
     End Sub
 
     <Fact>
@@ -65,7 +63,7 @@ Public Class StudentUploadTests
         Assert.Equal({"A1004", "A1005"}, Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(3).Value)).ToArray())
         Grid.Rows(1).Cells(2).Value = True
         Click(frm.btnUpload, PortalPassword)
-        Dim sent = Received("STUDENT_INSERT")
+        Dim sent = Uploaded("STUDENT_INSERT")
         Assert.Equal(1, sent.Count())
         Assert.Contains("A1005", sent.ToString())
         Assert.Equal("1005", CStr(Query("SELECT AdmissionNo FROM Students WHERE IsInsertedTELVILIOOnline = 'Y'").Rows.Cast(Of DataRow).Single()(0)))
@@ -112,6 +110,6 @@ Public Class StudentUploadTests
             If Not row.Cells(2).ReadOnly Then row.Cells(2).Value = True
         Next
         Assert.Contains("Uploaded Successfully", Click(frm.btnUpload, PortalPassword))
-        Assert.Contains("1002", Received("SIBLINGS").ToString())
+        Assert.Contains("1002", Uploaded("SIBLINGS").ToString())
     End Sub
 End Class

@@ -3,8 +3,6 @@
 ''' only once they are on the portal.
 ''' </summary>
 Public Class TabulationUploadTests
-    Private Const SchoolId As String = "TLVSCH-2024-0000-0000-0000-0101"
-
     Public Sub New()
         StartProgram()
     End Sub
@@ -16,10 +14,6 @@ Public Class TabulationUploadTests
                 Ticked += 1
             End If
         Next
-    End Function
-
-    Private Shared Function Received(folder As String) As String
-        Return File.ReadAllText(New DirectoryInfo(Path.Combine(PortalState, SchoolId, "uploads", folder)).GetFiles().OrderBy(Function(f) f.LastWriteTime).Last().FullName)
     End Function
 
     <Fact>

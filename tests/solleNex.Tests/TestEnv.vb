@@ -11,6 +11,7 @@ Module TestEnv
     Public ReadOnly PortalState As String = Environment.GetEnvironmentVariable("PORTAL_STATE")
     Public Const PortalPassword As String = "secret"
     Public Const DataPath As String = "C:/LORRATRA/DATA/"
+    Public Const SchoolId As String = "TLVSCH-2024-0000-0000-0000-0101"
     Private runNo As Integer
 
     Public ReadOnly Property Forms As Global.solleNex.My.MyProject.MyForms
@@ -80,6 +81,12 @@ Module TestEnv
 
     Private Function AllControls(parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
+
+    ''' <summary>The text of the newest file the portal stand-in received under a fileActionKey.</summary>
+    Public Function Received(key As String) As String
+        Dim files = New DirectoryInfo(Path.Combine(PortalState, SchoolId, "uploads", key)).GetFiles()
+        Return File.ReadAllText(files.OrderBy(Function(f) f.LastWriteTime).Last().FullName)
     End Function
 
     ''' <summary>A query on a database of the data folder, through the program's own connections.</summary>

@@ -75,15 +75,15 @@ Public Class UASTests
     End Function
 
     ''' <summary>The entries of the last file the portal received under the key.</summary>
-    Private Function Received(key As String) As JArray
-        Return JArray.Parse(File.ReadAllText(New DirectoryInfo(Path.Combine(school, "uploads", key)).GetFiles().OrderBy(Function(f) f.LastWriteTime).Last().FullName))
+    Private Shared Function Uploaded(key As String) As JArray
+        Return JArray.Parse(Received(key))
     End Function
 
     <Fact>
     Public Sub UploadExamsSendsTheExamsWithoutMarksOnce()
         Dim frm = OpenUpload(1)
         Assert.Equal({"Uploaded Successfully"}, Answering(Sub() frm.btnUpload.PerformClick(), PortalPassword))
-        Dim sent = Received("MARK_ENTRY_NEW")
+        Dim sent = Uploaded("MARK_ENTRY_NEW")
         Assert.Equal({"71 71 71 Term 1_Unit Test 1 50", "72 72 71 Term 1_Unit Test 1 50", "73 71 72 Term 1_Unit Test 1 25", "74 74 71 Term 1_Unit Test 1 50"},
                      sent.Select(Function(e) String.Join(" ", e("OfflineUploadId"), e("OfflineDivisionId"), e("OfflineSubjectId"), e("ExamName"), e("TeMax"))))
         Assert.All(sent, Sub(e) Assert.Null(e("StudentMarkEntryDetails")))
@@ -98,7 +98,7 @@ Public Class UASTests
     <Fact>
     Public Sub UploadWithMarksQueuesTheMarksUntilConfirmed()
         Dim frm = UploadWithMarks(True)
-        Dim sent = Received("MARK_ENTRY")
+        Dim sent = Uploaded("MARK_ENTRY")
         Dim marks = sent(0)("StudentMarkEntryDetails").Single()
         Assert.Equal("71001 P 42", String.Join(" ", marks("OfflineStudentId"), marks("Attendance"), marks("TeMark")))
         Assert.Equal(72, CInt(sent(1)("OfflineUploadId")))
