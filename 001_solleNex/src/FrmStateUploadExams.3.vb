@@ -124,7 +124,7 @@ Partial Public Class FrmStateUploadExams
 
                 ElseIf PartId = 2 Then
                     ucboFillBySort("DISTINCT Evaluation.EvaluationID", "Evaluation.Description",
-                           "TabCourseSubject INNER JOIN (Evaluation INNER JOIN TabScoreSettings ON Evaluation.EvaluationId = TabScoreSettings.EvaluationId) ON TabCourseSubject.TabCourseSubjectId = TabScoreSettings.TabCourseSubjectId Where  TabCourseSubject.CourseId=" & cboCourse.SelectedValue & "AND TabCourseSubject.PartId=" & cboPart.SelectedValue,
+                           "TabCourseSubject INNER JOIN (Evaluation INNER JOIN TabScoreSettings ON Evaluation.EvaluationId = TabScoreSettings.EvaluationId) ON TabCourseSubject.TabCourseSubjectId = TabScoreSettings.TabCourseSubjectId Where  TabCourseSubject.CourseId=" & cboCourse.SelectedValue & " AND TabCourseSubject.PartId=" & cboPart.SelectedValue,
                                cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
                 Else
                     ucboFillBySort("EvaluationID", "Description",
