@@ -163,9 +163,9 @@ Partial Public Class FrmStateUploadExams
 
             End If
         Catch ex As Exception
-            ' Any exception ends the loop for all remaining rows and is not rethrown. Rows written
-            ' before it stay in tranObj for the caller to commit or roll back.
-            errorTrap(ex.Message, "Item")
+            ' Any exception ends the loop for all remaining rows and is rethrown; the caller rolls
+            ' tranObj back and reports it.
+            Throw
         End Try
     End Sub
 
@@ -329,7 +329,7 @@ Partial Public Class FrmStateUploadExams
 
             End If
         Catch ex As Exception
-            errorTrap(ex.Message, "Item")
+            Throw
         End Try
     End Sub
 
