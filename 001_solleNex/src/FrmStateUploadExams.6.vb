@@ -37,6 +37,7 @@ Partial Public Class FrmStateUploadExams
             fileNum = FreeFile()
             ' Print adds no line breaks, so the whole array is written on one line.
             FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
+            Try
             Print(fileNum, "[")
             Dim dtResult As DataRow()
             For i = 0 To dtMarkEntry.Rows.Count - 1
@@ -342,7 +343,9 @@ Partial Public Class FrmStateUploadExams
 
             Next
             Print(fileNum, "]")
-            FileClose(fileNum)
+            Finally
+                FileClose(fileNum)
+            End Try
             ' Counts the files this form has written.
             jsonCreated = jsonCreated + 1
             dvMarkEntry.RowFilter = ""
