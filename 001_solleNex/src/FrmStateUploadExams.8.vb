@@ -100,6 +100,7 @@ Partial Public Class FrmStateUploadExams
             If blnTransaction Then
                 tran.Rollback()
             End If
+            jsonCreated = 0
             Me.Cursor = Cursors.Default
             errorTrap(ex.Message, "Item")
         End Try
@@ -315,7 +316,7 @@ Partial Public Class FrmStateUploadExams
                 ' treats as no course filter.
                 ctrl.SelectedValue = -9999L
                 If cmbString = clscustomarray.Staff Then
-                    clscustomarray.contentDelete(clscustomarray.Section)
+                    clscustomarray.contentDelete(clscustomarray.Staff)
                     getStaffId()
                     If cboUser.Items.Count > 2 Then
                         fillCourse()
