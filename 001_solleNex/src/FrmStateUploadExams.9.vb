@@ -70,6 +70,8 @@ Partial Public Class FrmStateUploadExams
                 If blnSuccessDelete = True Then
                     deleteUpldMrkEntry(readId)
                     DeletedCounter = DeletedCounter + 1
+                Else
+                    DeletedCounter = -1
                 End If
                 If DeletedCounter > 0 Then
                     uMsgI("Successfully Deleted Uploaded files")
