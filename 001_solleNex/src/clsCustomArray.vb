@@ -18,6 +18,7 @@ Public Class clsCustomArray
     ''' </summary>
     Public Sub customok()
         dsCustom.Clear()
+        dsCustom.Tables.Clear()
         dsCustom.Tables.Add()
         dsCustom.Tables(0).Columns.Add("Name")
         dsCustom.Tables(0).Columns.Add("Condition")
@@ -73,6 +74,7 @@ Public Class clsCustomArray
             frmCustom.lstCustom.Items.Add(li)
         Next
         ' If several rows share Name, the last one sets arrayId.
+        arrayId = Nothing
         For j = 0 To dsCustom.Tables(0).Rows.Count - 1
             If dsCustom.Tables(0).Rows(j)("Name") = Name Then
                 arrayId = Split(dsCustom.Tables(0).Rows(j)("Id"), ",")
