@@ -98,10 +98,14 @@ Public Class frmDownloadAttendance
                     Call uMsgI("Attendance saved successfully")
                     Call startTimer()
                 ElseIf strOnlineResponse.Contains("no student attendance details") Then
+                    tranObj.Rollback()
+                    blnIsTrans = False
                     Call UpdateParams("z†‰‰|z‹")
                     Call uMsgI(" No attendance details to download ")
                     Call startTimer()
                 Else
+                    tranObj.Rollback()
+                    blnIsTrans = False
                     Call showFailedMessage(strOnlineResponse)
                 End If
             Catch ex As Exception
