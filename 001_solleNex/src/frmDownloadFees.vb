@@ -154,6 +154,8 @@ Public Class frmDownloadFees
                         End If
                         uMsgI("Fees saved successfully")
                     Else
+                        tranObj.Rollback()
+                        isFileStream = False
                         errorTrap("Download failed " + strOnlineResponse, "Item")
                     End If
                 End If
@@ -230,6 +232,7 @@ Public Class frmDownloadFees
     Private Sub readFees(cn As OleDb.OleDbConnection, tranObj As OleDb.OleDbTransaction)
         Dim admissionNo As Integer
         Dim prevAdmisionNo As Integer = 0
+        Dim prevStudentNo As Integer = 0
         Dim courseId As Long
         Dim strText As String
         Dim studSeldate As String
@@ -270,13 +273,14 @@ Public Class frmDownloadFees
                         gCnstisNormal = False
                         isBBPS = 1
                     End If
-                    ' ffine and totfine persist across rows. They are cleared here when studYear
-                    ' differs from prevAdmisionNo, which this loop leaves at 0.
-                    If prevAdmisionNo <> studYear Then
+                    ' ffine and totfine persist across rows. They are cleared here when the
+                    ' student differs from the previous row's student.
+                    If prevStudentNo <> admissionNo Then
                         If ffine <> 0 Then
                             ffine = 0
                             totfine = 0
                         End If
+                        prevStudentNo = admissionNo
                     End If
                     If gCnstIsBBPS = False Then
                         getCourseIdandAdmissiontypeId(studentFees(j).FeeCollectionId, cn, tranObj, admissionNo, studentFees(j).BillDate, studYear, studentFees(j).Amount, prevAdmisionNo, studentFees(j).DueAmount)
@@ -404,11 +408,9 @@ Public Class frmDownloadFees
         dt = dt.DefaultView.ToTable
 
 
-        ' With this setting at "FALSE", the fine total restarts for every payment. Otherwise
-        ' totfine keeps growing across rows of the batch until readFees clears it.
-        If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg, Nothing) = "FALSE" Then
-            totfine = 0
-        End If
+        ' The fine total restarts for every payment. In first-installment-only mode ffine keeps a
+        ' student's later payments in the batch from being fined again.
+        totfine = 0
 
         If dt.Rows.Count > 0 Then
             Dim feesAmount As Double
@@ -503,8 +505,7 @@ Public Class frmDownloadFees
             dtFeesCollection = dtFeesCollection.DefaultView.ToTable
             setNextBillNo(dtFeesCollection, tranObj, cn)
 
-            ' The stored fine is totfine. In first-installment-only mode that is the running
-            ' total, not just this payment's fine.
+            ' The stored fine is totfine, the fine taken off this payment.
             saveFeesCollection(telvilioOnlineId, admNo, remitDate, totfine, dtFeesCollection, BBPS, BBPSGateway, tranObj, cn)
 
 
@@ -707,9 +708,9 @@ Public Class frmDownloadFees
                         If isPaymentGatewaySepSeries = True Then
                             billNo = gPaymentGatewayPrefix & Convert.ToString(billNoSeries)
                         Else
-                            ' schIdbillNo was built before the step back, so it matches
-                            ' billNoSeries after the single increment.
-                            billNo = schIdbillNo
+                            ' The number is built from billNoSeries after the single increment,
+                            ' so it matches the stored series.
+                            billNo = schoolId & Convert.ToString(billNoSeries)
                         End If
 
 
@@ -1226,7 +1227,7 @@ Public Class frmDownloadFees
          "ColDate, Fine, Discount, BillNoSeries, BusStopId,ByCheque,UserId, Remarks,Cancelled," &
          "Advance,BouncedCheque,AmtPaid,Balance,IsBBPS,BBPSGatewayId,TELVILIOOnlineId) " &
          "VALUES (" & billNoId & ",'" & Replace(billNoCode, "'", "''") & "'," & adminNo & ",'" & Replace(remitDate, "'", "''") & "'," &
-         fineAmount & "," & 0 & "," & currentBillNoSeries & "," & busStopId & ",'" & gPaymentModePaymentgatewayShort & "'," & 1 & ",''," & "NULL,'N','N'," & 0 & "," & 0 & "," & BBPS & "," & BBPSGatewayId & ",'" & Replace(telvilioOnlineId, "'", "''") & "')"
+         totalFine & "," & 0 & "," & currentBillNoSeries & "," & busStopId & ",'" & gPaymentModePaymentgatewayShort & "'," & 1 & ",''," & "NULL,'N','N'," & 0 & "," & 0 & "," & BBPS & "," & BBPSGatewayId & ",'" & Replace(telvilioOnlineId, "'", "''") & "')"
                 End If
 
                 Dim cmdInsertFees As New OleDb.OleDbCommand(qrystr, cn, transObj)
