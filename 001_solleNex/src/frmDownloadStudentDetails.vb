@@ -245,9 +245,12 @@ Public Class frmDownloadStudentDetails
                         End If
                     Else
                         Cursor = Cursors.Default
-                        UpdateParams("z†‰‰|z‹")
-                        If strStudentIds = "" Then
+                        ' This reply means no photo is pending; any other is a failure.
+                        If strOnlineResponse.Contains("no photos to download") Then
+                            UpdateParams("z†‰‰|z‹")
                             uMsgI("No photo to download")
+                        Else
+                            showFailedMessage(strOnlineResponse)
                         End If
                     End If
                 Else
