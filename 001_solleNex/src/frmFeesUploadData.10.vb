@@ -142,8 +142,6 @@ Partial Public Class frmFeesUploadData
                     sflag = 1
                 End If
             Next
-        Else
-            cboCourse.SelectedValue = -9999L
         End If
 
 
