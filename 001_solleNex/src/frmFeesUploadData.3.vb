@@ -231,6 +231,7 @@ Partial Public Class frmFeesUploadData
         Dim strAPI As String
         Dim strUploadFunc As String
         Dim blnResult As Boolean
+        Dim blnValid As Boolean
         Try
             strFileName = ""
             strOnlineResponse = ""
@@ -288,6 +289,7 @@ Partial Public Class frmFeesUploadData
                                 UpdateParams("z†‰‰|z‹")
                                 startTimer()
                                 blnResult = uploadtoeSSOnline(strAPI)
+                                blnValid = True
                             ElseIf strOnlineResponse.Contains("fail") Then
                                 uMsgE("Cannot upload, Online Payment exist")
                             Else
@@ -299,7 +301,7 @@ Partial Public Class frmFeesUploadData
                                 ' upload.
                                 UpdateParamsFeesUpload("TRUE")
                                 uMsgI("Uploaded Successfully")
-                            Else
+                            ElseIf blnValid Then
                                 showFailedMessage(strOnlineResponse)
                             End If
 
@@ -314,6 +316,7 @@ Partial Public Class frmFeesUploadData
                                 UpdateParams("z†‰‰|z‹")
                                 startTimer()
                                 blnResult = uploadtoeSSOnline(strAPI)
+                                blnValid = True
                             ElseIf strOnlineResponse.Contains("fail") Then
                                 uMsgE("Cannot upload, Online Payment exist")
 
@@ -324,7 +327,7 @@ Partial Public Class frmFeesUploadData
                             If blnResult Then
                                 UpdateParamsBusFeesUpload("TRUE")
                                 uMsgI("Uploaded Successfully")
-                            Else
+                            ElseIf blnValid Then
                                 showFailedMessage(strOnlineResponse)
                             End If
                         End If
@@ -410,6 +413,7 @@ Partial Public Class frmFeesUploadData
                 End If
 
             End If
+        End If
 
 
             strQry = "SELECT DISTINCT Sections.SectionID" & vbCrLf &
@@ -427,8 +431,6 @@ Partial Public Class frmFeesUploadData
                 Next
             End If
             Return strTemp
-
-        End If
 
     End Function
 
