@@ -354,7 +354,7 @@ Partial Public Class frmFeesUploadData
                     If rbtFeesSchedule.Checked And chkFine.Checked And isDataAvailable Then
                         ' Same rule as the per-section fine check: when both schedules were empty,
                         ' the section filter is dropped.
-                        strQry = "SELECT 1 FROM unAccountMerchantFees WHERE unAccountMerchantFees.FeesFine = 'Y'" & IIf(isScheduleEmpty = True, "", IIf(countableString <> "", " And (" & countableString, "") & ")")
+                        strQry = "SELECT 1 FROM unAccountMerchantFees WHERE unAccountMerchantFees.FeesFine = 'Y'" & IIf(isScheduleEmpty = True, "", IIf(countableString <> "", " And (" & countableString & ")", ""))
                         cmd = New System.Data.OleDb.OleDbCommand(strQry, mdlConnection.conSchool)
 
                         If Not (IsDBNull(cmd.ExecuteScalar)) And Not (IsNothing(cmd.ExecuteScalar)) Then
@@ -368,7 +368,7 @@ Partial Public Class frmFeesUploadData
                     End If
 
                     If rbtBusSchedule.Checked And isDataAvailable Then
-                        strQry = "SELECT 1 FROM unAccountMerchantFees WHERE unAccountMerchantFees.BusFees = 'Y'" & IIf(countableString <> "", " And (" & countableString, "") & ")"
+                        strQry = "SELECT 1 FROM unAccountMerchantFees WHERE unAccountMerchantFees.BusFees = 'Y'" & IIf(countableString <> "", " And (" & countableString & ")", "")
                         cmd = New System.Data.OleDb.OleDbCommand(strQry, mdlConnection.conSchool)
 
                         If Not (IsDBNull(cmd.ExecuteScalar)) And Not (IsNothing(cmd.ExecuteScalar)) Then
@@ -381,7 +381,7 @@ Partial Public Class frmFeesUploadData
                         End If
                     End If
                     If rbtBusSchedule.Checked And chkFine.Checked And isDataAvailable Then
-                        strQry = "SELECT 1 FROM unAccountMerchantFees WHERE unAccountMerchantFees.BusFine = 'Y'" & IIf(countableString <> "", " And (" & countableString, "") & ")"
+                        strQry = "SELECT 1 FROM unAccountMerchantFees WHERE unAccountMerchantFees.BusFine = 'Y'" & IIf(countableString <> "", " And (" & countableString & ")", "")
                         cmd = New System.Data.OleDb.OleDbCommand(strQry, mdlConnection.conSchool)
 
                         If Not (IsDBNull(cmd.ExecuteScalar)) And Not (IsNothing(cmd.ExecuteScalar)) Then
