@@ -67,6 +67,7 @@ Partial Public Class frmFeesUploadData
         Dim Masters As String
         Dim hFile As Integer = FreeFile()
         FileOpen(hFile, uploadFolder + strFileName, OpenMode.Output)
+        Try
 
         Print(hFile, "[")
         With dgvUploadData
@@ -75,7 +76,7 @@ Partial Public Class frmFeesUploadData
                 If .Rows(LineNumber).Cells(0).Value.ToString = "" Then Exit For
 
                 ' A row marked "*" is skipped by moving on to the next row.
-                If .Rows(LineNumber).Cells(0).Value.ToString = "*" Then LineNumber += 1
+                If .Rows(LineNumber).Cells(0).Value.ToString = "*" Then Continue For
                 ' Rows must arrive grouped by the master name in column 6. Each change of name
                 ' closes the previous object, its array and its wrapper, then opens a new group,
                 ' so output looks like
@@ -147,7 +148,9 @@ Partial Public Class frmFeesUploadData
         Print(hFile, "]")
         Print(hFile, "}")
         Print(hFile, "]")
-        FileClose(hFile)
+        Finally
+            FileClose(hFile)
+        End Try
     End Sub
 #End Region
 
