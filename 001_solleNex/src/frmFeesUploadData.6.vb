@@ -60,6 +60,7 @@ Partial Public Class frmFeesUploadData
 
         intFileNo = FreeFile()
         FileOpen(intFileNo, uploadFolder & strFileName, OpenMode.Output)
+        Try
 
         Print(intFileNo, "[")
         For iCnt = 0 To dgvUploadData.Rows.Count - 1
@@ -173,8 +174,8 @@ Partial Public Class frmFeesUploadData
                             TotalCount = getDataTable(StrQryMerchant, Nothing, Nothing).Rows(0)("TOTCOUNT")
 
                             ' This picks one fine payee account, either for this section or for
-                            ' all sections (SectionId null). Rows(PpRow) below throws if no such
-                            ' account exists.
+                            ' all sections (SectionId null). The separate fine entry below throws
+                            ' if no such account exists.
                             strQry = "SELECT TOP 1 unAccountMerchantFees.FeesFine, unAccountMerchant.AccountMerchantCode,unAccountMerchant.IFSC,unAccountMerchant.AccountNo" & _
                                   " FROM unAccountMerchant INNER JOIN unAccountMerchantFees ON unAccountMerchant.AccountMerchantId = unAccountMerchantFees.AccountMerchantId" & _
                                   " WHERE unAccountMerchantFees.FeesFine = 'Y' and (SectionId Is Null Or SectionId= " & SectionId & ")"
@@ -192,7 +193,7 @@ Partial Public Class frmFeesUploadData
                                 ' A vendor whose code matches the fine account gets the fine added
                                 ' to its amount. CheckCount 2 then records that the fine is
                                 ' already placed, so no separate fine entry is written.
-                                If dtMerchants.Rows(PpRow)("AccountMerchantCode") <> dtVendors.Rows(SubRow)("AccountMerchantCode") Then
+                                If dtMerchants.Rows.Count = 0 OrElse dtMerchants.Rows(PpRow)("AccountMerchantCode") <> dtVendors.Rows(SubRow)("AccountMerchantCode") Then
                                     Print(intFileNo, """VendorCode"":""" & dtVendors.Rows(SubRow)("AccountMerchantCode") & """,")
                                     vVendorAmount = uNullNum(dtVendors.Rows(SubRow)("SumOfAmount"))
                                     Print(intFileNo, """VendorAmount"":" + formatToCurrency(vVendorAmount) + ",")
@@ -384,6 +385,11 @@ Partial Public Class frmFeesUploadData
             Print(intFileNo, "]")
         End If
         FileClose(intFileNo)
+        Catch
+            FileClose(intFileNo)
+            Kill(uploadFolder & strFileName)
+            Throw
+        End Try
     End Sub
 
 End Class
