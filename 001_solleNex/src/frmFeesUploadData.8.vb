@@ -412,6 +412,8 @@ Partial Public Class frmFeesUploadData
         " AND unStudentBusStop.AdmissionNo = " & admissionNo &
         " AND MonthId NOT IN (SELECT MonthId " +
          " FROM unStudentBusStopChange WHERE AdmissionNo = " & admissionNo &
+         ") AND MonthId NOT IN (SELECT MonthId " +
+         " FROM unStudentBusFeesScHedule WHERE AdmissionNo = " & admissionNo &
          ") AND MonthId NOT IN (SELECT  BusMonthId " +
         " FROM unTempBusStopChange WHERE admissionNo = " & admissionNo &
         " AND BusMonthId IS NOT NULL )"
