@@ -13,11 +13,12 @@ Public Class frmPatch
     End Sub
 
     ''' <summary>
-    ''' Success is judged only by RtbMessage staying empty. Messages are never cleared between
-    ''' clicks, so after one failed run every later click in the same session also reports problems.
+    ''' Success is judged only by RtbMessage staying empty. Messages are cleared at the start of
+    ''' each click, so every run is judged on its own messages.
     ''' </summary>
     Private Sub btnPatch_Click() Handles btnPatch.Click
         ' patch cannot throw because it resumes past errors, so the cursor is always restored.
+        RtbMessage.Text = ""
         Me.Cursor = Cursors.WaitCursor
         patch()
         Me.Cursor = Cursors.Default
@@ -73,6 +74,7 @@ Public Class frmPatch
             version_1_0_0_22(conCurrentYear)
             version_1_0_0_27(conCurrentYear)
         Next
+        conCurrentYear.Close()
         ' Runs once after all years, against conReg rather than a year database.
         UpdateParams()
     End Sub
