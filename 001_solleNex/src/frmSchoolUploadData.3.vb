@@ -229,9 +229,13 @@ Partial Public Class frmSchoolUploadData
                         .Rows(iRow).Cells(9).Value = dt.Rows(iRow)("CourseId")
                         .Rows(iRow).Cells(26).Value = uNullStr(dt.Rows(iRow)("DisabilityId"))
                         .Rows(iRow).Cells(10).Value = uNullStr(dt.Rows(iRow)("DivisionId"))
-                        ' DOB is not null-guarded, so a null DOB makes CDate throw. A date of 7
+                        ' A null DOB leaves the cell empty. A date of 7
                         ' March 2010 shows as "07-03-2010".
-                        .Rows(iRow).Cells(8).Value = CDate(dt.Rows(iRow)("DOB")).ToString("dd-MM-yyyy")
+                        If IsDBNull(dt.Rows(iRow)("DOB")) Then
+                            .Rows(iRow).Cells(8).Value = ""
+                        Else
+                            .Rows(iRow).Cells(8).Value = CDate(dt.Rows(iRow)("DOB")).ToString("dd-MM-yyyy")
+                        End If
 
                         .Rows(iRow).Cells(6).Value = uNullStr(dt.Rows(iRow)("Description"))
 
