@@ -17,6 +17,7 @@ Partial Public Class frmSchoolUploadData
 
         filewrite = FreeFile()
         FileOpen(filewrite, uploadFolder + strFileName, OpenMode.Output)
+        Try
 
         Print(filewrite, "{") 'for opennig bracket of json
 
@@ -30,7 +31,7 @@ Partial Public Class frmSchoolUploadData
 
                 ' A row flagged "*" is passed over, and the row after it is written in its place.
                 If .Rows(i).Cells(0).Value.ToString = "*" Then 'Exist flag
-                    i = i + 1
+                    Continue For
                 End If
 
                 ' Rows must arrive grouped by the table name in cell 2. A name that comes back
@@ -118,12 +119,16 @@ Partial Public Class frmSchoolUploadData
 
         End With
 
-        ' Closes the last row's object, the last table's array and the root object, in that order.
-        Print(filewrite, "}") 'for end of json object
-        Print(filewrite, "]") 'for end of array
+        ' Closes the last row's object and the last table's array, when a table was written, then the root object.
+        If strCurrentTable <> "" Then
+            Print(filewrite, "}") 'for end of json object
+            Print(filewrite, "]") 'for end of array
+        End If
         Print(filewrite, "}") 'for ending bracket of json
 
+        Finally
         FileClose(filewrite)
+        End Try
 
     End Sub
 
@@ -147,6 +152,7 @@ Partial Public Class frmSchoolUploadData
 
         filewrite = FreeFile()
         FileOpen(filewrite, uploadFolder + strFileName, OpenMode.Output)
+        Try
 
         Print(filewrite, "[") 'for opennig array bracket
 
@@ -221,7 +227,7 @@ Partial Public Class frmSchoolUploadData
                     'Guardian
                     Print(filewrite, Chr(34) + "GuardianDetails" + Chr(34) + ":" + "{") 'for opennig bracket of json
                     Print(filewrite, Chr(34) + "Name" + Chr(34) + ":" + Chr(34) + replaceJson(Replace(Replace(Replace(removeSpace(.Rows(i).Cells(17).Value.ToString.Trim), vbCr, ","), vbLf, " "), vbTab, " ")) + Chr(34) + ",") 'Guardian Name
-                    Dim strNi As String = .Rows(i).Cells(18).Value
+                    Dim strNi As String = .Rows(i).Cells(18).Value.ToString
                     Print(filewrite, Chr(34) + "Email" + Chr(34) + ":" + Chr(34) + replaceJson(Replace(Replace(Replace(removeSpace(.Rows(i).Cells(18).Value.ToString.Trim), vbCr, ","), vbLf, " "), vbTab, " ")) + Chr(34) + ",") 'Guardian Email address
                     Print(filewrite, Chr(34) + "Mobile" + Chr(34) + ":" + Chr(34) + replaceJson(Replace(Replace(Replace(removeSpace(.Rows(i).Cells(19).Value.ToString.Trim), vbCr, ","), vbLf, " "), vbTab, " ")) + Chr(34) + ",") 'Guardian Mobile  No
                     ' Last field of the guardian block, so it has no trailing comma.
@@ -266,11 +272,15 @@ Partial Public Class frmSchoolUploadData
 
         End With
 
-        ' Closes the last student object, then the array.
-        Print(filewrite, "}") 'for end of json object
+        ' Closes the last student object, if any, then the array.
+        If blnFirstPass = False Then
+            Print(filewrite, "}") 'for end of json object
+        End If
         Print(filewrite, "]") 'for end array bracket
 
+        Finally
         FileClose(filewrite)
+        End Try
 
     End Sub
 
