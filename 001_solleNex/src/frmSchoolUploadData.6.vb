@@ -25,6 +25,7 @@ Partial Public Class frmSchoolUploadData
         ' intRowCount holds the file number from FreeFile here, not a row count.
         intRowCount = FreeFile()
         FileOpen(intRowCount, uploadFolder & strFileName, OpenMode.Output)
+        Try
         Print(intRowCount, "[")
 
         With dgvToeSSOnlineData
@@ -90,9 +91,13 @@ Partial Public Class frmSchoolUploadData
             Next
         End With
 
-        Print(intRowCount, "}")
+        If isFile = False Then
+            Print(intRowCount, "}")
+        End If
         Print(intRowCount, "]")
+        Finally
         FileClose(intRowCount)
+        End Try
     End Sub
 
     Private Sub generate_Json_Siblings()
@@ -106,6 +111,7 @@ Partial Public Class frmSchoolUploadData
         isFile = True
         intRowCount = FreeFile()
         FileOpen(intRowCount, uploadFolder & strFileName, OpenMode.Output)
+        Try
         Print(intRowCount, "[")
 
         With dgvToeSSOnlineData
@@ -156,11 +162,15 @@ Partial Public Class frmSchoolUploadData
 
         ' These four lines close the last sibling, its array, the last student and the outer
         ' array, in that order.
-        Print(intRowCount, "}") 'close Siblings
-        Print(intRowCount, "]") 'close Siblings
-        Print(intRowCount, "}") ' Close Json Student
+        If isFile = False Then
+            Print(intRowCount, "}") 'close Siblings
+            Print(intRowCount, "]") 'close Siblings
+            Print(intRowCount, "}") ' Close Json Student
+        End If
         Print(intRowCount, "]") ' close Json Student
+        Finally
         FileClose(intRowCount)
+        End Try
     End Sub
 
     Private Function uploadtoeSSOnline(fileActionKey As String) As Boolean
