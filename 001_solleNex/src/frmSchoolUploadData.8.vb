@@ -11,7 +11,15 @@ Partial Public Class frmSchoolUploadData
         If TypeOf Me.dgvToeSSOnlineData.CurrentCell.OwningColumn Is System.Windows.Forms.DataGridViewCheckBoxColumn Then
 
             Dim cell As DataGridViewCheckBoxCell = dgvToeSSOnlineData.CurrentCell
-            Dim cnt As Long = dgvToeSSOnlineData.Rows.Count
+            Dim cnt As Long = 0
+            Dim total As Long = 0
+            For Each row As DataGridViewRow In dgvToeSSOnlineData.Rows
+                ' Only rows with a value in column 1 can be ticked, as in HeaderCheckBox_Clicked.
+                If CStr(row.Cells(1).Value) <> "" Then total = total + 1
+                If row.Index <> cell.RowIndex AndAlso True.Equals(row.Cells(cell.ColumnIndex).Value) Then
+                    cnt = cnt + 1
+                End If
+            Next
 
             If cell.EditingCellValueChanged Then
 
@@ -23,7 +31,7 @@ Partial Public Class frmSchoolUploadData
                 Else
 
                     cnt = cnt + 1
-                    If cnt = dgvToeSSOnlineData.Rows.Count Then
+                    If cnt = total Then
                         headerchkBox.Checked = True
                     Else
                         headerchkBox.Checked = False
