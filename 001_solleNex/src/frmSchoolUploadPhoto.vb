@@ -727,6 +727,7 @@ Public Class frmSchoolUploadPhoto
         End If
         headerchkBox.Location = rect.Location
         dgvToeSSOnlineData.Controls.Add(headerchkBox)
+        RemoveHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
         AddHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
     End Sub
 
@@ -885,10 +886,11 @@ Public Class frmSchoolUploadPhoto
     End Sub
 
     ''' <summary>
-    ''' Collects the Ids of the ticked list items into strarray, which has 51 slots (0 to 50). Index
-    ''' ends as the number of Ids collected.
+    ''' Collects the Ids of the ticked list items into strarray, which is first sized to the list.
+    ''' Index ends as the number of Ids collected.
     ''' </summary>
     Private Sub customOKk()
+        ReDim strarray(lstCustom.Items.Count - 1)
         Array.Clear(strarray, 0, strarray.Length)
         Index = 0
         For n As Integer = 0 To lstCustom.Items.Count - 1
@@ -1533,6 +1535,7 @@ Public Class frmSchoolUploadPhoto
                 Exit For
             End If
         Next
+        chkCustomSelectAll.Visible = True
         If lstCustom.Items.Count = 0 Then
             checkAll = False
 
@@ -1548,7 +1551,14 @@ Public Class frmSchoolUploadPhoto
     Private Sub dgvToeSSOnlineData_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvToeSSOnlineData.CellContentClick
         If TypeOf dgvToeSSOnlineData.CurrentCell.OwningColumn Is DataGridViewCheckBoxColumn Then
             Dim cb As DataGridViewCheckBoxCell = CType(dgvToeSSOnlineData.CurrentCell, DataGridViewCheckBoxCell)
-            Dim k As Long = dgvToeSSOnlineData.Rows.Count
+            Dim k As Long = 0
+            For Each row As DataGridViewRow In dgvToeSSOnlineData.Rows
+                If row.Index <> cb.RowIndex Then
+                    If row.Cells("checkBoxColumn").Value = True Then
+                        k += 1
+                    End If
+                End If
+            Next
             If cb.EditingCellValueChanged Then
                 If (cb.EditingCellFormattedValue = False) Then
                     headerchkBox.Checked = False
