@@ -30,8 +30,8 @@ Public Class frmStateDownloadMarks
     'VARIABLES FOR CUSTOM
     Dim Index As Integer
     ''' <summary>
-    ''' There are 51 slots (0 to 50), so at most 51 checked items fit before customOKk overflows the
-    ''' array.
+    ''' There are 51 slots (0 to 50) at first. customOKk enlarges the array when the list holds more
+    ''' items.
     ''' </summary>
     Dim strarray(50) As Integer
     Dim chkCustomSelectAllStatus As Integer
@@ -475,6 +475,7 @@ Public Class frmStateDownloadMarks
         Dim ctr As Integer
         Dim boolCheck As Boolean
 
+        ReDim strarray(Math.Max(lstCustom.Items.Count, strarray.Length) - 1)
         Array.Clear(strarray, 0, strarray.Length)
         Index = 0
         For ctr = 0 To lstCustom.Items.Count - 1
@@ -559,6 +560,7 @@ Public Class frmStateDownloadMarks
                 Exit For
             End If
         Next ctr
+        chkCustomSelectAll.Visible = True
         If lstCustom.Items.Count = 0 Then
             blnStatus = False
             chkCustomSelectAll.Visible = False
@@ -1090,8 +1092,8 @@ Public Class frmStateDownloadMarks
                                 End If
                                 If scoreEntryDetails(i).StudentMarkDetails(d).TeMark IsNot Nothing Then
 
-                                    If Not IsDBNull(scoreEntryDetails(i).StudentMarkDetails(d).PeMark) Then
-                                        paramTab.Add("TEScore", scoreEntryDetails(i).StudentMarkDetails(d).PeMark + scoreEntryDetails(i).StudentMarkDetails(d).TeMark)
+                                    If scoreEntryDetails(i).StudentMarkDetails(d).PeMark IsNot Nothing Then
+                                        paramTab.Add("TEScore", Val(scoreEntryDetails(i).StudentMarkDetails(d).PeMark) + Val(scoreEntryDetails(i).StudentMarkDetails(d).TeMark))
                                     Else
                                         paramTab.Add("TEScore", scoreEntryDetails(i).StudentMarkDetails(d).TeMark)
                                     End If
@@ -1315,19 +1317,19 @@ Public Class frmStateDownloadMarks
         My.Computer.FileSystem.CreateDirectory(downloadFolder)
         strFileName = ""
         strOnlineResponse = ""
+        Dim tranObj As OleDbTransaction = Nothing
         Try
             Me.Cursor = Cursors.WaitCursor
             Dim blnUpload = getUploadedIds()
 
             If blnUpload Then
                 ' The button is disabled so a second click cannot start another run while this one
-                ' is in progress. It is re-enabled below when no exception occurs.
+                ' is in progress. It is re-enabled below, or in the handler when an exception occurs.
                 btnDownload.Enabled = False
                 Dim blnValue As Boolean
                 blnValue = downloadMarks()
                 If blnValue Then
                     Dim readoutput As Boolean
-                    Dim tranObj As OleDbTransaction
                     ' The transaction starts only after the file has downloaded. Everything
                     ' written locally from here on (deleting old marks, inserting new ones,
                     ' flagging uploads) is kept or discarded as one unit.
@@ -1377,6 +1379,13 @@ Public Class frmStateDownloadMarks
             Me.Cursor = Cursors.Default
         Catch ex As Exception
             Me.Cursor = Cursors.Default
+            If tranObj IsNot Nothing Then
+                Try
+                    tranObj.Rollback()
+                Catch
+                End Try
+            End If
+            btnDownload.Enabled = True
             errorTrap(ex.Message, "Item")
         End Try
 
