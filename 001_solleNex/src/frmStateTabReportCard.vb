@@ -98,6 +98,8 @@ Public Class frmStateTabReportCard
         blnSuccessUpload = uploadtoeSSOnline(strFileActionKey)
         If blnSuccessUpload = True Then
             uploadStatus = 1
+        Else
+            uploadStatus = 0
         End If
 
         ' On success the flag and the encrypted password are saved, so the next upload skips the
@@ -119,6 +121,9 @@ Public Class frmStateTabReportCard
         Dim strSql As String
 
         ' Updating Report Card Table
+        If struploadid = "" Then
+            Exit Sub
+        End If
         strSql = "UPDATE  TabUploadReportCardeSSOnline SET UploadStatus = 'Y' WHERE UploadId IN (" + struploadid + ")"
         cmd = New OleDb.OleDbCommand(strSql, conSchool)
         cmd.ExecuteNonQuery()
