@@ -137,17 +137,17 @@ Partial Public Class frmUASDownloadMarks
             If cboUser.Items.Count > 2 Then
                 getStaffId()
                 ucboFillBySort("DISTINCT Courses.CourseID", "Description", "(((Courses INNER JOIN USACoursePart ON Courses.CourseId = USACoursePart.CourseId) INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId
-                                WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND ((USAUserPower.UserId) IN (" & cboUser.Tag & "))) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
+                                WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND (((USAUserPower.UserId) IN (" & cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
             Else
                 ucboFillBySort("CourseID", "Description", "Courses WHERE IsInsertedTELVILIOOnline Is Not Null", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
             End If
         ElseIf cboUser.SelectedValue = -9998L Then
             ' Uses cboUser.Tag as it already stands. getStaffId is not called on this path.
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", "(((Courses INNER JOIN USACoursePart ON Courses.CourseId = USACoursePart.CourseId) INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId
-                                WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND ((USAUserPower.UserId) IN (" & cboUser.Tag & "))) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
+                                WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND (((USAUserPower.UserId) IN (" & cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
         Else
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", " (((Courses INNER JOIN USACoursePart ON Courses.CourseId = USACoursePart.CourseId) INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId
-                            WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND ((USAUserPower.UserId)=" & cboUser.SelectedValue & ") OR ((USAUserPowerSubSubject.UserId)=" & cboUser.SelectedValue & "))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
+                            WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND (((USAUserPower.UserId)=" & cboUser.SelectedValue & ") OR ((USAUserPowerSubSubject.UserId)=" & cboUser.SelectedValue & ")))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
         End If
         ' Each fill cascades to the next list, so course always refreshes parts, and parts refresh
         ' assessments.
