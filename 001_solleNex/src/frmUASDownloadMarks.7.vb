@@ -100,6 +100,7 @@ Partial Public Class frmUASDownloadMarks
                                     ' tot must restart for each detail row because getOverAllGrade
                                     ' only adds to it.
                                     tot = 0
+                                    overAllGradeId = 0
                                     avgMarkObt = 0
                                     For j = 0 To dt1.Rows.Count - 1
                                         If Not IsDBNull(dt1.Rows(j).Item("GradeId")) Then
@@ -174,6 +175,7 @@ Partial Public Class frmUASDownloadMarks
                                 dt1 = getDataTable(Str, conSchool, tranObj)
                                 If dt1.Rows.Count > 0 Then
                                     tot = 0
+                                    overAllGradeId = 0
                                     avgMarkObt = 0
                                     For j = 0 To dt1.Rows.Count - 1
                                         If Not IsDBNull(dt1.Rows(j).Item("GradeId")) Then
