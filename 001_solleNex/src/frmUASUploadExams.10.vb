@@ -130,7 +130,7 @@ Partial Public Class frmUASUploadExams
                     uMsgI("Successfully Deleted Uploaded files")
                     UpdateParams("z†‰‰|z‹")
                     startTimer()
-                ElseIf subCount = 0 Then
+                ElseIf subCount = 0 AndAlso blnSuccessDelete = True Then
                     uMsgI("No exams to remove")
                     UpdateParams("z†‰‰|z‹")
                     startTimer()
