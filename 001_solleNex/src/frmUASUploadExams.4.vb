@@ -220,7 +220,7 @@ Partial Public Class frmUASUploadExams
                 ElseIf cmbString = clscustomarray.Course Then
                     getCourseId()
 
-                    If cboUser.Items.Count > 2 Then
+                    If cboCourse.Items.Count > 2 Then
                         fillPart()
                         fillAssessment()
                         fillTerm()
