@@ -62,6 +62,7 @@ Partial Public Class frmUASUploadExams
             fileNum = FreeFile()
             ' OpenMode.Output creates the file, replacing any file of the same name.
             FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
+            Try
 
             ' Print adds no line break, so the whole file is a single line of JSON.
             Print(fileNum, "[")
@@ -118,7 +119,7 @@ Partial Public Class frmUASUploadExams
                 Print(fileNum, """EntryMethod"":""" & replaceJson(dtEntry.Rows(i).Item("TECaption").ToString.Replace("'", "")) & """,")
                 ' A maximum of 0 is sent as null rather than 0.
                 If dtEntry.Rows(i).Item("TEMax") = 0 Then
-                    Print(fileNum, """TEMax"":null,")
+                    Print(fileNum, """TeMax"":null,")
                 Else
                     Print(fileNum, """TeMax"":" & dtEntry.Rows(i).Item("TEMax").ToString & ",")
                 End If
@@ -292,6 +293,11 @@ Partial Public Class frmUASUploadExams
             Print(fileNum, "]")
 
             FileClose(fileNum)
+            Catch
+                FileClose(fileNum)
+                File.Delete(uploadFolder & strFileName)
+                Throw
+            End Try
 
             jsonCreated += 1
 
@@ -349,6 +355,7 @@ Partial Public Class frmUASUploadExams
 
             fileNum = FreeFile()
             FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
+            Try
 
             Print(fileNum, "[")
 
@@ -438,7 +445,7 @@ Partial Public Class frmUASUploadExams
                     Print(fileNum, """EntryMethod"":""" & replaceJson(dtEntry.Rows(i).Item("TECaption").ToString.Replace("'", "")) & """,")
                     If dtEntry.Rows(i).Item("TEMax") = 0 Then
 
-                        Print(fileNum, """TEMax"":null,")
+                        Print(fileNum, """TeMax"":null,")
                     Else
                         Print(fileNum, """TeMax"":" & dtEntry.Rows(i).Item("TEMax").ToString & ",")
                     End If
@@ -465,6 +472,11 @@ Partial Public Class frmUASUploadExams
             Print(fileNum, "]")
 
             FileClose(fileNum)
+            Catch
+                FileClose(fileNum)
+                File.Delete(uploadFolder & strFileName)
+                Throw
+            End Try
 
             dvEntry.RowFilter = ""
             strMasterKey = ""
