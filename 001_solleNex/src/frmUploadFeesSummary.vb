@@ -716,6 +716,9 @@ Public Class frmUploadFeesSummary
                                     trans = False
                                     showFailedMessage(strOnlineResponse)
                                 End If
+                            Else
+                                dbTrans.Rollback()
+                                trans = False
                             End If
                         Else
                             ' Reached when the generator wrote nothing. The file is not sent and
@@ -934,6 +937,7 @@ Public Class frmUploadFeesSummary
                 If .Rows.Count > 0 Then
                     fileNum = FreeFile()
                     FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
+                    Try
                     Print(fileNum, "[")
                     For intRowIndx = 0 To .Rows.Count - 1
 
@@ -1135,6 +1139,11 @@ Public Class frmUploadFeesSummary
                     ' FileClose flushes what Print buffered. upload() sends the file only after
                     ' this returns.
                     FileClose(fileNum)
+                    Catch ex As Exception
+                        FileClose(fileNum)
+                        isJsonGenerated = False
+                        Throw
+                    End Try
                 Else
                     isJsonGenerated = False
                 End If
@@ -1142,7 +1151,8 @@ Public Class frmUploadFeesSummary
             End With
 
         Catch ex As Exception
-            errorTrap(ex.Message, "Item")
+            ' upload() rolls back and reports the error.
+            Throw
         End Try
     End Sub
 
@@ -1168,6 +1178,7 @@ Public Class frmUploadFeesSummary
             If .Rows.Count > 0 Then
                 fileNum = FreeFile()
                 FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
+                Try
                 Print(fileNum, "[")
                 For intRowIndx = 0 To .Rows.Count - 1
 
@@ -1274,10 +1285,9 @@ Public Class frmUploadFeesSummary
                                 Print(fileNum, "]")
 
 
+                                ' Set only when an object was written for this student.
+                                isJsonGenerated = True
                             End If
-                            ' Set for every student who passes the avoided check, whether or not
-                            ' an object was written.
-                            isJsonGenerated = True
                         End If
                     End If
 
@@ -1289,6 +1299,10 @@ Public Class frmUploadFeesSummary
 
 
                 FileClose(fileNum)
+                Catch ex As Exception
+                    FileClose(fileNum)
+                    Throw
+                End Try
 
             Else
                 isJsonGenerated = False
@@ -1332,6 +1346,7 @@ Public Class frmUploadFeesSummary
             If .Rows.Count > 0 Then
                 fileNum = FreeFile()
                 FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
+                Try
                 Print(fileNum, "[")
                 For intRowIndx = 0 To .Rows.Count - 1
 
@@ -1430,6 +1445,10 @@ Public Class frmUploadFeesSummary
 
 
                 FileClose(fileNum)
+                Catch ex As Exception
+                    FileClose(fileNum)
+                    Throw
+                End Try
             End If
         End With
     End Sub
@@ -1462,6 +1481,7 @@ Public Class frmUploadFeesSummary
                 If .Rows.Count > 0 Then
                     fileNum = FreeFile()
                     FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
+                    Try
                     Print(fileNum, "[")
                     For intRowIndx = 0 To .Rows.Count - 1
 
@@ -1590,7 +1610,7 @@ Public Class frmUploadFeesSummary
 
                                 Print(fileNum, "{")
                                 Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & strDeltedAdmission(intLoop).ToString & ",")
-                                Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":" & strDivisionId & ",")
+                                Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":" & If(strDivisionId.HasValue, strDivisionId.Value.ToString, "null") & ",")
                                 Print(fileNum, Chr(34) & "UploadedDate" & Chr(34) & ":" & Chr(34) & Date.Now.ToString("yyyy/MM/dd HH:mm:ss") & Chr(34) & ",")
                                 Print(fileNum, Chr(34) & "ReceiptDate" & Chr(34) & ":" & Chr(34) & "" & Chr(34) & ",")
                                 Print(fileNum, Chr(34) & "ReceiptNo" & Chr(34) & ":" & Chr(34) & "" & Chr(34) & ",")
@@ -1617,6 +1637,11 @@ Public Class frmUploadFeesSummary
                         isJsonGenerated = False
                     End If
                     FileClose(fileNum)
+                    Catch ex As Exception
+                        FileClose(fileNum)
+                        isJsonGenerated = False
+                        Throw
+                    End Try
                 Else
                     isJsonGenerated = False
                 End If
@@ -1624,7 +1649,8 @@ Public Class frmUploadFeesSummary
             End With
 
         Catch ex As Exception
-            errorTrap(ex.Message, "Item")
+            ' upload() rolls back and reports the error.
+            Throw
         End Try
 
 
