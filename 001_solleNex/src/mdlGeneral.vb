@@ -70,7 +70,7 @@ Module mdlGeneral
     Public Function RoundNextInt(fig As Double) As String
         Dim tempFig As Double
         tempFig = fig
-        If (tempFig - Int(tempFig)) >= 0 Then
+        If (tempFig - Int(tempFig)) > 0 Then
             RoundNextInt = Int(tempFig) + 1
         Else
             RoundNextInt = Int(tempFig)
@@ -132,7 +132,7 @@ Module mdlGeneral
     Public Function uStrAND(str As Object, fldname As Object) As String
         uStrAND = ""
         If Len(Trim(str)) > 0 Then
-            uStrAND = " AND " & fldname & " LIKE '" & str & "%'"
+            uStrAND = " AND " & fldname & " LIKE '" & Replace(str, "'", "''") & "%'"
         End If
     End Function
     Public Function uStrCut(str As Object) As String
@@ -145,7 +145,7 @@ Module mdlGeneral
     Public Function uStrOR(str As Object, fldname As Object) As String
         uStrOR = ""
         If Len(Trim(str)) > 0 Then
-            uStrOR = "  OR " & fldname & " LIKE '" & str & "%'"
+            uStrOR = "  OR " & fldname & " LIKE '" & Replace(str, "'", "''") & "%'"
         End If
     End Function
 
@@ -372,7 +372,7 @@ Module mdlGeneral
     Public Function getFormSettings(formName As String, settingsName As String, conVal As OleDb.OleDbConnection, Optional sqlTran As OleDb.OleDbTransaction = Nothing)
         Dim strQry As String = "SELECT SValue FROM SystemSettings WHERE APPName = " & strSQL("solleNex") & " AND FormName = " & strSQL(formName) & " AND Settings = " & strSQL(settingsName)
         Dim cmd As New OleDb.OleDbCommand(strQry, conVal, sqlTran)
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getFormSettings = cmd.ExecuteScalar
             Exit Function
         Else
@@ -436,7 +436,7 @@ Module mdlGeneral
         Dim sSQL As String = "SELECT CourseID From Courses  WHERE ConfirmCourse=?"
         Dim cmd As New OleDbCommand(sSQL, cn)
         cmd.Parameters.AddWithValue("@ConfirmCourse", If(strConfirmCourse, ""))
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getCourseId = cmd.ExecuteScalar
         Else
             getCourseId = -1
@@ -445,7 +445,7 @@ Module mdlGeneral
     Public Function getCoursePartId(ByVal cn As OleDb.OleDbConnection, ByVal CourseId As Long, ByVal PartId As Long) As Long
         Dim sSQL As String = "SELECT CoursePartId From USACoursePart  WHERE CourseId=" & CourseId & " AND PartId =" & PartId
         Dim cmd As New OleDbCommand(sSQL, cn)
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getCoursePartId = cmd.ExecuteScalar
         Else
             getCoursePartId = -1
@@ -454,7 +454,7 @@ Module mdlGeneral
     Public Function getCourseSubjectId(ByVal cn As OleDb.OleDbConnection, ByVal CourseId As Long, ByVal partId As Long, ByVal subjectId As Long) As Long
         Dim sSQL As String = "SELECT USACourseSubject.CourseSubjectId FROM USACourseSubject" & vbCrLf & "WHERE USACourseSubject.CoursePartId=(SELECT CoursePartId FROM  USACoursePart WHERE CourseId=" & CourseId & " and Partid=" & partId & ") AND (USACourseSubject.SubjectId=" & subjectId & ")"
         Dim cmd As New OleDbCommand(sSQL, cn)
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getCourseSubjectId = cmd.ExecuteScalar
         Else
             getCourseSubjectId = -1
@@ -467,7 +467,7 @@ Module mdlGeneral
                             " WHERE USACourseSubject.CoursePartId=(SELECT CoursePartId FROM  USACoursePart WHERE CourseId=" & CourseId & " and Partid=" & partId & ") " & _
                             " And (USACourseSubject.SubjectId=" & subjectId & ")) AND USACourseSubjectAssessment.AssessmentId=" & assessmentId
         Dim cmd As New OleDbCommand(sSQL, cn)
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getCourseSubjectAssessmentId = cmd.ExecuteScalar
         Else
             getCourseSubjectAssessmentId = -1
@@ -574,9 +574,9 @@ Module mdlGeneral
         appVersionStr = appVersion.Split(".")
         vMajor = appVersionStr(0)
         vMinor = appVersionStr(1)
-        build = appVersionStr(2)
+        vBuild = appVersionStr(2)
         vRevision = appVersionStr(3)
-        If Major > vMajor Or (Major = vMajor And build > vMinor) Or (Major = vMajor And build = vMinor And Revision > vRevision) Then
+        If Major > vMajor Or (Major = vMajor And Minor > vMinor) Or (Major = vMajor And Minor = vMinor And build > vBuild) Or (Major = vMajor And Minor = vMinor And build = vBuild And Revision > vRevision) Then
             uMsgE("You are trying to execute 'UAS' (" & appVersion & ") which is older than your current Version(" & infoVersion & "). Contact Software Vendor.")
             End
         ElseIf infoVersion <> appVersion Then
@@ -615,7 +615,7 @@ Module mdlGeneral
                 ElseIf strWebService = "Mark Entry Upload Cancel" Then
                     strFile = "deletemarkentry.php"
                     strPath = pdfFileName
-                    Dim response = New Net.WebClient().DownloadString("http://" & strWebSite & "/AdministrativeTools/" & strFile & "?ORGID=" & strOrgId & pdfFileName)
+                    Dim response = cl.DownloadString("http://" & strWebSite & "/AdministrativeTools/" & strFile & "?ORGID=" & strOrgId & pdfFileName)
                     Dim result = response.Contains("Deleted successfully")
                     cl.Dispose()
                 ElseIf strWebService = "Assessment Mark Entry Upload" Then
@@ -634,6 +634,8 @@ Module mdlGeneral
 
         Catch ex As Exception
             uMsgE("Error while uploading" & ex.Message)
+        Finally
+            cl.Dispose()
         End Try
     End Sub
     Public Function getOriginalVal(fig As Double) As String
@@ -659,7 +661,7 @@ Module mdlGeneral
         Dim sSQL As String = "SELECT CourseID From Courses  WHERE ConfirmCourse=?"
         Dim cmd As New OleDbCommand(sSQL, cn, tranObj)
         cmd.Parameters.AddWithValue("@ConfirmCourse", If(strConfirmCourse, ""))
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getCourseId = cmd.ExecuteScalar
         Else
             getCourseId = -1
@@ -668,7 +670,7 @@ Module mdlGeneral
     Public Function getCoursePartId(ByVal cn As OleDb.OleDbConnection, ByVal CourseId As Long, ByVal PartId As Long, ByVal tranObj As OleDbTransaction) As Long
         Dim sSQL As String = "SELECT CoursePartId From USACoursePart  WHERE CourseId=" & CourseId & " AND PartId =" & PartId
         Dim cmd As New OleDbCommand(sSQL, cn, tranObj)
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getCoursePartId = cmd.ExecuteScalar
         Else
             getCoursePartId = -1
@@ -677,7 +679,7 @@ Module mdlGeneral
     Public Function getCourseSubjectId(ByVal cn As OleDb.OleDbConnection, ByVal CourseId As Long, ByVal partId As Long, ByVal subjectId As Long, ByVal tranObj As OleDbTransaction) As Long
         Dim sSQL As String = "SELECT USACourseSubject.CourseSubjectId FROM USACourseSubject" & vbCrLf & "WHERE USACourseSubject.CoursePartId=(SELECT CoursePartId FROM  USACoursePart WHERE CourseId=" & CourseId & " and Partid=" & partId & ") AND (USACourseSubject.SubjectId=" & subjectId & ")"
         Dim cmd As New OleDbCommand(sSQL, cn, tranObj)
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getCourseSubjectId = cmd.ExecuteScalar
         Else
             getCourseSubjectId = -1
@@ -690,7 +692,7 @@ Module mdlGeneral
                             " WHERE USACourseSubject.CoursePartId=(SELECT CoursePartId FROM  USACoursePart WHERE CourseId=" & CourseId & " and Partid=" & partId & ") " & _
                             " And (USACourseSubject.SubjectId=" & subjectId & ")) AND USACourseSubjectAssessment.AssessmentId=" & assessmentId
         Dim cmd As New OleDbCommand(sSQL, cn, tranObj)
-        If Not IsDBNull(cmd.ExecuteScalar) Then
+        If Not IsDBNull(cmd.ExecuteScalar) AndAlso cmd.ExecuteScalar IsNot Nothing Then
             getCourseSubjectAssessmentId = cmd.ExecuteScalar
         Else
             getCourseSubjectAssessmentId = -1
@@ -864,6 +866,8 @@ Module mdlGeneral
                         frmUserLogin.BringToFront()
                     End If
 
+                Else
+                    uMsgE(actionTakn & " failed." & vbNewLine & errorDescription)
                 End If
             Else
 
