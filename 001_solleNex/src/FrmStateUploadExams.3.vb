@@ -354,8 +354,8 @@ Partial Public Class FrmStateUploadExams
 
 
     Private Sub customOKk()
-        ' strarray must already exist and be large enough for every checked item. Array.Clear
-        ' throws on Nothing, and more checked items than slots raises an index error.
+        ' strarray is first sized to the list, so every checked item has a slot.
+        ReDim strarray(lstCustom.Items.Count - 1)
         Array.Clear(strarray, 0, strarray.Length)
         ' Index ends as the number of checked items, and the slots from Index onward stay 0.
         Index = 0

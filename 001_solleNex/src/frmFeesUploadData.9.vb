@@ -491,9 +491,9 @@ Partial Public Class frmFeesUploadData
     End Sub
 
     Private Sub customOKk()
-        ' strarray must already be allocated and have at least as many slots as there can be
-        ' ticked rows, or Array.Clear or the store below throws. Index ends as the count of ticked
-        ' rows, and customAdd reads it.
+        ' strarray is first sized to the list, so every ticked row has a slot. Index ends as the
+        ' count of ticked rows, and customAdd reads it.
+        ReDim strarray(lstCustom.Items.Count - 1)
         Array.Clear(strarray, 0, strarray.Length)
         Index = 0
         Dim i As Integer

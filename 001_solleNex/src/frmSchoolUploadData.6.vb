@@ -495,8 +495,9 @@ Partial Public Class frmSchoolUploadData
     End Sub
 
     Private Sub customOKk()
-        ' After the loop, Index holds the number of checked items. strarray needs at least that
-        ' many slots, and a non-numeric second sub-item makes CInt throw.
+        ' After the loop, Index holds the number of checked items. strarray is first sized to the
+        ' list, and a non-numeric second sub-item makes CInt throw.
+        ReDim strarray(lstCustom.Items.Count - 1)
         Array.Clear(strarray, 0, strarray.Length)
         Index = 0
         For i As Integer = 0 To lstCustom.Items.Count - 1

@@ -243,8 +243,8 @@ Partial Public Class frmUASDownloadMarks
 
     Private Sub customOKk()
 
-        ' strarray must already hold at least as many slots as lstCustom has items. Array.Clear
-        ' fails if it is Nothing.
+        ' strarray is first sized to hold as many slots as lstCustom has items.
+        ReDim strarray(lstCustom.Items.Count - 1)
         Array.Clear(strarray, 0, strarray.Length)
 
         Index = 0

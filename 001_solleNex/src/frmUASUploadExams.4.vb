@@ -292,9 +292,10 @@ Partial Public Class frmUASUploadExams
 
     ''' <summary>
     ''' Collects the Id from column 1 of every checked row. Index ends as the count of checked rows.
-    ''' strarray must already be allocated with room for every checked row.
+    ''' strarray is first sized with room for every row.
     ''' </summary>
     Private Sub customOKk()
+        ReDim strarray(lstCustom.Items.Count - 1)
         Array.Clear(strarray, 0, strarray.Length)
         Index = 0
 

@@ -1012,11 +1012,11 @@ Public Class frmUploadAttendance
         pnlCustom.BringToFront()
     End Sub
     ''' <summary>
-    ''' Copies the ids of ticked entries into strarray and counts them in Index. strarray has 51
-    ''' slots, 0 to 50; a 52nd tick raises IndexOutOfRangeException, which btnCustomOK_Click's
-    ''' handler reports.
+    ''' Copies the ids of ticked entries into strarray and counts them in Index. strarray is first
+    ''' sized to the list.
     ''' </summary>
     Private Sub customOKk()
+        ReDim strarray(lstCustom.Items.Count - 1)
         Array.Clear(strarray, 0, strarray.Length)
         Index = 0
         For i = 0 To lstCustom.Items.Count - 1 Step 1

@@ -313,9 +313,11 @@ Public Class frmUploadFeesSummary
     Private Index As Integer
     ''' <summary>
     ''' Collects the Id sub-item of each checked item into strarray and counts them in Index. The
-    ''' array holds 51 ids, and SubItems(1) must be numeric text for the Integer assignment.
+    ''' array is first sized to the list, and SubItems(1) must be numeric text for the Integer
+    ''' assignment.
     ''' </summary>
     Private Sub customOKk()
+        ReDim strarray(lstCustom.Items.Count - 1)
         Array.Clear(strarray, 0, strarray.Length)
         Index = 0
         Dim intI As Integer
