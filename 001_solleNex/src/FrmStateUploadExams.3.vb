@@ -239,6 +239,7 @@ Partial Public Class FrmStateUploadExams
         Next
 
         ' With no items there is nothing to select, so the select-all box is unticked and hidden.
+        chkCustomSelectAll.Visible = True
         If lstCustom.Items.Count = 0 Then
             check = False
             chkCustomSelectAll.Visible = False

@@ -274,6 +274,7 @@ Partial Public Class frmFeesUploadData
                 Exit For
             End If
         Next
+        chkCustomSelectAll.Visible = True
         If lstCustom.Items.Count = 0 Then
             blnAllChecked = False
             chkCustomSelectAll.Visible = False

@@ -488,9 +488,9 @@ Partial Public Class frmSchoolUploadData
                 Exit For
             End If
         Next
+        chkCustomSelectAll.Visible = True
         If lstCustom.Items.Count = 0 Then
             checkItms = False
-            ' An empty list hides select-all; nothing in this method shows it again.
             chkCustomSelectAll.Visible = False
         End If
 

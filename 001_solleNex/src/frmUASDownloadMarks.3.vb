@@ -253,8 +253,8 @@ Partial Public Class frmUASDownloadMarks
             End If
         Next
 
-        ' An empty list leaves "select all" unchecked and hidden. Nothing in this method makes it
-        ' visible again.
+        ' An empty list leaves "select all" unchecked and hidden.
+        chkCustomSelectAll.Visible = True
         If lstCustom.Items.Count = 0 Then
             allChecked = False
             chkCustomSelectAll.Visible = False

@@ -38,6 +38,7 @@ Partial Public Class frmUASUploadExams
             End If
         Next
 
+        chkCustomSelectAll.Visible = True
         If lstCustom.Items.Count = 0 Then
             bl = False
             chkCustomSelectAll.Visible = False

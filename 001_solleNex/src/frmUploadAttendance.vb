@@ -1429,6 +1429,7 @@ Public Class frmUploadAttendance
                 Exit For
             End If
         Next
+        chkCustomSelectAll.Visible = True
         If lstCustom.Items.Count = 0 Then
             isChecked = False
             chkCustomSelectAll.Visible = False
