@@ -596,7 +596,7 @@ Public Class frmStateDownloadMarks
                 ctrl.SelectedValue = -9999L
                 If cmbString = clscustomarray.Staff Then
 
-                    clscustomarray.contentDelete(clscustomarray.Section)
+                    clscustomarray.contentDelete(clscustomarray.Staff)
 
                     getStaffId()
                     ' Refilling happens only when the combo has rows beyond its first two items.

@@ -189,7 +189,7 @@ Partial Public Class frmUASDownloadMarks
                 'Check Values From Item Lod
                 If cmbString = clscustomarray.Staff Then
 
-                    Call clscustomarray.contentDelete(clscustomarray.Section)
+                    Call clscustomarray.contentDelete(clscustomarray.Staff)
 
                     'Get Class Details for PassValue and Filter
                     Call getStaffId()

@@ -192,7 +192,7 @@ Partial Public Class frmUASUploadExams
                 ctrl.SelectedValue = -9999L
 
                 If cmbString = clscustomarray.Staff Then
-                    clscustomarray.contentDelete(clscustomarray.Section)
+                    clscustomarray.contentDelete(clscustomarray.Staff)
 
                     getStaffId()
                     fillCourse()
