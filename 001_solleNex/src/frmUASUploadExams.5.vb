@@ -252,9 +252,8 @@ Partial Public Class frmUASUploadExams
                 Next CountRows
             End If
         Catch ex As Exception
-            ' The exception is reported and not rethrown, so the caller carries on with the same
-            ' open transaction.
-            Call errorTrap(ex.Message, "Item")
+            ' The exception is rethrown; the caller rolls the transaction back and reports it.
+            Throw
         End Try
     End Sub
 End Class

@@ -220,9 +220,9 @@ Partial Public Class frmUASUploadExams
             End If
 
         Catch ex As Exception
-            ' The error is reported but not rethrown. Rows after the failing one are not
-            ' processed, and rows already written stay in the caller's transaction.
-            errorTrap(ex.Message, "Item")
+            ' The error is rethrown. Rows after the failing one are not processed, and the caller
+            ' rolls back its transaction and reports it.
+            Throw
         End Try
 
     End Sub
