@@ -422,6 +422,7 @@ Partial Public Class FrmStateUploadExams
             If hasTransaction = True Then
                 tranObj.Rollback()
             End If
+            jsonCreated = 0
             Me.Cursor = Cursors.Default
             errorTrap(ex.Message, "Item")
 

@@ -607,6 +607,7 @@ Partial Public Class frmUASUploadExams
                 If blnTrans Then
                     sqlTrans.Rollback()
                 End If
+                jsonCreated = 0
                 Cursor = Cursors.Default
                 Call errorTrap(ex.Message, "Item")
             End Try

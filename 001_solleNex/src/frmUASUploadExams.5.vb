@@ -106,6 +106,7 @@ Partial Public Class frmUASUploadExams
             If transExist = True Then
                 tranObj.Rollback()
             End If
+            jsonCreated = 0
             Me.Cursor = Cursors.Default
             Call errorTrap(ex.Message, "Item")
         End Try
