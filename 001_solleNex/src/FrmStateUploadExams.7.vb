@@ -33,6 +33,7 @@ Partial Public Class FrmStateUploadExams
             fileNum = FreeFile()
 
             FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
+            Try
             Print(fileNum, "[")
             For intRecordCount = 0 To dtExams.Rows.Count - 1
                 i = dtExams.Rows(intRecordCount)("DivisionId")
@@ -185,7 +186,9 @@ Partial Public Class FrmStateUploadExams
                 End If
             Next
             Print(fileNum, "]")
-            FileClose(fileNum)
+            Finally
+                FileClose(fileNum)
+            End Try
             view.RowFilter = ""
 
             strMasterKey = ""

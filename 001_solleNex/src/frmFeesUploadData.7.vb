@@ -42,6 +42,7 @@ Partial Public Class frmFeesUploadData
         ' OpenMode.Output replaces any file of the same name. Print adds no line breaks, so the
         ' JSON is written as a single line.
         FileOpen(fnum, uploadFolder & strFileName, OpenMode.Output, OpenAccess.Default)
+        Try
         Print(fnum, "[")
         Dim recordfound As Boolean = False
         With dgvUploadData
@@ -399,6 +400,11 @@ Partial Public Class frmFeesUploadData
             Print(fnum, "]")
         End If
         FileClose(fnum)
+        Catch
+            FileClose(fnum)
+            Kill(uploadFolder & strFileName)
+            Throw
+        End Try
     End Sub
 
 End Class
