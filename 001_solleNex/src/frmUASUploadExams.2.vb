@@ -194,7 +194,7 @@ Partial Public Class frmUASUploadExams
                 ' fetch course in course register
                 ' fetch course in student marks
                 ucboFillBySort("DISTINCT Courses.CourseID", "Description", "(((Courses INNER JOIN USACoursePart ON Courses.CourseId = USACoursePart.CourseId) INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId
-                                WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND ((USAUserPower.UserId) IN (" & cboUser.Tag & "))) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
+                                WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND (((USAUserPower.UserId) IN (" & cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
 
             Else
 
@@ -206,16 +206,15 @@ Partial Public Class frmUASUploadExams
             ' fetch course in course register
             ' fetch course in student marks
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", "(((Courses INNER JOIN USACoursePart ON Courses.CourseId = USACoursePart.CourseId) INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId
-                                WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND ((USAUserPower.UserId) IN (" & cboUser.Tag & "))) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
+                                WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND (((USAUserPower.UserId) IN (" & cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
 
 
         Else
 
-            ' AND binds tighter than OR, so the IsInsertedTELVILIOOnline test applies only to the
-            ' USAUserPower match; a USAUserPowerSubSubject match brings in the course either way.
-            ' The same grouping is used in the other two user-filtered queries.
+            ' The IsInsertedTELVILIOOnline test applies to both the USAUserPower and the
+            ' USAUserPowerSubSubject match, as in the other two user-filtered queries.
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", " (((Courses INNER JOIN USACoursePart ON Courses.CourseId = USACoursePart.CourseId) INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId
-                            WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND ((USAUserPower.UserId)=" & cboUser.SelectedValue & ") OR ((USAUserPowerSubSubject.UserId)=" & cboUser.SelectedValue & "))",
+                            WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND (((USAUserPower.UserId)=" & cboUser.SelectedValue & ") OR ((USAUserPowerSubSubject.UserId)=" & cboUser.SelectedValue & ")))",
            cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
 
         End If
