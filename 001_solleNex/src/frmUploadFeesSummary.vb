@@ -1432,11 +1432,9 @@ Public Class frmUploadFeesSummary
                                 Next
 
 
+                                ' Set only when months were written for this student.
+                                isJsonGenerated = True
                             End If
-
-                            ' Set for every student who passes the avoided check, whether or not
-                            ' months were returned.
-                            isJsonGenerated = True
                         End If
                     End If
 
