@@ -1445,7 +1445,10 @@ Public Class frmUploadAttendance
             Dim chk As DataGridViewCheckBoxCell
             Dim chkCount As Long
             chk = CType(dgvToUploadAttendance.CurrentCell, DataGridViewCheckBoxCell)
-            chkCount = dgvToUploadAttendance.Rows.Count
+            chkCount = 0
+            For Each r As DataGridViewRow In dgvToUploadAttendance.Rows
+                If r.Index <> chk.RowIndex AndAlso True.Equals(r.Cells(chk.ColumnIndex).Value) Then chkCount += 1
+            Next
 
             If chk.EditingCellValueChanged Then
                 If chk.EditingCellFormattedValue = False Then

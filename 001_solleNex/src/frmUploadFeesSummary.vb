@@ -2431,7 +2431,10 @@ Public Class frmUploadFeesSummary
          Is DataGridViewCheckBoxColumn Then
 
             Dim ch1 As DataGridViewCheckBoxCell = CType(dgvUploadFeesSummary.CurrentCell, DataGridViewCheckBoxCell)
-            Dim recCount = CLng(dgvUploadFeesSummary.Rows.Count)
+            Dim recCount As Long = 0
+            For Each r As DataGridViewRow In dgvUploadFeesSummary.Rows
+                If r.Index <> ch1.RowIndex AndAlso True.Equals(r.Cells(ch1.ColumnIndex).Value) Then recCount += 1
+            Next
             If ch1.EditingCellValueChanged Then 'checking if cell value has been changed
                 If ch1.EditingCellFormattedValue = False Then
                     headerchkBox.Checked = False ' Uncheck Header chk box 
