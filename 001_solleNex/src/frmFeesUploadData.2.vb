@@ -179,6 +179,7 @@ Partial Public Class frmFeesUploadData
         ' Add the checkbox to the DataGridView's control collection
         dgvUploadData.Controls.Add(headerchkBox)
         ' Add event handler for header checkbox click
+        RemoveHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
         AddHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
     End Sub
     Private Sub HeaderCheckBox_Clicked(ByVal sender As Object, ByVal e As EventArgs)

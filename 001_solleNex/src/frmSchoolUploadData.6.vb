@@ -516,7 +516,7 @@ Partial Public Class frmSchoolUploadData
         rect.Offset(42, 2)
         headerchkBox.Location = rect.Location
         dgvToeSSOnlineData.Controls.Add(headerchkBox)
-        ' Each call adds another Click handler to headerchkBox.
+        RemoveHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
         AddHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
 
     End Sub

@@ -229,6 +229,7 @@ Public Class frmUploadAttendance
         rect.Offset(18, 3)
         headerchkBox.Location = rect.Location
         dgvToUploadAttendance.Controls.Add(headerchkBox)
+        RemoveHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
         AddHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
     End Sub
     ''' <summary>

@@ -285,6 +285,7 @@ Public Class frmUploadFeesSummary
         rect.Offset(42, 2)
         headerchkBox.Location = rect.Location
         dgvUploadFeesSummary.Controls.Add(headerchkBox)
+        RemoveHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
         AddHandler headerchkBox.Click, AddressOf HeaderCheckBox_Clicked
     End Sub
     Private Sub dgvUploadFeesSummary_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
