@@ -374,8 +374,6 @@ Partial Public Class FrmStateUploadExams
                     intFound = 1
                 End If
             Next
-        Else
-            cboCourse.SelectedValue = -9999L
         End If
         If intFound = 0 Then
             ctrl.Focus()

@@ -662,8 +662,6 @@ Public Class frmStateDownloadMarks
                     checkFlag = 1
                 End If
             Next ctr
-        Else
-            cboCourse.SelectedValue = -9999L
         End If
         ' checkFlag stays 0 when no saved custom list exists for this combo. The combo then
         ' reverts to -9999.

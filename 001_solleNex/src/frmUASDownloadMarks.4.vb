@@ -330,8 +330,6 @@ Partial Public Class frmUASDownloadMarks
                     chkFlag = 1
                 End If
             Next
-        Else
-            cboCourse.SelectedValue = -9999L
         End If
 
         ' With no stored custom row, an unselected combo also loses its stored content, and the

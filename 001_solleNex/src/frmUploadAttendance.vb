@@ -1277,8 +1277,6 @@ Public Class frmUploadAttendance
                     i = 1
                 End If
             Next
-        Else
-            cboCourse.SelectedValue = -9999L
         End If
         If i = 0 Then
             ctrl.Focus()
