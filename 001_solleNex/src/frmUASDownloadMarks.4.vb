@@ -464,6 +464,7 @@ Partial Public Class frmUASDownloadMarks
         ' Both are cleared so that a failure message never shows the response from an earlier run.
         strFileName = ""
         strOnlineResponse = ""
+        Dim trn As OleDbTransaction = Nothing
         Try
 
             ' Validation is repeated here because downLoad is Public and can be entered without
@@ -471,7 +472,6 @@ Partial Public Class frmUASDownloadMarks
             If isValidDownload() = True Then
                 Cursor = Cursors.WaitCursor
 
-                Dim trn As OleDbTransaction
                 If getUploadedIds() = True Then
 
                     ' The button stays disabled while the service call runs, so a second download
@@ -535,6 +535,12 @@ Partial Public Class frmUASDownloadMarks
 
         Catch ex As Exception
             Cursor = Cursors.Default
+            If trn IsNot Nothing Then
+                Try
+                    trn.Rollback()
+                Catch
+                End Try
+            End If
             btnDownload.Enabled = True
             errorTrap(ex.Message, "Item")
         End Try
