@@ -1355,7 +1355,8 @@ Public Class frmDownloadFees
       " INNER JOIN unStudentBusStop ON unBusSchedule.BusStopId = " &
      " unStudentBusStop.BusStopId WHERE unBusSchedule.PassengerTypeId = " & studentPassenger &
      " AND unStudentBusStop.AdmissionNo = " & admissionNo & " AND MonthId NOT IN " &
-     "(SELECT MonthId  FROM unStudentBusStopChange WHERE AdmissionNo = " & admissionNo & ")"
+     "(SELECT MonthId  FROM unStudentBusStopChange WHERE AdmissionNo = " & admissionNo & ")" &
+     " AND MonthId NOT IN (SELECT MonthId FROM unStudentBusFeesScHedule WHERE AdmissionNo = " & admissionNo & ")"
 
         strQryTemp = "SELECT unBusSchedule.BusStopId, unBusSchedule.MonthId, Amount FROM " &
       "unBusSchedule  INNER JOIN unStudentBusStopChange ON unBusSchedule.BusStopId = " &

@@ -1760,6 +1760,8 @@ Public Class frmUploadFeesSummary
             "                    AND unStudentBusStop.AdmissionNo = " & admissionNo & vbNewLine &
             "                    AND MonthId NOT IN (SELECT MonthId " & vbNewLine &
             "                    FROM unStudentBusStopChange WHERE AdmissionNo = " & admissionNo & ")" & vbNewLine &
+            "                    AND MonthId NOT IN (SELECT MonthId " & vbNewLine &
+            "                    FROM unStudentBusFeesScHedule WHERE AdmissionNo = " & admissionNo & ")" & vbNewLine &
             "                    AND MonthId NOT IN (SELECT  BusMonthId " & vbNewLine &
             "                    FROM unTempBusStopChange WHERE admissionNo = " & admissionNo & vbNewLine &
             "                    AND BusMonthId IS NOT NULL )"
@@ -1924,6 +1926,8 @@ Public Class frmUploadFeesSummary
             "                    AND unStudentBusStop.AdmissionNo = " & admissionNo & vbNewLine &
             "                    AND MonthId NOT IN (SELECT MonthId " & vbNewLine &
             "                    FROM unStudentBusStopChange WHERE AdmissionNo = " & admissionNo & ")" & vbNewLine &
+            "                    AND MonthId NOT IN (SELECT MonthId " & vbNewLine &
+            "                    FROM unStudentBusFeesScHedule WHERE AdmissionNo = " & admissionNo & ")" & vbNewLine &
             "                    AND MonthId NOT IN (SELECT  BusMonthId " & vbNewLine &
             "                    FROM unTempBusStopChange WHERE admissionNo = " & admissionNo & vbNewLine &
             "                    AND BusMonthId IS NOT NULL )"
