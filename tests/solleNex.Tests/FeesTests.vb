@@ -149,6 +149,16 @@ Public Class FeesTests
     End Sub
 
     <Fact>
+    Public Sub DownloadFeesWithoutTheFineSettingStoresEachPaymentsOwnFine()
+        Waiting("generalfees")
+        Query("DELETE FROM Params WHERE ParamKey = 'CONSIDER_FIRST_INSTALLMENT_FINE_ALONE'", True)
+        setParams("TELVILIO_ONLINE_FEES_UPLOAD", "TRUE", conReg)
+        Forms.Menu.mnuDownloadFees.PerformClick()
+        Assert.Equal({"Fees saved successfully"}, Answering(Sub() Forms.frmDownloadFees.btnDownload.PerformClick(), PortalPassword))
+        Assert.Equal({"1003 50", "1001 60"}, Rows("SELECT AdmissionNo, Fine FROM unFeesCollection WHERE BillNoId > 3"))
+    End Sub
+
+    <Fact>
     Public Sub FeesSummaryAndBusFeesSummaryGoUpAndFlagStudents()
         setParams("TELVILIO_ONLINE_FEES_UPLOAD", "TRUE", conReg)
         Forms.Menu.mnuUploadFeesSummary.PerformClick()
@@ -188,7 +198,7 @@ Public Class FeesTests
     <Fact>
     Public Sub NothingGoesUpWhileOnlinePaymentsWaitUnlessThePortalHasNoFeesModule()
         Waiting("generalfees")
-        Assert.Equal("Cannot upload, Online Payment exist", UploadSchedule(False)(0))
+        Assert.Equal({"Cannot upload, Online Payment exist"}, UploadSchedule(False))
         Assert.False(Directory.Exists(Path.Combine(School, "uploads", "FEES_SCHEDULE")))
         Assert.Equal("FALSE", getParams("TELVILIO_ONLINE_FEES_UPLOAD", conReg))
 

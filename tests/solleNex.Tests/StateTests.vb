@@ -131,6 +131,24 @@ Public Class StateTests
         Assert.Equal("[]", File.ReadAllText(Path.Combine(school, "pending/marks.json")))
     End Sub
 
+    <Fact>
+    Public Sub DownloadMarksThatFailsMidwayLeavesNothingAndCanRunAgain()
+        Answering(Sub() OpenUploadExams(1, 1).btnUpload.PerformClick(), PortalPassword)
+        Dim pending = Path.Combine(school, "pending/marks.json")
+        Dim marks = File.ReadAllText(Path.Combine(RepoRoot, "stubs/sample/portal-state", Path.GetFileName(school), "pending/marks.json"))
+        Directory.CreateDirectory(Path.Combine(school, "pending"))
+        File.WriteAllText(pending, marks.Replace("""TeMark"":""56""", """TeMark"":""AB"""))
+        Forms.Menu.DownloadExamToolStripMenuItem.PerformClick()
+        Dim f = Forms.frmStateDownloadMarks
+        f.ActiveControl = f.cboPart
+        f.cboPart.SelectedValue = 1L
+        f.cboTerm.SelectedValue = 1L
+        Assert.DoesNotContain("Marks saved successfully", Answering(Sub() f.btnDownload.PerformClick()))
+        Assert.Equal(0, Query("SELECT * FROM TabDetails WHERE TEScore = 75").Rows.Count)
+        File.WriteAllText(pending, marks)
+        Assert.Equal({"Marks saved successfully"}, Answering(Sub() f.btnDownload.PerformClick()))
+    End Sub
+
     ''' <summary>
     ''' Starts the built program from the working folder as the school ERP does in STATE mode, its
     ''' internet probe pointed at the portal stand-in; types the password into its login when one is

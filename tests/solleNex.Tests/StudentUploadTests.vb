@@ -75,6 +75,14 @@ Public Class StudentUploadTests
     End Sub
 
     <Fact>
+    Public Sub StudentWithoutBirthDateIsListed()
+        Query("UPDATE StudentRegister SET DOB = NULL WHERE AdmissionNo = 1003", True)
+        Click(frm.rbtStudents)
+        Click(frm.btnView)
+        Assert.Equal(5, Grid.Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub CustomCourseListFiltersTheStudents()
         Click(frm.rbtStudents)
         Pick(frm.cboCourse, -9998)
