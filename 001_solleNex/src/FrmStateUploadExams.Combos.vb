@@ -14,14 +14,14 @@ Partial Public Class FrmStateUploadExams
         ' Tag, and any other value filters by that single id. Every branch offers only parts whose
         ' IsInsertedeSSOnline is set, and DISTINCT collapses the repeats produced by the
         ' permission join.
-        If cboUser.SelectedValue = -9999 Then
+        If cboUser.SelectedValue = gCnstAll Then
 
-            If cboCourse.SelectedValue = -9999 Then
+            If cboCourse.SelectedValue = gCnstAll Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description",
                                " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                              Where Part.IsInsertedeSSOnline Is Not Null",
                                cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
-            ElseIf cboCourse.SelectedValue = -9998 Then
+            ElseIf cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description",
                                " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                             WHERE Part.IsInsertedeSSOnline Is Not Null AND TabCourseSubject.CourseId IN (" & cboCourse.Tag & ")",
@@ -33,14 +33,14 @@ Partial Public Class FrmStateUploadExams
                                cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
             End If
 
-        ElseIf cboUser.SelectedValue = -9998 Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
 
-            If cboCourse.SelectedValue = -9999 Then
+            If cboCourse.SelectedValue = gCnstAll Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description",
                                " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                              Where Part.IsInsertedeSSOnline Is Not Null and TabUserPowerSettings.UserId In (" & cboUser.Tag & ")",
                                cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
-            ElseIf cboCourse.SelectedValue = -9998 Then
+            ElseIf cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description",
                                " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                             WHERE Part.IsInsertedeSSOnline Is Not Null AND TabUserPowerSettings.UserId In (" & cboUser.Tag & ") And TabCourseSubject.CourseId IN (" & cboCourse.Tag & ")",
@@ -53,12 +53,12 @@ Partial Public Class FrmStateUploadExams
             End If
 
         Else
-            If cboCourse.SelectedValue = -9999 Then
+            If cboCourse.SelectedValue = gCnstAll Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description",
                                " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                              Where TabUserPowerSettings.UserId= " & cboUser.SelectedValue & " And Part.IsInsertedeSSOnline Is Not Null ",
                                cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
-            ElseIf cboCourse.SelectedValue = -9998 Then
+            ElseIf cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description",
                                " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                             WHERE Part.IsInsertedeSSOnline Is Not Null  AND TabUserPowerSettings.UserId= " & cboUser.SelectedValue & " And TabUserPowerSettings.UserId In (" & cboUser.Tag & ") And TabCourseSubject.CourseId IN (" & cboCourse.Tag & ")",
@@ -86,16 +86,16 @@ Partial Public Class FrmStateUploadExams
         PartId = cboPart.SelectedValue
 
         ' 1=2 never holds, so the term box is bound to an empty result rather than left unbound.
-        If cboPart.SelectedValue = -99999 Then
+        If cboPart.SelectedValue = gCnstSelect Then
             ucboFillBySort(" EvaluationID", "Description",
                            "Evaluation WHERE 1=2",
                                        cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
             Exit Sub
         End If
 
-        If cboCourse.SelectedValue <> -9999 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
 
-            If cboCourse.SelectedValue = -9998 Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 ' Part 1 terms come through EvalutionMehtod and TabUserPowerSettings, and part 2
                 ' terms through TabScoreSettings alone. Any other part lists every Evaluation row
                 ' unfiltered.
@@ -258,10 +258,10 @@ Partial Public Class FrmStateUploadExams
                 ' The ActiveControl test limits this to changes made while this box is the active
                 ' control, so selection changes raised while other code rebinds it are ignored.
                 ' Nothing and -99999 values are skipped too.
-                If Me.ActiveControl.Name = "cboUser" AndAlso (cboUser.SelectedValue <> -99999 And cboUser.SelectedValue <> Nothing) Then
+                If Me.ActiveControl.Name = "cboUser" AndAlso (cboUser.SelectedValue <> gCnstSelect And cboUser.SelectedValue <> Nothing) Then
 
                     ctrl = cboUser
-                    If cboUser.SelectedValue = -9998 Then
+                    If cboUser.SelectedValue = gCnstCustom Then
                         chkCustomSelectAll.Checked = False
                         ' listCheck runs before contentDelete, so the stored custom staff set is
                         ' read and pre-ticked in the checklist before both stored sets are
@@ -305,7 +305,7 @@ Partial Public Class FrmStateUploadExams
     ''' </summary>
     Private Sub getStaffId()
         cboUser.Tag = ""
-        If cboUser.SelectedValue = -9999 Then
+        If cboUser.SelectedValue = gCnstAll Then
             ' Index 0 is skipped, and items from 1 onward are joined with ", ". For example, Ids
             ' 4, 7 and 9 give "4, 7, 9". The string goes straight into an SQL IN (...) list, so an
             ' empty result would produce "IN ()".
@@ -319,7 +319,7 @@ Partial Public Class FrmStateUploadExams
                 End If
 
             Next
-        ElseIf cboUser.SelectedValue = -9998 Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             cboUser.Tag = customUserId
         Else
             cboUser.Tag = cboUser.SelectedValue
@@ -331,7 +331,7 @@ Partial Public Class FrmStateUploadExams
     ''' </summary>
     Private Sub getCourseId()
         cboCourse.Tag = ""
-        If cboCourse.SelectedValue = -9999 Then
+        If cboCourse.SelectedValue = gCnstAll Then
             For a As Integer = 1 To cboCourse.Items.Count - 1
                 If a = 1 Then
                     Dim cboItem As DataRowView = cboCourse.Items(a)
@@ -341,7 +341,7 @@ Partial Public Class FrmStateUploadExams
                     cboCourse.Tag += ", " & cboItem("Id").ToString
                 End If
             Next
-        ElseIf cboCourse.SelectedValue = -9998 Then
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then
             cboCourse.Tag = customCourseId
 
         Else

@@ -314,7 +314,7 @@ Partial Public Class FrmStateUploadExams
             Else
                 ' With nothing picked, the combo falls back to -9999, which the course query
                 ' treats as no course filter.
-                ctrl.SelectedValue = -9999L
+                ctrl.SelectedValue = gCnstAll
                 If cmbString = clscustomarray.Staff Then
                     clscustomarray.contentDelete(clscustomarray.Staff)
                     getStaffId()
@@ -333,7 +333,7 @@ Partial Public Class FrmStateUploadExams
             If chkCustomSelectAll.Checked Then
                 ' -9998 marks a custom multi-selection. The course query then reads the course ids
                 ' from cboCourse.Tag.
-                ctrl.SelectedValue = -9998L
+                ctrl.SelectedValue = gCnstCustom
                 If cmbString = clscustomarray.Staff Then
                     getStaffId()
                     If cboUser.Items.Count > 2 Then
@@ -386,7 +386,7 @@ Partial Public Class FrmStateUploadExams
                     clscustomarray.contentDelete(clscustomarray.Course)
                 End If
             End If
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
         chkCustomSelectAll.Checked = False
     End Sub
@@ -460,8 +460,8 @@ Partial Public Class FrmStateUploadExams
         Dim strQuery As String
         ' -9999 loads the whole division, -9998 loads the courses listed in cboCourse.Tag, and any
         ' other value loads that single course.
-        If cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue <> -9998L Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue <> gCnstCustom Then
                 ' The empty columns are placeholders so the table has the full mark-entry layout
                 ' before scores are merged in.
                 strQuery = "Select ClassNo, AdmissionNo, Name,AdmissionNoActual,'' AS Attendance,'' AS Mark,'' AS Percentage,'' AS Grade,'' AS GradeId,'' AS Description,'' AS TrialEntryDetId FROM Students  WHERE Students.CourseID=" & cboCourse.SelectedValue & " AND Students.DivisionID=" & divId & ""
@@ -551,11 +551,11 @@ Partial Public Class FrmStateUploadExams
     Private Function isValidCancel() As Object
         ' -99999 is the placeholder for no part or term here, which differs from the -9999 and
         ' -9998 values used by the custom combos.
-        If cboPart.SelectedValue = -99999L Then
+        If cboPart.SelectedValue = gCnstSelect Then
             uMsgI(" Select Part")
             cboPart.Focus()
             isValidCancel = False
-        ElseIf cboTerm.SelectedValue = -99999L Then
+        ElseIf cboTerm.SelectedValue = gCnstSelect Then
             uMsgI(" Select Term")
             cboTerm.Focus()
             isValidCancel = False

@@ -233,13 +233,13 @@ Partial Public Class FrmStateUploadExams
         ' With -9999 selected no user filter is applied; -9998 filters on the id list held in
         ' cboUser.Tag, which must be a comma-separated list valid inside IN (...); any other value
         ' filters on that single user id.
-        If cboUser.SelectedValue = -9999 Then
+        If cboUser.SelectedValue = gCnstAll Then
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", "TabUserPowerSettings INNER JOIN (Courses INNER JOIN TabCourseSubject ON Courses.CourseID = TabCourseSubject.CourseID) ON TabUserPowerSettings.TabCourseSubjectId = TabCourseSubject.TabcourseSubjectId
                         WHERE  Courses.IsInsertedTELVILIOOnline Is Not Null", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
             ' This query must stay in step with the combo query above so dtCourse holds the same
             ' courses as cboCourse.
             strQuery = " SELECT  DISTINCT Courses.CourseID as Id,Description   FROM TabUserPowerSettings INNER JOIN (Courses INNER JOIN TabCourseSubject ON Courses.CourseID = TabCourseSubject.CourseID) ON TabUserPowerSettings.TabCourseSubjectId = TabCourseSubject.TabcourseSubjectId  WHERE  Courses.IsInsertedTELVILIOOnline Is Not Null"
-        ElseIf cboUser.SelectedValue = -9998 Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", "TabUserPowerSettings INNER JOIN (Courses INNER JOIN TabCourseSubject ON Courses.CourseID = TabCourseSubject.CourseID) ON TabUserPowerSettings.TabCourseSubjectId = TabCourseSubject.TabcourseSubjectId
                         WHERE  Courses.IsInsertedTELVILIOOnline Is Not Null AND TabUserPowerSettings.UserId IN (" & cboUser.Tag & ")", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
             strQuery = "SELECT  DISTINCT Courses.CourseID as Id,Description  FROM TabUserPowerSettings INNER JOIN (Courses INNER JOIN TabCourseSubject ON Courses.CourseID = TabCourseSubject.CourseID) ON TabUserPowerSettings.TabCourseSubjectId = TabCourseSubject.TabcourseSubjectId  WHERE  Courses.IsInsertedTELVILIOOnline Is Not Null AND TabUserPowerSettings.UserId IN (" & cboUser.Tag & ")"

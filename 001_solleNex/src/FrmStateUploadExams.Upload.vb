@@ -244,8 +244,8 @@ Partial Public Class FrmStateUploadExams
     Private Sub getMarkEntryDetails(ByVal divId As Long, ByVal courseSubId As Long, ByVal tranObj As OleDb.OleDbTransaction, ByVal SubjectId As Long)
         Dim strQuery As String
 
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue <> -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue <> gCnstCustom Then
                 strQuery = "Select ClassNo, AdmissionNo, Name,AdmissionNoActual,'' AS Attendance,'' AS Mark,'' AS Percentage,'' AS Grade,'' AS GradeId,'' AS Description,'' AS TrialEntryDetId FROM Students  WHERE Students.CourseID=" & cboCourse.SelectedValue & " AND Students.DivisionID=" & divId & ""
             Else
                 strQuery = "Select ClassNo, AdmissionNo, Name,AdmissionNoActual,'' AS Attendance,'' AS Mark,'' AS Percentage,'' AS Grade,'' AS GradeId,'' AS Description,'' AS TrialEntryDetId FROM Students  WHERE Students.CourseID IN (" & cboCourse.Tag & ") AND Students.DivisionID=" & divId & ""

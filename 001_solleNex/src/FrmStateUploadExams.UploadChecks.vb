@@ -69,9 +69,9 @@ Partial Public Class FrmStateUploadExams
 
                     ' -99999 is the "not selected" entry and is ignored. -9998 opens the custom
                     ' multi-select panel instead of loading data.
-                    If cboCourse.SelectedValue <> -99999L And cboCourse.SelectedValue <> Nothing Then
+                    If cboCourse.SelectedValue <> gCnstSelect And cboCourse.SelectedValue <> Nothing Then
                         ctrl = cboCourse
-                        If cboCourse.SelectedValue = -9998L Then    'If Custom Course is Selected Then
+                        If cboCourse.SelectedValue = gCnstCustom Then    'If Custom Course is Selected Then
                             chkCustomSelectAll.Checked = False     'Standard Checked is False for Starting
                             listCheck(clscustomarray.Course, cboCourse)
                             showSelectCustom(cboCourse)
@@ -129,11 +129,11 @@ Partial Public Class FrmStateUploadExams
         ElseIf strBucketName = "" Then
             uMsgI("Set telviLio Bucket Name ")
             Return False
-        ElseIf cboPart.SelectedValue = -99999L Then
+        ElseIf cboPart.SelectedValue = gCnstSelect Then
             uMsgI(" Select Part")
             cboPart.Focus()
             Return False
-        ElseIf cboTerm.SelectedValue = -99999L Then
+        ElseIf cboTerm.SelectedValue = gCnstSelect Then
             uMsgI(" Select Evaluation")
             cboTerm.Focus()
             Return False
@@ -144,12 +144,12 @@ Partial Public Class FrmStateUploadExams
     Private Sub getDivisionId()
         Dim strSQL As String
         Dim dtTemp As New DataTable
-        If cboCourse.SelectedValue = -9998L Then            'Combo Course Custom
+        If cboCourse.SelectedValue = gCnstCustom Then            'Combo Course Custom
             ' Custom course selection reads the course ids from cboCourse.Tag as a comma list.
             ' -9999 below leaves courses unfiltered.
             strSQL = "SELECT DISTINCT Divisions.Description, Divisions.DivisionID
                         FROM (Divisions INNER JOIN TabUserPowerSettings ON Divisions.DivisionID = TabUserPowerSettings.DivisionId) INNER JOIN TabCourseSubject ON Divisions.CourseID = TabCourseSubject.CourseID WHERE " & "Divisions.CourseID IN (" & cboCourse.Tag & ")"
-        ElseIf cboCourse.SelectedValue = -9999L Then        'Combo Course NIL 
+        ElseIf cboCourse.SelectedValue = gCnstAll Then        'Combo Course NIL 
             strSQL = "SELECT DISTINCT Divisions.Description, Divisions.DivisionID
                       FROM (Divisions INNER JOIN TabUserPowerSettings ON Divisions.DivisionID = TabUserPowerSettings.DivisionId) INNER JOIN TabCourseSubject ON Divisions.CourseID = TabCourseSubject.CourseID"
         Else
@@ -182,8 +182,8 @@ Partial Public Class FrmStateUploadExams
         isStudentsUploded = True
 
         Dim strSQL As String
-        If cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue = -9998L Then            'Combo Course Custom
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then            'Combo Course Custom
                 strSQL = "SELECT AdmissionNo FROM Students WHERE " & "CourseId IN (" & cboCourse.Tag & ") AND DivisionID IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = False"
             Else
                 strSQL = "SELECT AdmissionNo FROM Students WHERE " & "CourseId =" & cboCourse.SelectedValue & " AND DivisionID IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = False"
@@ -238,27 +238,27 @@ Partial Public Class FrmStateUploadExams
         ' -9999 means no user filter. -9998 means a custom selection whose ids are held in Tag as
         ' a comma list, e.g. Tag "4,7" gives "UserId IN (4,7)". Any other value filters on that
         ' single user id.
-        If cboUser.SelectedValue <> -9999L Then
-            If cboUser.SelectedValue = -9998L Then
+        If cboUser.SelectedValue <> gCnstAll Then
+            If cboUser.SelectedValue = gCnstCustom Then
                 strCondition = strCondition & " AND " & "TabUserPowerSettings.UserId IN (" & cboUser.Tag & ")"
             Else
                 strCondition = strCondition & " AND " & "TabUserPowerSettings.UserId =" & cboUser.SelectedValue
             End If
         End If
-        If cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue = -9998L Then            'Combo Course Custom
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then            'Combo Course Custom
                 strCondition = strCondition & " AND " & "TabCourseSubject.CourseID IN (" & cboCourse.Tag & ")"
             Else
                 strCondition = strCondition & " AND " & "TabCourseSubject.CourseID =" & cboCourse.SelectedValue
             End If
         End If
-        If cboPart.SelectedValue <> -99999L Then
+        If cboPart.SelectedValue <> gCnstSelect Then
             strCondition = strCondition & " AND " & "((TabCourseSubject.PartId)= " & cboPart.SelectedValue & " )"
         End If
         ' Part 3 skips the evaluation filter because the part 3 query joins no Evaluation table,
         ' so a condition on Evaluation.EvaluationId would not resolve.
         If Not (PartId = 3) Then
-            If cboTerm.SelectedValue <> -99999L Then
+            If cboTerm.SelectedValue <> gCnstSelect Then
                 strCondition = strCondition & " AND " & "((Evaluation.EvaluationId)= " & cboTerm.SelectedValue & " )"
             End If
         End If
@@ -284,25 +284,25 @@ Partial Public Class FrmStateUploadExams
         End If
 
         If PartId = 1 Then
-            If cboUser.SelectedValue <> -9999L Then
-                If cboUser.SelectedValue = -9998L Then 'Combo User Custom
+            If cboUser.SelectedValue <> gCnstAll Then
+                If cboUser.SelectedValue = gCnstCustom Then 'Combo User Custom
                     strCondition3 = strCondition3 & " AND " & "TabUserPowerSettings.UserId IN (" & cboUser.Tag & ")"
                 Else
                     strCondition3 = strCondition3 & " AND " & "TabUserPowerSettings.UserId =" & cboUser.SelectedValue
                 End If
             End If
-            If cboCourse.SelectedValue <> -9999L Then
-                If cboCourse.SelectedValue = -9998L Then   'Combo Course Custom
+            If cboCourse.SelectedValue <> gCnstAll Then
+                If cboCourse.SelectedValue = gCnstCustom Then   'Combo Course Custom
                     strCondition3 = strCondition3 & " AND " & "TabCourseSubject.CourseID IN (" & cboCourse.Tag & ")"
                 Else
                     strCondition3 = strCondition3 & " AND " & "TabCourseSubject.CourseID =" & cboCourse.SelectedValue
                 End If
             End If
-            If cboPart.SelectedValue <> -99999L Then
+            If cboPart.SelectedValue <> gCnstSelect Then
                 strCondition3 = strCondition3 & " AND " & "((TabCourseSubject.PartId)= " & cboPart.SelectedValue & " )"
             End If
 
-            If cboTerm.SelectedValue <> -99999L Then
+            If cboTerm.SelectedValue <> gCnstSelect Then
                 strCondition3 = strCondition3 & " AND " & "((Evaluation.EvaluationId)= " & cboTerm.SelectedValue & " )"
             End If
             ' For part 1 this second query adds the sub-subject rows, with maxima from

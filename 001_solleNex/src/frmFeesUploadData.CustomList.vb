@@ -29,7 +29,7 @@ Partial Public Class frmFeesUploadData
                     getDivisionId() 'call getDivisionId
                 End If
             Else
-                ctrl.SelectedValue = -9999L
+                ctrl.SelectedValue = gCnstAll
                 If cmbString = clscustomarray.Section Then
                     contentDelete(clscustomarray.Section) 'call contentDelete
                     getSectionId() 'call getSectionId
@@ -46,7 +46,7 @@ Partial Public Class frmFeesUploadData
             ' Select-all is applied after the branches above, so its -9998 value takes the place
             ' of any value they set.
             If chkCustomSelectAll.Checked = True Then
-                ctrl.SelectedValue = -9998L
+                ctrl.SelectedValue = gCnstCustom
                 If cmbString = clscustomarray.Section Then
                     getCourseId() 'call getCourseId
                     fillCourse()
@@ -162,7 +162,7 @@ Partial Public Class frmFeesUploadData
                     contentDelete(clscustomarray.Division)
                 End If
             End If
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
         ' chkLod is normally 0 here, so this also unchecks every list item before the panel is
         ' used again.

@@ -173,10 +173,10 @@ Partial Public Class frmFeesUploadData
             If IsNothing(Me.ActiveControl) = False Then
                 ' A value of -99999, or no value, leaves the filters alone. headerchkBox is still
                 ' cleared below.
-                If Me.ActiveControl.Name = "cboSection" AndAlso (cboSection.SelectedValue <> -99999 And cboSection.SelectedValue <> Nothing) Then
+                If Me.ActiveControl.Name = "cboSection" AndAlso (cboSection.SelectedValue <> gCnstSelect And cboSection.SelectedValue <> Nothing) Then
                     ctrl = cboSection
                     ' -9998 opens the custom checklist instead of applying a filter.
-                    If cboSection.SelectedValue = -9998 Then
+                    If cboSection.SelectedValue = gCnstCustom Then
                         chkCustomSelectAll.Checked = False
                         listCheck(clscustomarray.Section, cboSection)
                         showSelectCustom(cboSection)
@@ -218,9 +218,9 @@ Partial Public Class frmFeesUploadData
     Private Sub cboDivision_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboDivision.SelectedIndexChanged
         Try
             If IsNothing(Me.ActiveControl) = False Then
-                If Me.ActiveControl.Name = "cboDivision" AndAlso (cboDivision.SelectedValue <> -99999 And cboDivision.SelectedValue <> Nothing) Then
+                If Me.ActiveControl.Name = "cboDivision" AndAlso (cboDivision.SelectedValue <> gCnstSelect And cboDivision.SelectedValue <> Nothing) Then
                     ctrl = cboDivision
-                    If cboDivision.SelectedValue = -9998 Then
+                    If cboDivision.SelectedValue = gCnstCustom Then
                         chkCustomSelectAll.Checked = False
                         listCheck(clscustomarray.Division, cboDivision)
                         showSelectCustom(cboDivision)
@@ -286,9 +286,9 @@ Partial Public Class frmFeesUploadData
         Try
             If IsNothing(Me.ActiveControl) = False Then
                 If Me.ActiveControl.Name = "cboCourse" Then
-                    If cboCourse.SelectedValue <> -99999 And cboCourse.SelectedValue <> Nothing Then
+                    If cboCourse.SelectedValue <> gCnstSelect And cboCourse.SelectedValue <> Nothing Then
                         ctrl = cboCourse
-                        If cboCourse.SelectedValue = -9998 Then
+                        If cboCourse.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Course, cboCourse)
                             showSelectCustom(cboCourse)
@@ -323,7 +323,7 @@ Partial Public Class frmFeesUploadData
         ' For -9999, Tag becomes every Id from item 1 on, joined with ", ". Item 0 is skipped.
         ' Example: Ids x, 3, 5, 8 give "3, 5, 8". With one item the loop does not run and Tag
         ' stays "".
-        If cboCourse.SelectedValue = -9999 Then
+        If cboCourse.SelectedValue = gCnstAll Then
             For i = 1 To cboCourse.Items.Count - 1
                 If i = 1 Then
                     drv = cboCourse.Items(i)
@@ -333,7 +333,7 @@ Partial Public Class frmFeesUploadData
                     cboCourse.Tag += ", " & drv("Id").ToString
                 End If
             Next
-        ElseIf cboCourse.SelectedValue = -9998 Then
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then
             ' The custom list is joined with "," and no space, unlike the -9999 branch.
             cboCourse.Tag = customCourseId
         Else
@@ -344,7 +344,7 @@ Partial Public Class frmFeesUploadData
         Dim drv As DataRowView
         Dim i As Integer
         cboSection.Tag = ""
-        If cboSection.SelectedValue = -9999 Then
+        If cboSection.SelectedValue = gCnstAll Then
             For i = 1 To cboSection.Items.Count - 1
                 If i = 1 Then
                     drv = cboSection.Items(i)
@@ -354,7 +354,7 @@ Partial Public Class frmFeesUploadData
                     cboSection.Tag += ", " & drv("Id").ToString
                 End If
             Next
-        ElseIf cboSection.SelectedValue = -9998 Then
+        ElseIf cboSection.SelectedValue = gCnstCustom Then
             cboSection.Tag = customSectionId
         Else
             cboSection.Tag = cboSection.SelectedValue
@@ -364,7 +364,7 @@ Partial Public Class frmFeesUploadData
         Dim drv As DataRowView
         Dim i As Integer
         cboDivision.Tag = ""
-        If cboDivision.SelectedValue = -9999 Then
+        If cboDivision.SelectedValue = gCnstAll Then
             For i = 1 To cboDivision.Items.Count - 1
                 If i = 1 Then
                     drv = cboDivision.Items(i)
@@ -374,7 +374,7 @@ Partial Public Class frmFeesUploadData
                     cboDivision.Tag += ", " & drv("Id").ToString
                 End If
             Next
-        ElseIf cboDivision.SelectedValue = -9998 Then
+        ElseIf cboDivision.SelectedValue = gCnstCustom Then
             cboDivision.Tag = customDivisionId
         Else
             cboDivision.Tag = cboDivision.SelectedValue

@@ -205,7 +205,7 @@ Partial Public Class frmFeesUploadData
             headerchkBox.Visible = False
         End If
         cboSection.DataSource = Nothing
-        cboSection.SelectedItem = -9999L
+        cboSection.SelectedItem = gCnstAll
         cboSection.Tag = ""
         ucboFillBySort("SectionID", "Description", "Sections", cboSection, conSchool, True, True, False, False, False, "2", "Asc", "SlOrder", Nothing)
 
@@ -218,7 +218,7 @@ Partial Public Class frmFeesUploadData
         ' Rebuilds courses, and through fillCourse the divisions, from the section value now
         ' selected.
         fillCourse()
-        cboCourse.SelectedValue = -9999L
+        cboCourse.SelectedValue = gCnstAll
         cboCourse.Tag = ""
 
     End Sub
@@ -238,8 +238,8 @@ Partial Public Class frmFeesUploadData
 
         ' -9999 loads every course. -9998 puts cboSection.Tag inside IN, so Tag must then hold a
         ' comma list of at least one section id.
-        If cboSection.SelectedValue <> -9999 Then
-            If cboSection.SelectedValue = -9998 Then
+        If cboSection.SelectedValue <> gCnstAll Then
+            If cboSection.SelectedValue = gCnstCustom Then
                 ucboFillBySort("CourseID", "Description", "Courses where SectionID IN (" & cboSection.Tag & ")", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
             Else
                 ucboFillBySort("CourseID", "Description", "Courses where SectionID =" & cboSection.SelectedValue, cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
@@ -253,8 +253,8 @@ Partial Public Class frmFeesUploadData
     Private Sub fillDivision()
         cboDivision.DataSource = Nothing
         cboDivision.Items.Clear()
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue = -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DivisionID", "Description", "Divisions WHERE CourseID IN (" & cboCourse.Tag & ")", cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
             Else
                 ucboFillBySort("DivisionID", "Description", "Divisions WHERE CourseID = " & cboCourse.SelectedValue, cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
@@ -262,8 +262,8 @@ Partial Public Class frmFeesUploadData
         Else
             ' With course at -9999, divisions are narrowed through their course's SectionID
             ' instead.
-            If cboSection.SelectedValue <> -9999 Then
-                If cboSection.SelectedValue = -9998 Then
+            If cboSection.SelectedValue <> gCnstAll Then
+                If cboSection.SelectedValue = gCnstCustom Then
                     ucboFillBySort("DivisionID", "Divisions.Description", "Divisions INNER JOIN Courses ON Divisions.CourseID = Courses.CourseID WHERE SectionID IN (" & cboSection.Tag & ")", cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
                 Else
                     ucboFillBySort("DivisionID", "Divisions.Description", "Divisions INNER JOIN Courses ON Divisions.CourseID = Courses.CourseID WHERE SectionID = " & cboSection.SelectedValue, cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)

@@ -232,16 +232,16 @@ Partial Public Class frmFeesUploadData
                     ' -9999 adds no course filter. -9998 takes the ids from cboCourse.Tag, which
                     ' must hold a list valid inside IN ( ). Any other value is used as a single
                     ' CourseID. The division filter below follows the same rule.
-                    If cboCourse.SelectedValue <> -9999 Then
-                        If cboCourse.SelectedValue = -9998 Then
+                    If cboCourse.SelectedValue <> gCnstAll Then
+                        If cboCourse.SelectedValue = gCnstCustom Then
                             commonWhereString = commonWhereString & " AND unFeesSchedule.CourseID IN (" & cboCourse.Tag & ")"
                         Else
                             commonWhereString = commonWhereString & " AND unFeesSchedule.CourseID =" & cboCourse.SelectedValue
                         End If
 
                     End If
-                    If cboDivision.SelectedValue <> -9999 Then
-                        If cboDivision.SelectedValue = -9998 Then
+                    If cboDivision.SelectedValue <> gCnstAll Then
+                        If cboDivision.SelectedValue = gCnstCustom Then
                             commonWhereString = commonWhereString & " AND Students.DivisionID IN (" & cboDivision.Tag & ")"
                         Else
                             commonWhereString = commonWhereString & " AND Students.DivisionID =" & cboDivision.SelectedValue
@@ -294,16 +294,16 @@ Partial Public Class frmFeesUploadData
                     commonWhereString = ""
                     commonWhereString = " Where 1=1 "
 
-                    If cboCourse.SelectedValue <> -9999 Then
-                        If cboCourse.SelectedValue = -9998 Then
+                    If cboCourse.SelectedValue <> gCnstAll Then
+                        If cboCourse.SelectedValue = gCnstCustom Then
                             commonWhereString = commonWhereString & " AND Students.CourseID IN (" & cboCourse.Tag & ")"
                         Else
                             commonWhereString = commonWhereString & " AND Students.CourseID =" & cboCourse.SelectedValue
                         End If
 
                     End If
-                    If cboDivision.SelectedValue <> -9999 Then
-                        If cboDivision.SelectedValue = -9998 Then
+                    If cboDivision.SelectedValue <> gCnstAll Then
+                        If cboDivision.SelectedValue = gCnstCustom Then
                             commonWhereString = commonWhereString & " AND Students.DivisionID IN (" & cboDivision.Tag & ")"
                         Else
                             commonWhereString = commonWhereString & " AND Students.DivisionID =" & cboDivision.SelectedValue
@@ -398,16 +398,16 @@ Partial Public Class frmFeesUploadData
             Else
                 ' Without section-wise mapping no section filter is applied. The fine and bus
                 ' checks below only need one flagged mapping row of any section.
-                If cboCourse.SelectedValue <> -9999 Then
-                    If cboCourse.SelectedValue = -9998 Then
+                If cboCourse.SelectedValue <> gCnstAll Then
+                    If cboCourse.SelectedValue = gCnstCustom Then
                         commonWhereString = commonWhereString & " AND unFeesSchedule.CourseID IN (" & cboCourse.Tag & ")"
                     Else
                         commonWhereString = commonWhereString & " AND unFeesSchedule.CourseID =" & cboCourse.SelectedValue
                     End If
 
                 End If
-                If cboDivision.SelectedValue <> -9999 Then
-                    If cboDivision.SelectedValue = -9998 Then
+                If cboDivision.SelectedValue <> gCnstAll Then
+                    If cboDivision.SelectedValue = gCnstCustom Then
                         commonWhereString = commonWhereString & " AND Students.DivisionID IN (" & cboDivision.Tag & ")"
                     Else
                         commonWhereString = commonWhereString & " AND Students.DivisionID =" & cboDivision.SelectedValue
@@ -450,16 +450,16 @@ Partial Public Class frmFeesUploadData
                 commonWhereString = ""
                 commonWhereString = " Where 1=1 "
 
-                If cboCourse.SelectedValue <> -9999 Then
-                    If cboCourse.SelectedValue = -9998 Then
+                If cboCourse.SelectedValue <> gCnstAll Then
+                    If cboCourse.SelectedValue = gCnstCustom Then
                         commonWhereString = commonWhereString & " AND Students.CourseID IN (" & cboCourse.Tag & ")"
                     Else
                         commonWhereString = commonWhereString & " AND Students.CourseID =" & cboCourse.SelectedValue
                     End If
 
                 End If
-                If cboDivision.SelectedValue <> -9999 Then
-                    If cboDivision.SelectedValue = -9998 Then
+                If cboDivision.SelectedValue <> gCnstAll Then
+                    If cboDivision.SelectedValue = gCnstCustom Then
                         commonWhereString = commonWhereString & " AND Students.DivisionID IN (" & cboDivision.Tag & ")"
                     Else
                         commonWhereString = commonWhereString & " AND Students.DivisionID =" & cboDivision.SelectedValue

@@ -106,11 +106,11 @@ Partial Public Class frmSchoolUploadData
             ' A new upload looks for students with no IsInsertedTELVILIOOnline value. A re-upload looks
             ' for students that have one. Both skip rows whose TerminationStatus is not 0.
             If rbtNewUpload.Checked = True Then
-                If cboCourse.SelectedValue <> -9999L Then
+                If cboCourse.SelectedValue <> gCnstAll Then
 
                     ' -9998 filters on the course ids held in cboCourse.Tag. -9999 drops the
                     ' course filter.
-                    If cboCourse.SelectedValue = -9998L Then
+                    If cboCourse.SelectedValue = gCnstCustom Then
 
                         strCmd = "SELECT AdmissionNo FROM Students WHERE " &
                         "CourseId IN (" & cboCourse.Tag & ") AND " &
@@ -133,9 +133,9 @@ Partial Public Class frmSchoolUploadData
             End If
 
             If rbtReupload.Checked = True Then
-                If cboCourse.SelectedValue <> -9999L Then
+                If cboCourse.SelectedValue <> gCnstAll Then
 
-                    If cboCourse.SelectedValue = -9998L Then
+                    If cboCourse.SelectedValue = gCnstCustom Then
 
                         strCmd = "SELECT AdmissionNo FROM Students WHERE " &
                         "CourseId IN (" & cboCourse.Tag & ") AND " &

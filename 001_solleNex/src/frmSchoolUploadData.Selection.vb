@@ -28,7 +28,7 @@ Partial Public Class frmSchoolUploadData
                     getDivisionId()
                 End If
             Else
-                ctrl.SelectedValue = -9999L
+                ctrl.SelectedValue = gCnstAll
                 If cmbString = clscustomarray.Section Then
                     contentDelete(clscustomarray.Section)
                     getSectionId()
@@ -45,7 +45,7 @@ Partial Public Class frmSchoolUploadData
             ' Select-all overrides the branch above. The combo is set to -9998 and the Tag is
             ' rebuilt from the stored custom Ids.
             If chkCustomSelectAll.Checked = True Then
-                ctrl.SelectedValue = -9998L
+                ctrl.SelectedValue = gCnstCustom
                 If cmbString = clscustomarray.Section Then
                     getSectionId()
                     fillCourse()
@@ -79,9 +79,9 @@ Partial Public Class frmSchoolUploadData
                 If Me.ActiveControl.Name = "cboCourse" Then
                     ' With late binding, Nothing compares as zero, so a SelectedValue of 0 also
                     ' fails this test. VB's And evaluates both sides.
-                    If cboCourse.SelectedValue <> -99999L And cboCourse.SelectedValue <> Nothing Then
+                    If cboCourse.SelectedValue <> gCnstSelect And cboCourse.SelectedValue <> Nothing Then
                         ctrl = cboCourse
-                        If cboCourse.SelectedValue = -9998L Then
+                        If cboCourse.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Course, cboCourse)
                             showSelectCustom(cboCourse)
@@ -123,9 +123,9 @@ Partial Public Class frmSchoolUploadData
         Try
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = "cboDivision" Then
-                    If cboDivision.SelectedValue <> -99999L And cboDivision.SelectedValue <> Nothing Then
+                    If cboDivision.SelectedValue <> gCnstSelect And cboDivision.SelectedValue <> Nothing Then
                         ctrl = cboDivision
-                        If cboDivision.SelectedValue = -9998L Then
+                        If cboDivision.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Division, cboDivision)
                             showSelectCustom(cboDivision)
@@ -230,7 +230,7 @@ Partial Public Class frmSchoolUploadData
     ''' </summary>
     Private Sub getCourseId()
         cboCourse.Tag = ""
-        If cboCourse.SelectedValue = -9999L Then
+        If cboCourse.SelectedValue = gCnstAll Then
             ' Starts at item 1, so item 0 is never included.
             For i = 1 To cboCourse.Items.Count - 1
                 If i = 1 Then
@@ -243,7 +243,7 @@ Partial Public Class frmSchoolUploadData
                     cboCourse.Tag += ", " & rowView.Item("Id").ToString
                 End If
             Next
-        ElseIf cboCourse.SelectedValue = -9998L Then
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then
             cboCourse.Tag = customCourseId
         Else
             cboCourse.Tag = cboCourse.SelectedValue
@@ -255,7 +255,7 @@ Partial Public Class frmSchoolUploadData
     ''' </summary>
     Private Sub getSectionId()
         cboSection.Tag = ""
-        If cboSection.SelectedValue = -9999L Then
+        If cboSection.SelectedValue = gCnstAll Then
             For i = 1 To cboSection.Items.Count - 1
                 If i = 1 Then
                     Dim rowView As System.Data.DataRowView
@@ -267,7 +267,7 @@ Partial Public Class frmSchoolUploadData
                     cboSection.Tag += ", " & rowView.Item("Id").ToString
                 End If
             Next
-        ElseIf cboSection.SelectedValue = -9998L Then
+        ElseIf cboSection.SelectedValue = gCnstCustom Then
             cboSection.Tag = customSectionId
         Else
             cboSection.Tag = cboSection.SelectedValue
@@ -289,27 +289,27 @@ Partial Public Class frmSchoolUploadData
         Else
             ' With no custom rows at all, the combo is reset first, so the check below finds -9999
             ' and calls contentDelete.
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
         ' When no custom entry exists for this combo, it returns to -9999. Otherwise it keeps
         ' -9998 and its earlier custom set.
         If flag = 0 Then
             ctrl.Focus()
             If cmbString = clscustomarray.Section Then
-                If ctrl.SelectedValue = -9999L Then
+                If ctrl.SelectedValue = gCnstAll Then
                     contentDelete(clscustomarray.Section)
                 End If
             ElseIf cmbString = clscustomarray.Course Then
-                If ctrl.SelectedValue = -9999L Then
+                If ctrl.SelectedValue = gCnstAll Then
                     contentDelete(clscustomarray.Course)
                 End If
 
             ElseIf cmbString = clscustomarray.Division Then
-                If ctrl.SelectedValue = -9999L Then
+                If ctrl.SelectedValue = gCnstAll Then
                     contentDelete(clscustomarray.Division)
                 End If
             End If
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
         controlChange()
         chkCustomSelectAll.Checked = False
@@ -320,7 +320,7 @@ Partial Public Class frmSchoolUploadData
     ''' </summary>
     Private Sub getDivisionId()
         cboDivision.Tag = ""
-        If cboDivision.SelectedValue = -9999L Then
+        If cboDivision.SelectedValue = gCnstAll Then
             For i = 1 To cboDivision.Items.Count - 1
                 If i = 1 Then
                     Dim rowView As System.Data.DataRowView
@@ -332,7 +332,7 @@ Partial Public Class frmSchoolUploadData
                     cboDivision.Tag += ", " & rowView.Item("Id").ToString
                 End If
             Next
-        ElseIf cboDivision.SelectedValue = -9998L Then
+        ElseIf cboDivision.SelectedValue = gCnstCustom Then
             cboDivision.Tag = customDivisionId
         Else
             cboDivision.Tag = cboDivision.SelectedValue

@@ -349,19 +349,19 @@ Partial Public Class frmSchoolUploadData
                     contentDelete(clscustomarray.Section)
                     contentDelete(clscustomarray.Course)
                     contentDelete(clscustomarray.Division)
-                    If ActiveControl.Name = "rbtStaffs" And cboSection.SelectedValue <> -9998 Then
+                    If ActiveControl.Name = "rbtStaffs" And cboSection.SelectedValue <> gCnstCustom Then
                         setCombo()
                     End If
                     ' With the value that opens the custom list, the combo is rebuilt only if the
                     ' section combo has not been changed since the last switch. cboSection sets
                     ' selectedIndex to 1, and it is reset to 0 below.
-                    If ActiveControl.Name = "rbtStaffs" And cboSection.SelectedValue = -9998 And selectedIndex = 0 Then
+                    If ActiveControl.Name = "rbtStaffs" And cboSection.SelectedValue = gCnstCustom And selectedIndex = 0 Then
                         setCombo()
                     End If
                     controlChange()
                     If rbtReupload.Checked = False Then
                         rbtNewUpload.Checked = True
-                    ElseIf cboSection.SelectedValue = -9999 Then
+                    ElseIf cboSection.SelectedValue = gCnstAll Then
                         rbtNewUpload.Checked = True
                     Else
                         rbtNewUpload.Checked = False
@@ -390,10 +390,10 @@ Partial Public Class frmSchoolUploadData
                     contentDelete(clscustomarray.Course)
                     contentDelete(clscustomarray.Division)
                     controlChange()
-                    If ActiveControl.Name = "rbtSiblings" And cboSection.SelectedValue <> -9998 Then
+                    If ActiveControl.Name = "rbtSiblings" And cboSection.SelectedValue <> gCnstCustom Then
                         setCombo()
                     End If
-                    If ActiveControl.Name = "rbtSiblings" And cboSection.SelectedValue = -9998 And selectedIndex = 0 Then
+                    If ActiveControl.Name = "rbtSiblings" And cboSection.SelectedValue = gCnstCustom And selectedIndex = 0 Then
                         setCombo()
                     End If
                     selectedIndex = 0
@@ -413,11 +413,11 @@ Partial Public Class frmSchoolUploadData
                 If ActiveControl.Name = "cboSection" Then
                     chkCustomSelectAll.Checked = False
                     selectedIndex = 1
-                    If cboSection.SelectedValue <> -99999 And cboSection.SelectedValue <> Nothing Then
+                    If cboSection.SelectedValue <> gCnstSelect And cboSection.SelectedValue <> Nothing Then
                         ctrl = cboSection
                         ' This value opens the custom checklist panel instead of filling the
                         ' dependent combos.
-                        If cboSection.SelectedValue = -9998 Then
+                        If cboSection.SelectedValue = gCnstCustom Then
                             listCheck(clscustomarray.Section, cboSection)
                             showSelectCustom(cboSection)
                             cmbString = clscustomarray.Section

@@ -18,8 +18,8 @@ Partial Public Class frmSchoolUploadData
 
         ' A selected value of -9999 adds no section condition. A value of -9998 filters by the
         ' comma list held in the combo's Tag.
-        If cboSection.SelectedValue <> -9999 Then
-            If cboSection.SelectedValue = -9998 Then
+        If cboSection.SelectedValue <> gCnstAll Then
+            If cboSection.SelectedValue = gCnstCustom Then
                 strQry &= " AND Staffs.SectionID IN (" & cboSection.Tag & ")"
 
             Else
@@ -98,30 +98,30 @@ Partial Public Class frmSchoolUploadData
                         " INNER JOIN Students As Students_1 On StudentRelatives.RelativeAdmissionNo = Students_1.AdmissionNo) " &
                         " LEFT JOIN Divisions On Students.DivisionID = Divisions.DivisionID) On Courses.CourseID = Students.CourseID where StudentRelatives.relationID = " & gCnstsiblingId & " And Students.IsInsertedTELVILIOOnline Is Not Null And " & " Students_1.IsInsertedTELVILIOOnline Is Not Null"
 
-        If cboSection.SelectedValue <> -9999 Then
-            If cboSection.SelectedValue = -9998 Then
+        If cboSection.SelectedValue <> gCnstAll Then
+            If cboSection.SelectedValue = gCnstCustom Then
                 strQry &= " And Courses.SectionID In (" & cboSection.Tag & ")"
 
             Else
                 strQry &= " And Courses.SectionID = " & cboSection.SelectedValue
             End If
         End If
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue = -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 strQry &= " And Students.CourseID In (" & cboCourse.Tag & ")"
 
             Else
                 strQry &= " And Students.CourseID = " & cboCourse.SelectedValue
             End If
         End If
-        If cboDivision.SelectedValue <> -9999 Then
-            If cboDivision.SelectedValue = -9998 Then
+        If cboDivision.SelectedValue <> gCnstAll Then
+            If cboDivision.SelectedValue = gCnstCustom Then
                 strQry &= " And Students.DivisionId In (" & cboDivision.Tag & ")"
 
-            ElseIf CStr(cboDivision.SelectedValue) = CStr(-9997L) Then
+            ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstBlank) Then
                 strQry &= " And (Students.DivisionId Is Null Or Students.DivisionId = 0)"
 
-            ElseIf CStr(cboDivision.SelectedValue) = CStr(-9996L) Then
+            ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstNonBlank) Then
                 strQry &= " And (Students.DivisionId Is Not Null And Students.DivisionId <> 0)"
 
             Else

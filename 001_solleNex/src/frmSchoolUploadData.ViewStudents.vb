@@ -150,26 +150,26 @@ Partial Public Class frmSchoolUploadData
 
         ' -9999 applies no filter. -9998 uses the combo's Tag as a comma-separated id list, so a
         ' Tag of "3,5,8" gives "IN (3,5,8)".
-        If cboSection.SelectedValue <> -9999L Then
-            If cboSection.SelectedValue = -9998L Then
+        If cboSection.SelectedValue <> gCnstAll Then
+            If cboSection.SelectedValue = gCnstCustom Then
                 strSQL = strSQL & " AND Courses.SectionID IN (" & cboSection.Tag & ")"
             Else
                 strSQL = strSQL & " AND Courses.SectionID = " & cboSection.SelectedValue
             End If
         End If
-        If cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue = -9998L Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 strSQL = strSQL & " AND Students.CourseID IN (" & cboCourse.Tag & ")"
             Else
                 strSQL = strSQL & " AND Students.CourseID = " & cboCourse.SelectedValue
             End If
         End If
-        If cboDivision.SelectedValue <> -9999L Then
-            If cboDivision.SelectedValue = -9998L Then
+        If cboDivision.SelectedValue <> gCnstAll Then
+            If cboDivision.SelectedValue = gCnstCustom Then
                 strSQL = strSQL & " AND Students.DivisionId IN (" & cboDivision.Tag & ")"
-            ElseIf CStr(cboDivision.SelectedValue) = CStr(-9997L) Then
+            ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstBlank) Then
                 strSQL = strSQL & " AND (Students.DivisionId is Null OR Students.DivisionId = 0)"
-            ElseIf CStr(cboDivision.SelectedValue) = CStr(-9996L) Then
+            ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstNonBlank) Then
                 strSQL = strSQL & " AND (Students.DivisionId is not Null AND Students.DivisionId <> 0)"
             Else
                 strSQL = strSQL & " AND Students.DivisionId = " & cboDivision.SelectedValue

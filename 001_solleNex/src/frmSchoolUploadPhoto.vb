@@ -156,13 +156,13 @@ Public Class frmSchoolUploadPhoto
     End Sub
 
     Private Sub setCombo()
-        cboSection.SelectedItem = -9999L
+        cboSection.SelectedItem = gCnstAll
         cboSection.Tag = ""
         cboCourse.DataSource = Nothing
         fillSection()
-        cboCourse.SelectedValue = -9999L
+        cboCourse.SelectedValue = gCnstAll
         cboCourse.Tag = ""
-        cboDivision.SelectedValue = -9999L
+        cboDivision.SelectedValue = gCnstAll
         cboDivision.Tag = ""
 
         ' Staff are filtered by section only, so Course and Division are disabled in staff mode.
@@ -183,8 +183,8 @@ Public Class frmSchoolUploadPhoto
 
         ' The course list follows the section filter: one section, the custom section list in Tag,
         ' or every course.
-        If cboSection.SelectedValue <> -9999L Then
-            If cboSection.SelectedValue = -9998L Then
+        If cboSection.SelectedValue <> gCnstAll Then
+            If cboSection.SelectedValue = gCnstCustom Then
                 ucboFillBySort("CourseID", "Description", "Courses WHERE SectionID IN (" & cboSection.Tag & ")", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
             Else
                 ucboFillBySort("CourseID", "Description", "Courses WHERE SectionID = " & cboSection.SelectedValue, cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
@@ -201,15 +201,15 @@ Public Class frmSchoolUploadPhoto
         cboDivision.Items.Clear()
         ' Divisions follow the course filter when one is set. Otherwise they follow the section
         ' filter through Courses.
-        If cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue = -9998L Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DivisionID", "Description", "Divisions WHERE CourseID IN (" & cboCourse.Tag & ")", cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
             Else
                 ucboFillBySort("DivisionID", "Description", "Divisions WHERE CourseID = " & cboCourse.SelectedValue, cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
             End If
         Else
-            If cboSection.SelectedValue <> -9999L Then
-                If cboSection.SelectedValue = -9998L Then
+            If cboSection.SelectedValue <> gCnstAll Then
+                If cboSection.SelectedValue = gCnstCustom Then
                     ucboFillBySort("DivisionID", "Divisions.Description", "Divisions INNER JOIN Courses ON Divisions.CourseID = Courses.CourseID WHERE SectionID IN (" & cboSection.Tag & ")", cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
                 Else
                     ucboFillBySort("DivisionID", "Divisions.Description", "Divisions INNER JOIN Courses ON Divisions.CourseID = Courses.CourseID WHERE SectionID = " & cboSection.SelectedValue, cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
@@ -366,11 +366,11 @@ Public Class frmSchoolUploadPhoto
             If IsNothing(Me.ActiveControl) = False Then
                 ' Reacts only when the combo itself has focus. Index changes caused by the fill
                 ' routines rebinding DataSource therefore do not run this cascade again.
-                If Me.ActiveControl.Name = "cboSection" AndAlso (cboSection.SelectedValue <> -99999L And cboSection.SelectedValue <> Nothing) Then
+                If Me.ActiveControl.Name = "cboSection" AndAlso (cboSection.SelectedValue <> gCnstSelect And cboSection.SelectedValue <> Nothing) Then
                     ctrl = cboSection
                     ' listCheck runs before contentDelete so the previously stored Ids are ticked
                     ' in the list before the stored rows are removed.
-                    If (cboSection.SelectedValue = -9998L) Then
+                    If (cboSection.SelectedValue = gCnstCustom) Then
                         chkCustomSelectAll.Checked = False
                         listCheck(clscustomarray.Section, cboSection)
                         showSelectCustom(cboSection)
@@ -517,7 +517,7 @@ Public Class frmSchoolUploadPhoto
     ''' </summary>
     Private Sub getSectionId()
         cboSection.Tag = ""
-        If (cboSection.SelectedValue = -9999L) Then
+        If (cboSection.SelectedValue = gCnstAll) Then
             For h As Integer = 1 To cboSection.Items.Count - 1
                 If (h = 1) Then
                     Dim CbRow As System.Data.DataRowView = cboSection.Items(h)
@@ -527,7 +527,7 @@ Public Class frmSchoolUploadPhoto
                     cboSection.Tag += ", " & CbRow("Id").ToString
                 End If
             Next
-        ElseIf (cboSection.SelectedValue = -9998L) Then
+        ElseIf (cboSection.SelectedValue = gCnstCustom) Then
             cboSection.Tag = customSectionId
         Else
             cboSection.Tag = cboSection.SelectedValue
@@ -536,7 +536,7 @@ Public Class frmSchoolUploadPhoto
 
     Private Sub getCourseId()
         cboCourse.Tag = ""
-        If (cboCourse.SelectedValue = -9999L) Then
+        If (cboCourse.SelectedValue = gCnstAll) Then
             For h As Integer = 1 To cboCourse.Items.Count - 1
                 If (h = 1) Then
                     Dim CbRow As System.Data.DataRowView = cboCourse.Items(h)
@@ -546,7 +546,7 @@ Public Class frmSchoolUploadPhoto
                     cboCourse.Tag += ", " & CbRow("Id").ToString
                 End If
             Next
-        ElseIf (cboCourse.SelectedValue = -9998L) Then
+        ElseIf (cboCourse.SelectedValue = gCnstCustom) Then
             cboCourse.Tag = customCourseId
         Else
             cboCourse.Tag = cboCourse.SelectedValue
@@ -556,7 +556,7 @@ Public Class frmSchoolUploadPhoto
 
     Private Sub getDivisionId()
         cboDivision.Tag = ""
-        If (cboDivision.SelectedValue = -9999L) Then
+        If (cboDivision.SelectedValue = gCnstAll) Then
             For h As Integer = 1 To cboDivision.Items.Count - 1
                 If (h = 1) Then
                     Dim CbRow As System.Data.DataRowView = cboDivision.Items(h)
@@ -566,7 +566,7 @@ Public Class frmSchoolUploadPhoto
                     cboDivision.Tag += ", " & CbRow("Id").ToString
                 End If
             Next
-        ElseIf (cboDivision.SelectedValue = -9998L) Then
+        ElseIf (cboDivision.SelectedValue = gCnstCustom) Then
             cboDivision.Tag = customDivisionId
         Else
             cboDivision.Tag = cboDivision.SelectedValue
@@ -747,9 +747,9 @@ Public Class frmSchoolUploadPhoto
         Try
             If IsNothing(Me.ActiveControl) = False Then
                 If Me.ActiveControl.Name = "cboCourse" Then
-                    If cboCourse.SelectedValue <> -99999L And cboCourse.SelectedValue <> Nothing Then
+                    If cboCourse.SelectedValue <> gCnstSelect And cboCourse.SelectedValue <> Nothing Then
                         ctrl = cboCourse
-                        If (cboCourse.SelectedValue = -9998L) Then
+                        If (cboCourse.SelectedValue = gCnstCustom) Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Course, cboCourse)
                             showSelectCustom(cboCourse)
@@ -785,9 +785,9 @@ Public Class frmSchoolUploadPhoto
     Private Sub cboDivision_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboDivision.SelectedIndexChanged
         Try
             If IsNothing(Me.ActiveControl) = False Then
-                If Me.ActiveControl.Name = "cboDivision" AndAlso (cboDivision.SelectedValue <> -99999L And cboDivision.SelectedValue <> Nothing) Then
+                If Me.ActiveControl.Name = "cboDivision" AndAlso (cboDivision.SelectedValue <> gCnstSelect And cboDivision.SelectedValue <> Nothing) Then
                     ctrl = cboDivision
-                    If (cboDivision.SelectedValue = -9998L) Then
+                    If (cboDivision.SelectedValue = gCnstCustom) Then
                         chkCustomSelectAll.Checked = False
                         listCheck(clscustomarray.Division, cboDivision)
                         showSelectCustom(cboDivision)
@@ -840,7 +840,7 @@ Public Class frmSchoolUploadPhoto
                     getDivisionId()
                 End If
             Else
-                ctrl.SelectedValue = -9999L
+                ctrl.SelectedValue = gCnstAll
                 If cmbString = clscustomarray.Section Then
                     contentDelete(clscustomarray.Section)
                     getSectionId()
@@ -857,7 +857,7 @@ Public Class frmSchoolUploadPhoto
             ' With Select All ticked, the combo is set back to -9998 so the stored Id list is
             ' used.
             If chkCustomSelectAll.Checked Then
-                ctrl.SelectedValue = -9998L
+                ctrl.SelectedValue = gCnstCustom
                 If cmbString = clscustomarray.Section Then
                     getCourseId()
                     fillCourse()
@@ -1006,7 +1006,7 @@ Public Class frmSchoolUploadPhoto
                     contentDelete(clscustomarray.Division)
                 End If
             End If
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
         chkCustomSelectAll.Checked = False
     End Sub
@@ -1059,8 +1059,8 @@ Public Class frmSchoolUploadPhoto
         strSql = "SELECT StaffId, Name, ShortName, MobileNo, Email " & _
                 " FROM Staffs where IsInsertedTELVILIOOnline Is Not Null "
 
-        If (cboSection.SelectedValue <> -9999L) Then
-            If (cboSection.SelectedValue = -9998L) Then
+        If (cboSection.SelectedValue <> gCnstAll) Then
+            If (cboSection.SelectedValue = gCnstCustom) Then
                 strSql = strSql & " AND Staffs.SectionID IN (" & cboSection.Tag & ")"
             Else
                 strSql = strSql & " AND Staffs.SectionID = " & cboSection.SelectedValue
@@ -1171,28 +1171,28 @@ Public Class frmSchoolUploadPhoto
             End If
         End If
 
-        If (cboSection.SelectedValue <> -9999L) Then
-            If (cboSection.SelectedValue = -9998L) Then
+        If (cboSection.SelectedValue <> gCnstAll) Then
+            If (cboSection.SelectedValue = gCnstCustom) Then
                 strSql = strSql & " AND Courses.SectionID IN (" & cboSection.Tag & ")"
             Else
                 strSql = strSql & " AND Courses.SectionID = " & cboSection.SelectedValue
             End If
         End If
 
-        If (cboCourse.SelectedValue <> -9999L) Then
-            If (cboCourse.SelectedValue = -9998L) Then
+        If (cboCourse.SelectedValue <> gCnstAll) Then
+            If (cboCourse.SelectedValue = gCnstCustom) Then
                 strSql = strSql & " AND Students.CourseID IN (" & cboCourse.Tag & ")"
             Else
                 strSql = strSql & " AND Students.CourseID = " & cboCourse.SelectedValue
             End If
         End If
 
-        If (cboDivision.SelectedValue <> -9999L) Then
-            If (cboDivision.SelectedValue = -9998L) Then
+        If (cboDivision.SelectedValue <> gCnstAll) Then
+            If (cboDivision.SelectedValue = gCnstCustom) Then
                 strSql = strSql & " AND Students.DivisionId IN (" & cboDivision.Tag & ")"
-            ElseIf CStr(cboDivision.SelectedValue) = CStr(-9997L) Then
+            ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstBlank) Then
                 strSql = strSql & " AND (Students.DivisionId is Null OR Students.DivisionId = 0)"
-            ElseIf CStr(cboDivision.SelectedValue) = CStr(-9996L) Then
+            ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstNonBlank) Then
                 strSql = strSql & " AND (Students.DivisionId is not Null AND Students.DivisionId <> 0)"
             Else
                 strSql = strSql & " AND Students.DivisionId = " & cboDivision.SelectedValue

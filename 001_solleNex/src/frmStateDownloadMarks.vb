@@ -147,10 +147,10 @@ Public Class frmStateDownloadMarks
     Private Sub fillCourse()
         cboCourse.DataSource = Nothing
         cboCourse.Items.Clear()
-        If cboUser.SelectedValue = -9999L Then
+        If cboUser.SelectedValue = gCnstAll Then
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", "TabUserPowerSettings INNER JOIN (Courses INNER JOIN TabCourseSubject ON Courses.CourseID = TabCourseSubject.CourseID) ON TabUserPowerSettings.TabCourseSubjectId = TabCourseSubject.TabcourseSubjectId
                         WHERE  Courses.IsInsertedTELVILIOOnline Is Not Null", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
-        ElseIf cboUser.SelectedValue = -9998L Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", "TabUserPowerSettings INNER JOIN (Courses INNER JOIN TabCourseSubject ON Courses.CourseID = TabCourseSubject.CourseID) ON TabUserPowerSettings.TabCourseSubjectId = TabCourseSubject.TabcourseSubjectId
                         WHERE  Courses.IsInsertedTELVILIOOnline Is Not Null AND TabUserPowerSettings.UserId IN (" & cboUser.Tag & ")", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
 
@@ -167,12 +167,12 @@ Public Class frmStateDownloadMarks
         cboPart.DataSource = Nothing
         cboPart.Items.Clear()
 
-        If cboUser.SelectedValue = -9999L Then
+        If cboUser.SelectedValue = gCnstAll Then
 
-            If cboCourse.SelectedValue = -9999L Then
+            If cboCourse.SelectedValue = gCnstAll Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description", " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                              Where Part.IsInsertedeSSOnline Is Not Null", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
-            ElseIf cboCourse.SelectedValue = -9998L Then
+            ElseIf cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description", " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                             WHERE Part.IsInsertedeSSOnline Is Not Null AND TabCourseSubject.CourseId IN (" & cboCourse.Tag & ")", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
 
@@ -181,14 +181,14 @@ Public Class frmStateDownloadMarks
                             WHERE Part.IsInsertedeSSOnline Is Not Null AND TabCourseSubject.CourseId=" & cboCourse.SelectedValue & "", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
 
             End If
-        ElseIf cboUser.SelectedValue = -9998L Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
 
-            If cboCourse.SelectedValue = -9999L Then
+            If cboCourse.SelectedValue = gCnstAll Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description", " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                              Where Part.IsInsertedeSSOnline Is Not Null and TabUserPowerSettings.UserId In (" & cboUser.Tag & ")", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
 
 
-            ElseIf cboCourse.SelectedValue = -9998L Then
+            ElseIf cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description", " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                             WHERE Part.IsInsertedeSSOnline Is Not Null AND TabUserPowerSettings.UserId In (" & cboUser.Tag & ") And TabCourseSubject.CourseId IN (" & cboCourse.Tag & ")", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
 
@@ -198,12 +198,12 @@ Public Class frmStateDownloadMarks
 
             End If
         Else
-            If cboCourse.SelectedValue = -9999L Then
+            If cboCourse.SelectedValue = gCnstAll Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description", " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                              Where TabUserPowerSettings.UserId= " & cboUser.SelectedValue & " And Part.IsInsertedeSSOnline Is Not Null ", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
 
 
-            ElseIf cboCourse.SelectedValue = -9998L Then
+            ElseIf cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DISTINCT Part.PartId", "Part.Description", " Part INNER JOIN (Courses INNER JOIN (TabCourseSubject INNER JOIN TabUserPowerSettings ON TabCourseSubject.TabcourseSubjectId = TabUserPowerSettings.TabCourseSubjectId) ON Courses.CourseID = TabCourseSubject.CourseID) ON Part.PartId = TabCourseSubject.PartId
                             WHERE Part.IsInsertedeSSOnline Is Not Null  AND TabUserPowerSettings.UserId= " & cboUser.SelectedValue & " And TabUserPowerSettings.UserId In (" & cboUser.Tag & ") And TabCourseSubject.CourseId IN (" & cboCourse.Tag & ")", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
 
@@ -221,14 +221,14 @@ Public Class frmStateDownloadMarks
         ' PartId keeps the part chosen at the last fillTerm. readMarks uses it to choose the part
         ' 1 and part 2 handling.
         PartId = cboPart.SelectedValue
-        If cboPart.SelectedValue = -99999L Then
+        If cboPart.SelectedValue = gCnstSelect Then
 
             ' The condition 1=2 matches no row, so no evaluation is offered until a part is
             ' chosen.
             ucboFillBySort(" EvaluationID", "Description", "Evaluation WHERE 1=2", cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
 
-        ElseIf cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue = -9998L Then
+        ElseIf cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 ' For part 1, only evaluations with an evaluation-method row for the course and a
                 ' score setting are listed. Part 2 needs only a score setting. Any other part
                 ' lists every evaluation.
@@ -294,13 +294,13 @@ Public Class frmStateDownloadMarks
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = "cboUser" Then
                     ' The -99999 placeholder and an empty selection are ignored.
-                    If cboUser.SelectedValue <> -99999L And cboUser.SelectedValue <> Nothing Then
+                    If cboUser.SelectedValue <> gCnstSelect And cboUser.SelectedValue <> Nothing Then
 
                         ctrl = cboUser
 
                         ' The custom entry opens the pick list instead of refilling the dependent
                         ' combos.
-                        If cboUser.SelectedValue = -9998L Then
+                        If cboUser.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Staff, cboUser)
                             showSelectCustom(cboUser)
@@ -337,10 +337,10 @@ Public Class frmStateDownloadMarks
 
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = "cboCourse" Then
-                    If cboCourse.SelectedValue <> -99999L And cboCourse.SelectedValue <> Nothing Then
+                    If cboCourse.SelectedValue <> gCnstSelect And cboCourse.SelectedValue <> Nothing Then
                         ctrl = cboCourse
 
-                        If cboCourse.SelectedValue = -9998L Then
+                        If cboCourse.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Course, cboCourse)
                             showSelectCustom(cboCourse)
@@ -424,7 +424,7 @@ Public Class frmStateDownloadMarks
     Private Sub getStaffId()
         cboUser.Tag = ""
         Dim dr As DataRowView
-        If cboUser.SelectedValue = -9999L Then
+        If cboUser.SelectedValue = gCnstAll Then
             For ctr = 1 To cboUser.Items.Count - 1
                 If ctr = 1 Then
                     dr = cboUser.Items(ctr)
@@ -434,7 +434,7 @@ Public Class frmStateDownloadMarks
                     cboUser.Tag += ", " & dr.Item("Id").ToString
                 End If
             Next ctr
-        ElseIf cboUser.SelectedValue = -9998L Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             cboUser.Tag = customUserId
         Else
             cboUser.Tag = cboUser.SelectedValue
@@ -447,7 +447,7 @@ Public Class frmStateDownloadMarks
     Private Sub getCourseId()
         cboCourse.Tag = ""
         Dim dr As DataRowView
-        If cboCourse.SelectedValue = -9999L Then
+        If cboCourse.SelectedValue = gCnstAll Then
             For ctr = 1 To cboCourse.Items.Count - 1
                 If ctr = 1 Then
                     dr = cboCourse.Items(ctr)
@@ -457,7 +457,7 @@ Public Class frmStateDownloadMarks
                     cboCourse.Tag += ", " & dr.Item("Id").ToString
                 End If
             Next ctr
-        ElseIf cboCourse.SelectedValue = -9998L Then
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then
             cboCourse.Tag = customCourseId
         Else
             cboCourse.Tag = cboCourse.SelectedValue
@@ -593,7 +593,7 @@ Public Class frmStateDownloadMarks
 
                 End If
             Else
-                ctrl.SelectedValue = -9999L
+                ctrl.SelectedValue = gCnstAll
                 If cmbString = clscustomarray.Staff Then
 
                     clscustomarray.contentDelete(clscustomarray.Staff)
@@ -618,7 +618,7 @@ Public Class frmStateDownloadMarks
             ' When every item was checked, the combo is set back to the custom entry and the
             ' dependent combos are refilled from that list.
             If chkCustomSelectAll.Checked Then
-                ctrl.SelectedValue = -9998L
+                ctrl.SelectedValue = gCnstCustom
 
                 If cmbString = clscustomarray.Staff Then
 
@@ -678,7 +678,7 @@ Public Class frmStateDownloadMarks
                 End If
             End If
 
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
 
 
@@ -721,11 +721,11 @@ Public Class frmStateDownloadMarks
         ElseIf strBucketName = "" Then
             uMsgE("Set telviLio Bucket Name ")
             Return False
-        ElseIf cboPart.SelectedValue = -99999L Then
+        ElseIf cboPart.SelectedValue = gCnstSelect Then
             uMsgE(" Select Part")
             cboPart.Focus()
             Return False
-        ElseIf cboTerm.SelectedValue = -99999L Then
+        ElseIf cboTerm.SelectedValue = gCnstSelect Then
             uMsgE(" Select Term")
             cboTerm.Focus()
             Return False
@@ -747,18 +747,18 @@ Public Class frmStateDownloadMarks
         ' Course, part and evaluation filters are added only when their combo is not on its "all"
         ' or "none" placeholder.
         strWhere = " WHERE TabUploadMarkEntryeSSOnline.StaffId IN (" & strStaffIds & ")"
-        If cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue = -9998L Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 strWhere += " AND TabCourseSubject.CourseID IN (" & cboCourse.Tag & ")"
             Else
                 strWhere += " AND TabCourseSubject.CourseID =" & cboCourse.SelectedValue
             End If
         End If
-        If cboPart.SelectedValue <> -99999L Then
+        If cboPart.SelectedValue <> gCnstSelect Then
             strWhere += " AND ((TabCourseSubject.PartId)= " & cboPart.SelectedValue & " )"
 
         End If
-        If cboTerm.SelectedValue <> -99999L Then
+        If cboTerm.SelectedValue <> gCnstSelect Then
             strWhere += " AND ((TabUploadMarkEntryeSSOnline.EvaluationId)= " & cboTerm.SelectedValue & " )"
 
         End If
@@ -855,8 +855,8 @@ Public Class frmStateDownloadMarks
 
         ' -9999 means all users and adds no filter. -9998 uses the custom list held in the combo's
         ' Tag. Any other value is a single user.
-        If cboUser.SelectedValue <> -9999L Then
-            If cboUser.SelectedValue = -9998L Then
+        If cboUser.SelectedValue <> gCnstAll Then
+            If cboUser.SelectedValue = gCnstCustom Then
 
                 strWhere += " AND reg.UserId IN (" & cboUser.Tag & ")"
             Else

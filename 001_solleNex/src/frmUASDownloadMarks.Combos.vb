@@ -14,14 +14,14 @@ Partial Public Class frmUASDownloadMarks
 
         ' With no part chosen, "WHERE 1=2" binds an empty list, so the combo still gets its
         ' columns but offers no assessment.
-        If cboPart.SelectedValue = -99999 Then
+        If cboPart.SelectedValue = gCnstSelect Then
             ucboFillBySort("USAAssessmentMaster.AssessmentId", "AssessmentShort", "USAAssessmentMaster WHERE 1=2", cboAssessment, conSchool, False, False, True, False, False, "2", "Asc", "")
         Else
             ' All (-9999) and Custom (-9998) both filter with IN on the comma list in
             ' cboCourse.Tag. A single course compares with "=". For example, a Tag of "5, 7, 9"
             ' gives "CourseId IN (5, 7, 9)".
-            If cboCourse.SelectedValue <> -9999 Then
-                If cboCourse.SelectedValue = -9998 Then
+            If cboCourse.SelectedValue <> gCnstAll Then
+                If cboCourse.SelectedValue = gCnstCustom Then
                     ucboFillBySort("DISTINCT USAAssessmentMaster.AssessmentId", "AssessmentShort", " USAAssessmentMaster INNER JOIN (USACoursePart INNER JOIN (USACourseSubject INNER JOIN USACourseSubjectAssessment On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) On USAAssessmentMaster.AssessmentId = USACourseSubjectAssessment.AssessmentId where USACoursePart.CourseId IN (" & cboCourse.Tag & ")" & " AND USACoursePart.PartId=" & cboPart.SelectedValue, cboAssessment, conSchool, False, False, True, False, False, "2", "Asc", "")
                 Else
                     ucboFillBySort("DISTINCT USAAssessmentMaster.AssessmentId", "AssessmentShort", " USAAssessmentMaster INNER JOIN (USACoursePart INNER JOIN (USACourseSubject INNER JOIN USACourseSubjectAssessment On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) On USAAssessmentMaster.AssessmentId = USACourseSubjectAssessment.AssessmentId where USACoursePart.CourseId=" & cboCourse.SelectedValue & " AND USACoursePart.PartId=" & cboPart.SelectedValue, cboAssessment, conSchool, False, False, True, False, False, "2", "Asc", "")
@@ -45,10 +45,10 @@ Partial Public Class frmUASDownloadMarks
         cboTerm.Items.Clear()
 
         ''Display the term depend on assessment selected
-        If (cboCourse.SelectedValue <> -9999) And (cboAssessment.SelectedValue <> -99999) _
-        And (cboPart.SelectedValue <> -99999) Then
+        If (cboCourse.SelectedValue <> gCnstAll) And (cboAssessment.SelectedValue <> gCnstSelect) _
+        And (cboPart.SelectedValue <> gCnstSelect) Then
             ' Custom courses use the Tag list, and a single course uses its own id.
-            If cboCourse.SelectedValue = -9998 Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DISTINCT USATermMaster.TermId", "USATermMaster.TermName", "USACoursePart INNER JOIN (USACourseSubject INNER JOIN (USACourseSubjectAssessment INNER JOIN (USATermMaster INNER JOIN USACourseSubjectTrial ON USATermMaster.TermId = USACourseSubjectTrial.TermId) ON USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) ON USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId Where  USACourseSubjectAssessment.AssessmentId=" & cboAssessment.SelectedValue & " and USACoursePart.CourseId IN (" & cboCourse.Tag & ")", cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "")
             Else
                 ucboFillBySort("DISTINCT USATermMaster.TermId", "USATermMaster.TermName", "USACoursePart INNER JOIN (USACourseSubject INNER JOIN (USACourseSubjectAssessment INNER JOIN (USATermMaster INNER JOIN USACourseSubjectTrial ON USATermMaster.TermId = USACourseSubjectTrial.TermId) ON USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) ON USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId Where  USACourseSubjectAssessment.AssessmentId=" & cboAssessment.SelectedValue & " and USACoursePart.CourseId=" & cboCourse.SelectedValue, cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "")
@@ -56,7 +56,7 @@ Partial Public Class frmUASDownloadMarks
         Else
             ' With All courses, terms are limited only by the chosen assessment. Any other
             ' incomplete choice gives an empty list.
-            If cboCourse.SelectedValue = -9999 Then
+            If cboCourse.SelectedValue = gCnstAll Then
                 ucboFillBySort("DISTINCT USATermMaster.TermId", "USATermMaster.TermName", "USACoursePart INNER JOIN (USACourseSubject INNER JOIN (USACourseSubjectAssessment INNER JOIN (USATermMaster INNER JOIN USACourseSubjectTrial ON USATermMaster.TermId = USACourseSubjectTrial.TermId) ON USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) ON USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId Where  USACourseSubjectAssessment.AssessmentId=" & cboAssessment.SelectedValue, cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "")
             Else
                 ' Only this empty fill passes TermOrder as the sort field.
@@ -77,8 +77,8 @@ Partial Public Class frmUASDownloadMarks
         cboTrial.DataSource = Nothing
         cboTrial.Items.Clear()
 
-        If (cboCourse.SelectedValue <> -9999) And (cboAssessment.SelectedValue <> -99999) And (cboTerm.SelectedValue <> -99999) Then
-            If cboCourse.SelectedValue = -9998 Then
+        If (cboCourse.SelectedValue <> gCnstAll) And (cboAssessment.SelectedValue <> gCnstSelect) And (cboTerm.SelectedValue <> gCnstSelect) Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 ucboFillBySort("DISTINCT USACourseSubjectTrial.TrialId", "USATrialMaster.TrialName", "USATrialMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) INNER JOIN (USACourseSubjectAssessment INNER JOIN USACourseSubjectTrial On USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USATrialMaster.TrialId = USACourseSubjectTrial.TrialId " & _
                  "WHERE USACoursePart.CourseId IN (" & cboCourse.Tag & ")  And USACourseSubjectAssessment.AssessmentId=" & cboAssessment.SelectedValue & " And USACourseSubjectTrial.TermId=" & cboTerm.SelectedValue & " AND USACoursePart.PartId=" & cboPart.SelectedValue, cboTrial, conSchool, False, False, True, False, False, "2", "Asc", "")
             Else
@@ -88,7 +88,7 @@ Partial Public Class frmUASDownloadMarks
         Else
             ' With All courses, trials are filtered by assessment, term and part, with no course
             ' condition.
-            If (cboCourse.SelectedValue = -9999) And (cboPart.SelectedValue <> -9999) Then
+            If (cboCourse.SelectedValue = gCnstAll) And (cboPart.SelectedValue <> gCnstAll) Then
                 ucboFillBySort("DISTINCT USACourseSubjectTrial.TrialId", "USATrialMaster.TrialName", "USATrialMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) INNER JOIN (USACourseSubjectAssessment INNER JOIN USACourseSubjectTrial On USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USATrialMaster.TrialId = USACourseSubjectTrial.TrialId " & _
                     "WHERE USACourseSubjectAssessment.AssessmentId=" & cboAssessment.SelectedValue & " And USACourseSubjectTrial.TermId=" & cboTerm.SelectedValue & " AND USACoursePart.PartId=" & cboPart.SelectedValue, cboTrial, conSchool, False, False, True, False, False, "2", "Asc", "")
             Else
@@ -106,11 +106,11 @@ Partial Public Class frmUASDownloadMarks
         Try
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = "cboUser" Then
-                    If cboUser.SelectedValue <> -99999 And cboUser.SelectedValue <> Nothing Then
+                    If cboUser.SelectedValue <> gCnstSelect And cboUser.SelectedValue <> Nothing Then
                         ' Set before showSelectCustom, which reads ctrl.Name.
                         ctrl = cboUser
 
-                        If cboUser.SelectedValue = -9998 Then
+                        If cboUser.SelectedValue = gCnstCustom Then
                             ' Cleared first, and checkCustomSelection sets it again from the
                             ' rebuilt list.
                             chkCustomSelectAll.Checked = False
@@ -268,7 +268,7 @@ Partial Public Class frmUASDownloadMarks
     ''' </summary>
     Private Sub getStaffId()
         cboUser.Tag = ""
-        If cboUser.SelectedValue = -9999 Then
+        If cboUser.SelectedValue = gCnstAll Then
             ' Index 0 is left out. Every later row's Id is joined, so ids 3, 8, 12 give "3, 8,
             ' 12". The shared field i is the loop counter.
             For i = 1 To cboUser.Items.Count - 1
@@ -280,7 +280,7 @@ Partial Public Class frmUASDownloadMarks
                     cboUser.Tag += ", " + row("Id").ToString
                 End If
             Next
-        ElseIf cboUser.SelectedValue = -9998 Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             ' Holds whatever customUserId contains at this point. An empty value leaves Tag empty.
             cboUser.Tag = customUserId
         Else
@@ -294,7 +294,7 @@ Partial Public Class frmUASDownloadMarks
     ''' </summary>
     Private Sub getCourseId()
         cboCourse.Tag = ""
-        If cboCourse.SelectedValue = -9999 Then
+        If cboCourse.SelectedValue = gCnstAll Then
             For i = 1 To cboCourse.Items.Count - 1
                 If i = 1 Then
                     Dim row As DataRowView = cboCourse.Items(i)
@@ -304,7 +304,7 @@ Partial Public Class frmUASDownloadMarks
                     cboCourse.Tag += ", " + row("Id").ToString
                 End If
             Next
-        ElseIf cboCourse.SelectedValue = -9998 Then
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then
             cboCourse.Tag = customCourseId
         Else
             cboCourse.Tag = cboCourse.SelectedValue
@@ -318,12 +318,12 @@ Partial Public Class frmUASDownloadMarks
         Try
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = "cboCourse" Then
-                    If cboCourse.SelectedValue <> -99999 And cboCourse.SelectedValue <> Nothing Then
+                    If cboCourse.SelectedValue <> gCnstSelect And cboCourse.SelectedValue <> Nothing Then
                         ctrl = cboCourse
 
                         ' The custom course set is read into the checklist but, unlike the staff
                         ' branch, is not deleted from dsCustom at this point.
-                        If cboCourse.SelectedValue = -9998 Then
+                        If cboCourse.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
 
                             'Reset ListView lstItem and itemChecked array  

@@ -184,7 +184,7 @@ Partial Public Class frmUASDownloadMarks
                 End If
             Else
                 'Clear combobox
-                ctrl.SelectedValue = -9999L
+                ctrl.SelectedValue = gCnstAll
 
                 'Check Values From Item Lod
                 If cmbString = clscustomarray.Staff Then
@@ -207,7 +207,7 @@ Partial Public Class frmUASDownloadMarks
             ' -9998.
             If chkCustomSelectAll.Checked Then
                 chkCustomSelectAllStatus = 1
-                ctrl.SelectedValue = -9998L
+                ctrl.SelectedValue = gCnstCustom
 
                 If cmbString = clscustomarray.Staff Then
                     'Get Class Details for PassValue and Filter
@@ -349,7 +349,7 @@ Partial Public Class frmUASDownloadMarks
 
                 End If
             End If
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
         ' Unchecking select-all here also fires CheckedChanged, which unchecks every list item
         ' unless chkLod is nonzero.
@@ -567,19 +567,19 @@ Partial Public Class frmUASDownloadMarks
         ElseIf strBucketName = "" Then
             uMsgE("Set telviLio Bucket Name ")
             Return False
-        ElseIf cboPart.SelectedValue = -99999L Then
+        ElseIf cboPart.SelectedValue = gCnstSelect Then
             uMsgE(" Select Part")
             cboPart.Focus()
             Return False
-        ElseIf cboAssessment.SelectedValue = -99999L Then
+        ElseIf cboAssessment.SelectedValue = gCnstSelect Then
             uMsgE(" Select Assessment Type")
             cboAssessment.Focus()
             Return False
-        ElseIf cboTerm.SelectedValue = -99999L Then
+        ElseIf cboTerm.SelectedValue = gCnstSelect Then
             uMsgE(" Select Term")
             cboTerm.Focus()
             Return False
-        ElseIf cboTrial.SelectedValue = -99999L Then
+        ElseIf cboTrial.SelectedValue = gCnstSelect Then
             uMsgE(" Select Assessment")
             cboTrial.Focus()
             Return False
@@ -606,8 +606,8 @@ Partial Public Class frmUASDownloadMarks
 
         ' For the course combo, -9999 means no course filter and -9998 means the custom select-all
         ' list. For -9998, cboCourse.Tag holds the comma-separated course ids.
-        If cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue = -9998L Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 strWhere = strWhere & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
             Else
                 strWhere = strWhere & " AND USACoursePart.CourseID =" & cboCourse.SelectedValue
@@ -616,15 +616,15 @@ Partial Public Class frmUASDownloadMarks
 
         ' For Part, Term and Trial, -99999 means nothing is selected, and the filter is then left
         ' out.
-        If cboPart.SelectedValue <> -99999L Then
+        If cboPart.SelectedValue <> gCnstSelect Then
             strWhere = strWhere & " AND ((USACoursePart.PartId)= " & cboPart.SelectedValue & " )"
         End If
 
-        If cboTerm.SelectedValue <> -99999L Then
+        If cboTerm.SelectedValue <> gCnstSelect Then
             strWhere = strWhere & " AND ((USAUploadMarkEntryeSSOnline.TermId)= " & cboTerm.SelectedValue & " )"
         End If
 
-        If cboTrial.SelectedValue <> -99999L Then
+        If cboTrial.SelectedValue <> gCnstSelect Then
             strWhere = strWhere & " AND ((USAUploadMarkEntryeSSOnline.TrialId)= " & cboTrial.SelectedValue & " )"
         End If
 

@@ -363,8 +363,8 @@ Partial Public Class frmUASDownloadMarks
 
         ' -9999 applies no user filter, and -9998 filters by the id list held in cboUser.Tag. The
         ' filter is built first because the same text is appended to both halves of the UNION.
-        If cboUser.SelectedValue <> -9999 Then
-            If cboUser.SelectedValue = -9998 Then
+        If cboUser.SelectedValue <> gCnstAll Then
+            If cboUser.SelectedValue = gCnstCustom Then
                 sqlStr = sqlStr & " WHERE reg.UserId IN (" & cboUser.Tag & ")"
             Else
                 sqlStr = sqlStr & " WHERE reg.UserId =" & cboUser.SelectedValue

@@ -90,8 +90,8 @@ Partial Public Class frmUASDownloadMarks
                         saveTrialMarkentryBy(dtUploadDetails, tranObj)
 
                         'Load all the students of the selected divisions
-                        If cboCourse.SelectedValue <> -9999 Then
-                            If cboCourse.SelectedValue <> -9998 Then
+                        If cboCourse.SelectedValue <> gCnstAll Then
+                            If cboCourse.SelectedValue <> gCnstCustom Then
                                 strQuery = "Select ClassNo, AdmissionNo, Name,AdmissionNoActual," & "'' AS Attendance," & "'' AS Mark," & "'' AS Percentage," & "'' AS Grade," & "'' AS GradeId," & "'' AS Description," & "'' AS TrialEntryDetId" _
                              & " FROM Students " _
                              & " WHERE Students.CourseID=" & cboCourse.SelectedValue & " AND Students.DivisionID=" & DivisionId _
@@ -201,8 +201,8 @@ Partial Public Class frmUASDownloadMarks
                     saveSubSubjectTrialEntryBy(dtUploadDetails, tranObj)
 
                     'Load all the students of the selected divisions
-                    If cboCourse.SelectedValue <> -9999 Then
-                        If cboCourse.SelectedValue <> -9998 Then
+                    If cboCourse.SelectedValue <> gCnstAll Then
+                        If cboCourse.SelectedValue <> gCnstCustom Then
                             strQuery = "Select ClassNo, AdmissionNo, Name,AdmissionNoActual," & "'' AS Attendance," & "'' AS Mark," & "'' AS Percentage," & "'' AS Grade," & "'' AS GradeId," & "'' AS Description," & "'' AS TrialEntryDetId" _
                          & " FROM Students " _
                          & " WHERE Students.CourseID=" & cboCourse.SelectedValue & " AND Students.DivisionID=" & DivisionId _

@@ -131,7 +131,7 @@ Partial Public Class frmUASDownloadMarks
         cboCourse.Items.Clear()
         ' -9999 and -9998 are selection values in the combo, not user ids. In those branches the
         ' query filters on the id list held in cboUser.Tag.
-        If cboUser.SelectedValue = -9999L Then
+        If cboUser.SelectedValue = gCnstAll Then
             ' getStaffId is only called when the list has more than two entries. Otherwise every
             ' course with IsInsertedTELVILIOOnline set is listed, with no user filter.
             If cboUser.Items.Count > 2 Then
@@ -141,7 +141,7 @@ Partial Public Class frmUASDownloadMarks
             Else
                 ucboFillBySort("CourseID", "Description", "Courses WHERE IsInsertedTELVILIOOnline Is Not Null", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
             End If
-        ElseIf cboUser.SelectedValue = -9998L Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             ' Uses cboUser.Tag as it already stands. getStaffId is not called on this path.
             ucboFillBySort("DISTINCT Courses.CourseID", "Description", "(((Courses INNER JOIN USACoursePart ON Courses.CourseId = USACoursePart.CourseId) INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId
                                 WHERE (((Courses.IsInsertedTELVILIOOnline) Is Not Null) AND (((USAUserPower.UserId) IN (" & cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & "))))", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
@@ -161,11 +161,11 @@ Partial Public Class frmUASDownloadMarks
         ' " AND ..." for the course.
         Dim strPartName As String = ""
 
-        If cboUser.SelectedValue = -9999L Then
+        If cboUser.SelectedValue = gCnstAll Then
             getStaffId()
             strPartName = "(USAPartMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) ON USAPartMaster.PartId = USACoursePart.PartId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId " & _
                             " WHERE USAPartMaster.IsInsertedeSSOnline Is Not Null AND (((USAUserPower.UserId) IN (" & cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & ")))"
-        ElseIf cboUser.SelectedValue = -9998L Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             strPartName = "(USAPartMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) ON USAPartMaster.PartId = USACoursePart.PartId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId " & _
                             " WHERE USAPartMaster.IsInsertedeSSOnline Is Not Null AND (((USAUserPower.UserId) IN (" & cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & cboUser.Tag & ")))"
         Else
@@ -173,7 +173,7 @@ Partial Public Class frmUASDownloadMarks
                             " WHERE USAPartMaster.IsInsertedeSSOnline Is Not Null AND (((USAUserPower.UserId) =" & cboUser.SelectedValue & ") OR ((USAUserPowerSubSubject.UserId) =" & cboUser.SelectedValue & "))"
         End If
 
-        If cboCourse.SelectedValue = -9999L Then
+        If cboCourse.SelectedValue = gCnstAll Then
             ' With two or fewer course entries, parts are limited to the three gcnstPart ids and
             ' are not filtered by user.
             If cboCourse.Items.Count > 2 Then
@@ -182,7 +182,7 @@ Partial Public Class frmUASDownloadMarks
             Else
                 ucboFillBySort("DISTINCT USAPartMaster.PartId", "USAPartMaster.PartName", "USAPartMaster INNER JOIN USACoursePart ON USAPartMaster.PartId = USACoursePart.PartId WHERE USAPartMaster.PartId In (" & gcnstPart1Id & "," & gcnstPart2Id & "," & gcnstPart3Id & ") AND USAPartMaster.IsInsertedeSSOnline Is Not Null", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "PartOrder", Nothing)
             End If
-        ElseIf cboCourse.SelectedValue = -9998L Then
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then
             ucboFillBySort("DISTINCT USAPartMaster.PartId", "USAPartMaster.PartName", strPartName & " AND USACoursePart.CourseId IN (" & cboCourse.Tag & ")", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "PartOrder", Nothing)
         Else
             ucboFillBySort("DISTINCT USAPartMaster.PartId", "USAPartMaster.PartName", strPartName & " AND USACoursePart.CourseId=" & cboCourse.SelectedValue & "", cboPart, conSchool, False, False, True, False, False, "2", "Asc", "PartOrder", Nothing)

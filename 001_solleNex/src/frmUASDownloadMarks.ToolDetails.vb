@@ -130,8 +130,8 @@ Partial Public Class frmUASDownloadMarks
         ' -9999 selects every active student of the division with no course filter, and -9998
         ' selects students of the courses listed in cboCourse.Tag, which must be a comma-separated
         ' list of course ids usable inside IN ( ).
-        If cboCourse.SelectedValue <> -9999L Then
-            If cboCourse.SelectedValue <> -9998L Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue <> gCnstCustom Then
                 ' Only active students (TerminationStatus = 0) are visited. The empty placeholder
                 ' columns are not read here.
                 sqlStr = "Select ClassNo, AdmissionNo, Name,AdmissionNoActual,'' AS Attendance,'' AS Mark,'' AS Percentage,'' AS Grade,'' AS GradeId,'' AS Description,'' AS TrialEntryDetId FROM Students " &

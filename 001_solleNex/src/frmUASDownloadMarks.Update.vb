@@ -230,8 +230,8 @@ Partial Public Class frmUASDownloadMarks
         Dim Str As String
         ' -9999 drops the course filter; -9998 takes the course ids from cboCourse.Tag as a
         ' comma-separated list.
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue <> -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue <> gCnstCustom Then
                 Str = "Select ClassNo, AdmissionNo, Name," & _
                         "AdmissionNoActual,'' AS Attendance,'' AS Mark,'' AS Percentage,'' AS Grade,'' AS GradeId,'' AS Description,'' AS TrialEntryDetId" & _
                         " FROM Students " & _

@@ -8,20 +8,20 @@ Partial Public Class frmUASUploadExams
         Dim LJoinString As String = ""
         ' -9999 is ALL and -9998 is SELECTED. Only ALL refreshes cboUser.Tag through getStaffId;
         ' SELECTED uses the id list already held in the Tag.
-        If cboUser.SelectedValue = -9999 Then
+        If cboUser.SelectedValue = gCnstAll Then
             getStaffId()
             ' The Tag is spliced into IN (...), so it must hold a comma-separated list of at least
             ' one id, such as "4,9". The LEFT JOINs let a subject count when the user appears in
             ' either USAUserPower or USAUserPowerSubSubject.
             LJoinString = "(USAPartMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) ON USAPartMaster.PartId = USACoursePart.PartId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId  WHERE USAPartMaster.IsInsertedeSSOnline Is Not Null AND (((USAUserPower.UserId) IN (" & Me.cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & Me.cboUser.Tag & ")))"
-        ElseIf cboUser.SelectedValue = -9998 Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             LJoinString = "(USAPartMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) ON USAPartMaster.PartId = USACoursePart.PartId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId  WHERE USAPartMaster.IsInsertedeSSOnline Is Not Null AND (((USAUserPower.UserId) IN (" & Me.cboUser.Tag & ")) OR ((USAUserPowerSubSubject.UserId) IN (" & Me.cboUser.Tag & ")))"
         Else
             ' A single user is matched by equality instead of IN. In every branch only parts with
             ' IsInsertedeSSOnline set are listed.
             LJoinString = "(USAPartMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId) LEFT JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId) ON USAPartMaster.PartId = USACoursePart.PartId) LEFT JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId  WHERE USAPartMaster.IsInsertedeSSOnline Is Not Null AND (((USAUserPower.UserId) =" & Me.cboUser.SelectedValue & ") OR ((USAUserPowerSubSubject.UserId) =" & Me.cboUser.SelectedValue & "))"
         End If
-        If cboCourse.SelectedValue = -9999 Then 'ALL
+        If cboCourse.SelectedValue = gCnstAll Then 'ALL
             ' More than two entries means the list holds at least one real course beyond the ALL
             ' and SELECTED entries.
             If Me.cboCourse.Items.Count > 2 Then
@@ -33,7 +33,7 @@ Partial Public Class frmUASUploadExams
                 ucboFillBySort("DISTINCT USAPartMaster.PartId", "USAPartMaster.PartName", "USAPartMaster INNER JOIN USACoursePart ON USAPartMaster.PartId = USACoursePart.PartId WHERE USAPartMaster.PartId In (" & gcnstPart1Id & "," & gcnstPart2Id & "," & gcnstPart3Id & ") AND USAPartMaster.IsInsertedeSSOnline Is Not Null", Me.cboPart, conSchool, False, False, True, False, False, "2", "Asc", "PartOrder", Nothing)
             End If
 
-        ElseIf cboCourse.SelectedValue = -9998 Then 'SELECTED
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then 'SELECTED
             ucboFillBySort("DISTINCT USAPartMaster.PartId", "USAPartMaster.PartName", LJoinString + " AND USACoursePart.CourseId IN (" & Me.cboCourse.Tag & ")", Me.cboPart, conSchool, False, False, True, False, False, "2", "Asc", "PartOrder", Nothing)
         Else
             ucboFillBySort("DISTINCT USAPartMaster.PartId", "USAPartMaster.PartName", LJoinString + " AND USACoursePart.CourseId=" & Me.cboCourse.SelectedValue & "", Me.cboPart, conSchool, False, False, True, False, False, "2", "Asc", "PartOrder", Nothing)
@@ -50,11 +50,11 @@ Partial Public Class frmUASUploadExams
         cboAssessment.Items.Clear()
         ' -99999 marks None. WHERE 1=2 returns no rows, so the assessment list gets no real
         ' entries.
-        If cboPart.SelectedValue = -99999 Then 'None
+        If cboPart.SelectedValue = gCnstSelect Then 'None
             ucboFillBySort("USAAssessmentMaster.AssessmentId", "AssessmentShort", "USAAssessmentMaster WHERE 1=2", Me.cboAssessment, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
         Else
-            If Me.cboCourse.SelectedValue <> -9999 Then
-                If Me.cboCourse.SelectedValue = -9998 Then 'SELECTED
+            If Me.cboCourse.SelectedValue <> gCnstAll Then
+                If Me.cboCourse.SelectedValue = gCnstCustom Then 'SELECTED
                     ucboFillBySort("DISTINCT USAAssessmentMaster.AssessmentId", "AssessmentShort", " USAAssessmentMaster INNER JOIN (USACoursePart INNER JOIN (USACourseSubject INNER JOIN USACourseSubjectAssessment On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) On USAAssessmentMaster.AssessmentId = USACourseSubjectAssessment.AssessmentId where USACoursePart.CourseId IN (" & Me.cboCourse.Tag & ") AND USACoursePart.PartId=" & Me.cboPart.SelectedValue, cboAssessment, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
                 Else
                     ucboFillBySort("DISTINCT USAAssessmentMaster.AssessmentId", "AssessmentShort", " USAAssessmentMaster INNER JOIN (USACoursePart INNER JOIN (USACourseSubject INNER JOIN USACourseSubjectAssessment On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) On USAAssessmentMaster.AssessmentId = USACourseSubjectAssessment.AssessmentId where USACoursePart.CourseId=" & Me.cboCourse.SelectedValue & " AND USACoursePart.PartId=" & Me.cboPart.SelectedValue, cboAssessment, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
@@ -71,13 +71,13 @@ Partial Public Class frmUASUploadExams
         cboTerm.Items.Clear()
         ' Terms are narrowed by course only for a single or SELECTED course. For ALL, only the
         ' assessment filters them, and any other case gets the empty 1=2 list.
-        If Me.cboCourse.SelectedValue <> -9999 And Me.cboAssessment.SelectedValue <> -99999 And cboPart.SelectedValue <> -99999 Then
-            If Me.cboCourse.SelectedValue = -9998 Then 'SELECTED
+        If Me.cboCourse.SelectedValue <> gCnstAll And Me.cboAssessment.SelectedValue <> gCnstSelect And cboPart.SelectedValue <> gCnstSelect Then
+            If Me.cboCourse.SelectedValue = gCnstCustom Then 'SELECTED
                 ucboFillBySort("DISTINCT USATermMaster.TermId", "USATermMaster.TermName", "USACoursePart INNER JOIN (USACourseSubject INNER JOIN (USACourseSubjectAssessment INNER JOIN (USATermMaster INNER JOIN USACourseSubjectTrial ON USATermMaster.TermId = USACourseSubjectTrial.TermId) ON USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) ON USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId Where  USACourseSubjectAssessment.AssessmentId=" & Me.cboAssessment.SelectedValue & " and " + "USACoursePart.CourseId IN (" & Me.cboCourse.Tag & ")", cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
             Else
                 ucboFillBySort("DISTINCT USATermMaster.TermId", "USATermMaster.TermName", "USACoursePart INNER JOIN (USACourseSubject INNER JOIN (USACourseSubjectAssessment INNER JOIN (USATermMaster INNER JOIN USACourseSubjectTrial ON USATermMaster.TermId = USACourseSubjectTrial.TermId) ON USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) ON USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId Where  USACourseSubjectAssessment.AssessmentId=" & Me.cboAssessment.SelectedValue & " and " + "USACoursePart.CourseId=" & Me.cboCourse.SelectedValue, cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
             End If
-        ElseIf Me.cboCourse.SelectedValue = -9999 Then
+        ElseIf Me.cboCourse.SelectedValue = gCnstAll Then
             ucboFillBySort("DISTINCT USATermMaster.TermId", "USATermMaster.TermName", "USACoursePart INNER JOIN (USACourseSubject INNER JOIN (USACourseSubjectAssessment INNER JOIN (USATermMaster INNER JOIN USACourseSubjectTrial ON USATermMaster.TermId = USACourseSubjectTrial.TermId) ON USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) ON USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId Where  USACourseSubjectAssessment.AssessmentId=" & Me.cboAssessment.SelectedValue & "", cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
         Else
             ucboFillBySort("DISTINCT USATermMaster.TermId", "USATermMaster.TermName", "USATermMaster INNER JOIN USACourseSubjectTrial On USATermMaster.TermId = USACourseSubjectTrial.TermId Where 1=2", cboTerm, conSchool, False, False, True, False, False, "2", "Asc", "USATermMaster.TermOrder", Nothing)
@@ -88,13 +88,13 @@ Partial Public Class frmUASUploadExams
     Private Sub fillTrial()
         cboTrial.DataSource = Nothing
         cboTrial.Items.Clear()
-        If Me.cboCourse.SelectedValue <> -9999 And Me.cboAssessment.SelectedValue <> -99999 And Me.cboTerm.SelectedValue <> -99999 Then
-            If Me.cboCourse.SelectedValue = -9998 Then 'SELECTED
+        If Me.cboCourse.SelectedValue <> gCnstAll And Me.cboAssessment.SelectedValue <> gCnstSelect And Me.cboTerm.SelectedValue <> gCnstSelect Then
+            If Me.cboCourse.SelectedValue = gCnstCustom Then 'SELECTED
                 ucboFillBySort("DISTINCT USACourseSubjectTrial.TrialId", "USATrialMaster.TrialName", "USATrialMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) INNER JOIN (USACourseSubjectAssessment INNER JOIN USACourseSubjectTrial On USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USATrialMaster.TrialId = USACourseSubjectTrial.TrialId WHERE USACoursePart.CourseId IN (" & Me.cboCourse.Tag & ")  And USACourseSubjectAssessment.AssessmentId=" & Me.cboAssessment.SelectedValue & " And USACourseSubjectTrial.TermId=" & Me.cboTerm.SelectedValue & " AND USACoursePart.PartId=" & Me.cboPart.SelectedValue, cboTrial, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
             Else
                 ucboFillBySort("DISTINCT USACourseSubjectTrial.TrialId", "USATrialMaster.TrialName", "USATrialMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) INNER JOIN (USACourseSubjectAssessment INNER JOIN USACourseSubjectTrial On USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USATrialMaster.TrialId = USACourseSubjectTrial.TrialId WHERE USACoursePart.CourseId=" & Me.cboCourse.SelectedValue & " And USACourseSubjectAssessment.AssessmentId=" & Me.cboAssessment.SelectedValue & " And USACourseSubjectTrial.TermId=" & Me.cboTerm.SelectedValue & " AND USACoursePart.PartId=" & Me.cboPart.SelectedValue, cboTrial, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
             End If
-        ElseIf Me.cboCourse.SelectedValue = -9999 And Me.cboPart.SelectedValue <> -9999 Then
+        ElseIf Me.cboCourse.SelectedValue = gCnstAll And Me.cboPart.SelectedValue <> gCnstAll Then
             ' For ALL courses the trials are filtered by assessment, term and part, but not by
             ' course.
             ucboFillBySort("DISTINCT USACourseSubjectTrial.TrialId", "USATrialMaster.TrialName", "USATrialMaster INNER JOIN ((USACoursePart INNER JOIN USACourseSubject On USACoursePart.CoursePartId = USACourseSubject.CoursePartId) INNER JOIN (USACourseSubjectAssessment INNER JOIN USACourseSubjectTrial On USACourseSubjectAssessment.CourseSubjectAssessmentId = USACourseSubjectTrial.CourseSubjectAssessmentId) On USACourseSubject.CourseSubjectId = USACourseSubjectAssessment.CourseSubjectId) On USATrialMaster.TrialId = USACourseSubjectTrial.TrialId WHERE USACourseSubjectAssessment.AssessmentId=" & Me.cboAssessment.SelectedValue & " And USACourseSubjectTrial.TermId=" & Me.cboTerm.SelectedValue & " AND USACoursePart.PartId=" & Me.cboPart.SelectedValue, cboTrial, conSchool, False, False, True, False, False, "2", "Asc", "", Nothing)
@@ -114,9 +114,9 @@ Partial Public Class frmUASUploadExams
                 If Me.ActiveControl.Name = "cboCourse" Then
                     ' SelectedValue can be Nothing while the list is being bound, and -99999
                     ' (None) is ignored as well.
-                    If cboCourse.SelectedValue <> -99999 And cboCourse.SelectedValue <> Nothing Then
+                    If cboCourse.SelectedValue <> gCnstSelect And cboCourse.SelectedValue <> Nothing Then
                         ctrl = Me.cboCourse
-                        If cboCourse.SelectedValue = -9998 Then
+                        If cboCourse.SelectedValue = gCnstCustom Then
                             Me.chkCustomSelectAll.Checked = False
                             ' listCheck reads the saved course selection, so it has to run before
                             ' contentDelete is called on the same key.

@@ -37,19 +37,19 @@ Partial Public Class frmUASUploadExams
     ''' and the check stops there.
     ''' </summary>
     Private Function isValidCancel()
-        If cboPart.SelectedValue = -99999 Then
+        If cboPart.SelectedValue = gCnstSelect Then
             uMsgI(" Select Part")
             cboPart.Focus()
             Return False
-        ElseIf cboAssessment.SelectedValue = -99999 Then
+        ElseIf cboAssessment.SelectedValue = gCnstSelect Then
             uMsgI(" Select Assessment Type")
             cboAssessment.Focus()
             Return False
-        ElseIf cboTerm.SelectedValue = -99999 Then
+        ElseIf cboTerm.SelectedValue = gCnstSelect Then
             uMsgI(" Select Term")
             cboTerm.Focus()
             Return False
-        ElseIf cboTrial.SelectedValue = -99999 Then
+        ElseIf cboTrial.SelectedValue = gCnstSelect Then
             uMsgI(" Select Assessment")
             cboTrial.Focus()
             Return False
@@ -151,8 +151,8 @@ Partial Public Class frmUASUploadExams
         Dim cntExam As Integer
         Dim dtUploadedId As DataTable
         Dim strUserCond As String = ""
-        If cboUser.SelectedValue <> -9999 Then
-            If cboUser.SelectedValue = -9998 Then
+        If cboUser.SelectedValue <> gCnstAll Then
+            If cboUser.SelectedValue = gCnstCustom Then
                 strUserCond = strUserCond & " USAUploadMarkEntryeSSOnline.StaffId IN (" & cboUser.Tag & ")"
             Else
                 strUserCond = strUserCond & " USAUploadMarkEntryeSSOnline.StaffId =" & cboUser.SelectedValue
@@ -319,8 +319,8 @@ Partial Public Class frmUASUploadExams
         Dim lastChrstr As String
         getDivisionId()
         If strDivisionID <> "" Then
-            If cboCourse.SelectedValue <> -9999 Then
-                If cboCourse.SelectedValue = -9998 Then
+            If cboCourse.SelectedValue <> gCnstAll Then
+                If cboCourse.SelectedValue = gCnstCustom Then
                     strStudentSQL = "SELECT AdmissionNo FROM Students WHERE CourseId IN (" & cboCourse.Tag & ") AND DivisionID IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = 0"
                 Else
                     strStudentSQL = "SELECT AdmissionNo FROM Students WHERE CourseId =" & cboCourse.SelectedValue & " AND DivisionID IN (" & strDivisionID & ") AND IsInsertedTELVILIOOnline Is Null AND TerminationStatus = 0"

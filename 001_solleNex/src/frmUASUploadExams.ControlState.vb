@@ -13,8 +13,8 @@ Partial Public Class frmUASUploadExams
         Dim isUserId_ As String = ""
 
         ' Any user selection other than a single id filters by the comma list kept in cboUser.Tag.
-        If cboUser.SelectedValue <> -9999 Then
-            If cboUser.SelectedValue = -9998 Then
+        If cboUser.SelectedValue <> gCnstAll Then
+            If cboUser.SelectedValue = gCnstCustom Then
                 isUserId = " USAUserPower.UserId IN (" & cboUser.Tag & ")"
             Else
                 isUserId = " USAUserPower.UserId = " & cboUser.SelectedValue & ""
@@ -25,8 +25,8 @@ Partial Public Class frmUASUploadExams
 
         ' The same user filter is built again for the sub-subject table, which forms the second
         ' half of the UNION.
-        If cboUser.SelectedValue <> -9999 Then
-            If cboUser.SelectedValue = -9998 Then
+        If cboUser.SelectedValue <> gCnstAll Then
+            If cboUser.SelectedValue = gCnstCustom Then
                 isUserId_ = " USAUserPowerSubSubject.UserId IN (" & cboUser.Tag & ")"
             Else
                 isUserId_ = " USAUserPowerSubSubject.UserId = " & cboUser.SelectedValue & ""
@@ -36,8 +36,8 @@ Partial Public Class frmUASUploadExams
         End If
 
 
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue = -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 isUserId = isUserId & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
             Else
                 isUserId = isUserId & " AND USACoursePart.CourseID = " & cboCourse.SelectedValue & ""
@@ -49,8 +49,8 @@ Partial Public Class frmUASUploadExams
             isUserId = isUserId & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
         End If
 
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue = -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 isUserId_ = isUserId_ & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
             Else
                 isUserId_ = isUserId_ & " AND USACoursePart.CourseID = " & cboCourse.SelectedValue & ""

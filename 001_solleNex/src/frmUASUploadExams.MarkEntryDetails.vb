@@ -18,8 +18,8 @@ Partial Public Class frmUASUploadExams
         ' A value of -9999 drops the course filter and lists every active student in the division.
         ' A value of -9998 takes the course ids from cboCourse.Tag instead, so Tag must then hold
         ' a comma-separated list of numeric ids that fits inside IN (...).
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue <> -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue <> gCnstCustom Then
                 ' The blank columns give every student row text fields named like the mark fields,
                 ' even for students who have no mark recorded yet.
                 strSQL = "Select ClassNo, AdmissionNo, Name,AdmissionNoActual,'' AS Attendance,'' AS Mark,'' AS Percentage,'' AS Grade,'' AS GradeId,'' AS Description,'' AS TrialEntryDetId" &
@@ -159,8 +159,8 @@ Partial Public Class frmUASUploadExams
 
         Dim strSQL As String
 
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue <> -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue <> gCnstCustom Then
                 strSQL = "Select ClassNo, AdmissionNo, Name,AdmissionNoActual,'' AS Attendance,'' AS Mark,'' AS Percentage,'' AS Grade,'' AS GradeId,'' AS Description,'' AS TrialEntryDetId" &
                     " FROM Students " &
                     " WHERE Students.CourseID=" & cboCourse.SelectedValue & " AND Students.DivisionID=" & divId & " AND Students.TerminationStatus=0"

@@ -54,7 +54,7 @@ Partial Public Class frmUASUploadExams
 
         ' -9999 means all. The Ids of every item from index 1 on are joined with ", ", skipping
         ' item 0. Example: items with Ids 5 and 7 give "5, 7".
-        If cboUser.SelectedValue = -9999L Then
+        If cboUser.SelectedValue = gCnstAll Then
             For x As Integer = 1 To cboUser.Items.Count - 1
                 If x = 1 Then
                     Dim dRowView As DataRowView = CType(cboUser.Items(x), DataRowView)
@@ -64,7 +64,7 @@ Partial Public Class frmUASUploadExams
                     cboUser.Tag += ", " & dRowView.Item("Id").ToString()
                 End If
             Next
-        ElseIf cboUser.SelectedValue = -9998L Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
             ' The custom list built in customAdd is comma-separated without spaces.
             cboUser.Tag = customUserId
         Else
@@ -75,7 +75,7 @@ Partial Public Class frmUASUploadExams
     Private Sub getCourseId()
         cboCourse.Tag = ""
 
-        If cboCourse.SelectedValue = -9999L Then
+        If cboCourse.SelectedValue = gCnstAll Then
             For x As Integer = 1 To cboCourse.Items.Count - 1
                 If x = 1 Then
                     Dim dRowView As DataRowView = CType(cboCourse.Items(x), DataRowView)
@@ -85,7 +85,7 @@ Partial Public Class frmUASUploadExams
                     cboCourse.Tag += ", " & dRowView.Item("Id").ToString()
                 End If
             Next
-        ElseIf cboCourse.SelectedValue = -9998L Then
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then
             cboCourse.Tag = customCourseId
         Else
             cboCourse.Tag = cboCourse.SelectedValue
@@ -100,11 +100,11 @@ Partial Public Class frmUASUploadExams
             ' are ignored because cboUser is not the active control then.
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = "cboUser" Then
-                    If cboUser.SelectedValue <> -99999L And cboUser.SelectedValue <> Nothing Then
+                    If cboUser.SelectedValue <> gCnstSelect And cboUser.SelectedValue <> Nothing Then
                         ctrl = cboUser
                         ' -9998 is the custom choice. Earlier staff and course custom filters are
                         ' dropped before the checklist opens.
-                        If cboUser.SelectedValue = -9998L Then
+                        If cboUser.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Staff, cboUser)
                             showSelectCustom(cboUser)
@@ -189,7 +189,7 @@ Partial Public Class frmUASUploadExams
                     fillTrial()
                 End If
             Else
-                ctrl.SelectedValue = -9999L
+                ctrl.SelectedValue = gCnstAll
 
                 If cmbString = clscustomarray.Staff Then
                     clscustomarray.contentDelete(clscustomarray.Staff)
@@ -210,7 +210,7 @@ Partial Public Class frmUASUploadExams
             ' A fully checked list keeps the combo on the custom value, and its Ids are read
             ' again.
             If chkCustomSelectAll.Checked Then
-                ctrl.SelectedValue = -9998L
+                ctrl.SelectedValue = gCnstCustom
 
                 If cmbString = clscustomarray.Staff Then
                     getStaffId()
@@ -325,7 +325,7 @@ Partial Public Class frmUASUploadExams
             Next
         Else
             ' With no custom rows at all, the course combo falls back to all.
-            cboCourse.SelectedValue = -9999L
+            cboCourse.SelectedValue = gCnstAll
         End If
 
         If intCustomCancel = 0 Then
@@ -342,7 +342,7 @@ Partial Public Class frmUASUploadExams
             End If
 
             ' Without a stored custom selection, cancel returns the combo to all.
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
 
         chkCustomSelectAll.Checked = False

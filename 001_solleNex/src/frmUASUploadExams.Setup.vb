@@ -184,7 +184,7 @@ Partial Public Class frmUASUploadExams
         ' Only this branch calls getStaffId before reading cboUser.Tag. The -9998 branch uses
         ' whatever Tag already holds, so Tag must hold a comma-separated list of user ids, or the
         ' IN () clause cannot run.
-        If cboUser.SelectedValue = -9999L Then
+        If cboUser.SelectedValue = gCnstAll Then
             ' With two or fewer user entries, the course list is not filtered by user. Every
             ' course with IsInsertedTELVILIOOnline set is listed.
             If cboUser.Items.Count > 2 Then
@@ -201,7 +201,7 @@ Partial Public Class frmUASUploadExams
                 ucboFillBySort("CourseID", "Description", "Courses WHERE IsInsertedTELVILIOOnline Is Not Null", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
 
             End If
-        ElseIf cboUser.SelectedValue = -9998L Then
+        ElseIf cboUser.SelectedValue = gCnstCustom Then
 
             ' fetch course in course register
             ' fetch course in student marks

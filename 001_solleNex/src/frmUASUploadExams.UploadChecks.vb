@@ -28,10 +28,10 @@ Partial Public Class frmUASUploadExams
         strFilter = " 1=1"
         Dim strQuery As String
         ' Only term and trial narrow the mark entries here. Course and part are not filtered.
-        If cboTerm.SelectedValue <> -99999 Then
+        If cboTerm.SelectedValue <> gCnstSelect Then
             strFilter = strFilter & " AND ((USATrialMarkEntry.TermId)= " & cboTerm.SelectedValue & " )"
         End If
-        If cboTrial.SelectedValue <> -99999 Then
+        If cboTrial.SelectedValue <> gCnstSelect Then
             strFilter = strFilter & " AND ((USACourseSubjectTrial.TrialId)= " & cboTrial.SelectedValue & " )"
         End If
         ' Ordered by division, then course subject, so entries for one class and subject come
@@ -85,22 +85,22 @@ Partial Public Class frmUASUploadExams
             uMsgI("Set telviLio Bucket Name ")
             Return False
         End If
-        If cboPart.SelectedValue = -99999 Then
+        If cboPart.SelectedValue = gCnstSelect Then
             uMsgI(" Select Part")
             cboPart.Focus()
             Return False
         End If
-        If cboAssessment.SelectedValue = -99999 Then
+        If cboAssessment.SelectedValue = gCnstSelect Then
             uMsgI(" Select Assessment Type")
             cboAssessment.Focus()
             Return False
         End If
-        If cboTerm.SelectedValue = -99999 Then
+        If cboTerm.SelectedValue = gCnstSelect Then
             uMsgI(" Select Term")
             cboTerm.Focus()
             Return False
         End If
-        If cboTrial.SelectedValue = -99999 Then
+        If cboTrial.SelectedValue = gCnstSelect Then
             uMsgI(" Select Assessment")
             cboTrial.Focus()
             Return False
@@ -135,34 +135,34 @@ Partial Public Class frmUASUploadExams
         Dim strQuery As String
         ' For user and course, -9999 means all and -9998 means the comma-separated id list held in
         ' the combo's Tag. Part, term and trial use -99999 for nothing selected instead.
-        If cboUser.SelectedValue <> -9999 Then
-            If cboUser.SelectedValue = -9998 Then
+        If cboUser.SelectedValue <> gCnstAll Then
+            If cboUser.SelectedValue = gCnstCustom Then
                 filter1 = filter1 & " AND USAUserPower.UserId IN (" & (cboUser.Tag) & ")"
             Else
                 filter1 = filter1 & " AND USAUserPower.UserId =" & cboUser.SelectedValue
             End If
         End If
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue = -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 filter1 = filter1 & " AND USACoursePart.CourseID IN (" & (cboCourse.Tag) & ")"
             Else
                 filter1 = filter1 & " AND USACoursePart.CourseID =" & cboCourse.SelectedValue
             End If
         End If
-        If cboPart.SelectedValue <> -99999 Then
+        If cboPart.SelectedValue <> gCnstSelect Then
             filter1 = filter1 & " AND ((USACoursePart.PartId)= " & cboPart.SelectedValue & " )"
         End If
-        If cboTerm.SelectedValue <> -99999 Then
+        If cboTerm.SelectedValue <> gCnstSelect Then
             filter1 = filter1 & " AND ((USACourseSubjectTrial.TermId)= " & cboTerm.SelectedValue & " )"
         End If
-        If cboTrial.SelectedValue <> -99999 Then
+        If cboTrial.SelectedValue <> gCnstSelect Then
             filter1 = filter1 & " AND ((USACourseSubjectTrial.TrialId)= " & cboTrial.SelectedValue & " )"
         End If
         filter1 = filter1 & " AND Divisions.IsInsertedTELVILIOOnline Is Not Null "
         filter1 = filter1 & " AND Staffs.IsInsertedTELVILIOOnline Is Not Null"
 
         ' A MaxMark above zero is only required when the selected part is part 1.
-        If (cboPart.SelectedValue <> -99999 And cboPart.SelectedValue = gcnstPart1Id) Then
+        If (cboPart.SelectedValue <> gCnstSelect And cboPart.SelectedValue = gcnstPart1Id) Then
             filter1 = filter1 & " AND USACourseSubjectTrial.MaxMark > 0"
         End If
         ' ORDER BY is appended to the filter, so it has to stay the last clause added.
@@ -225,33 +225,33 @@ Partial Public Class frmUASUploadExams
             dtUsers.AcceptChanges()
             dtTempUsers1 = dtUsers.Copy
         End If
-        If cboUser.SelectedValue <> -9999 Then
-            If cboUser.SelectedValue = -9998 Then
+        If cboUser.SelectedValue <> gCnstAll Then
+            If cboUser.SelectedValue = gCnstCustom Then
                 filter2 = filter2 & " AND USAUserPowerSubSubject.UserId IN (" & (cboUser.Tag) & ")"
             Else
                 filter2 = filter2 & " AND USAUserPowerSubSubject.UserId =" & cboUser.SelectedValue
             End If
         End If
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue = -9998 Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = gCnstCustom Then
                 filter2 = filter2 & " AND USACoursePart.CourseID IN (" & (cboCourse.Tag) & ")"
             Else
                 filter2 = filter2 & " AND USACoursePart.CourseID =" & cboCourse.SelectedValue
             End If
         End If
-        If cboPart.SelectedValue <> -99999 Then
+        If cboPart.SelectedValue <> gCnstSelect Then
             filter2 = filter2 & " AND ((USACoursePart.PartId)= " & cboPart.SelectedValue & " )"
         End If
-        If cboTerm.SelectedValue <> -99999 Then
+        If cboTerm.SelectedValue <> gCnstSelect Then
             filter2 = filter2 & " AND ((USACourseSubjectTrial.TermId)= " & cboTerm.SelectedValue & " )"
         End If
-        If cboTrial.SelectedValue <> -99999 Then
+        If cboTrial.SelectedValue <> gCnstSelect Then
             filter2 = filter2 & " AND ((USACourseSubjectTrial.TrialId)= " & cboTrial.SelectedValue & " )"
         End If
         filter2 = filter2 & " AND Divisions.IsInsertedTELVILIOOnline Is Not Null"
         filter2 = filter2 & " AND Staffs.IsInsertedTELVILIOOnline Is Not Null"
 
-        If (cboPart.SelectedValue <> -99999 And cboPart.SelectedValue = gcnstPart1Id) Then
+        If (cboPart.SelectedValue <> gCnstSelect And cboPart.SelectedValue = gcnstPart1Id) Then
             filter2 = filter2 & " AND USACourseSubjectTrial.MaxMark > 0"
         End If
         filter2 = filter2 & " ORDER BY ToolOrder ASC "

@@ -243,13 +243,13 @@ Public Class frmUploadAttendance
         Next
     End Sub
     Private Sub setCombo()
-        cboSection.SelectedItem = -9999L
+        cboSection.SelectedItem = gCnstAll
         cboSection.Tag = ""
         cboCourse.DataSource = Nothing
         fillSection()
-        cboCourse.SelectedValue = -9999L
+        cboCourse.SelectedValue = gCnstAll
         cboCourse.Tag = ""
-        cboDivision.SelectedValue = -9999L
+        cboDivision.SelectedValue = gCnstAll
         cboDivision.Tag = ""
     End Sub
     Private Sub fillSection()
@@ -264,8 +264,8 @@ Public Class frmUploadAttendance
         ' Courses follow the section choice: a custom pick uses the ids in cboSection.Tag, and no
         ' section lists all courses. The course Tag is cleared because an earlier course choice no
         ' longer matches the new list.
-        If cboSection.SelectedValue <> (-9999) Then
-            If cboSection.SelectedValue = (-9998) Then
+        If cboSection.SelectedValue <> (gCnstAll) Then
+            If cboSection.SelectedValue = (gCnstCustom) Then
                 ucboFillBySort("CourseID", "Description", "Courses WHERE SectionID IN (" & cboSection.Tag & ")", cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
             Else
                 ucboFillBySort("CourseID", "Description", "Courses WHERE SectionID = " & cboSection.SelectedValue, cboCourse, conSchool, True, True, False, False, False, "2", "Asc", "CourseOrder", Nothing)
@@ -283,14 +283,14 @@ Public Class frmUploadAttendance
     Private Sub fillDivision()
         cboDivision.DataSource = Nothing
         cboDivision.Items.Clear()
-        If cboCourse.SelectedValue <> (-9999) Then
-            If cboCourse.SelectedValue = (-9998) Then
+        If cboCourse.SelectedValue <> (gCnstAll) Then
+            If cboCourse.SelectedValue = (gCnstCustom) Then
                 ucboFillBySort("DivisionID", "Description", "Divisions WHERE CourseID IN (" & cboCourse.Tag & ")", cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
             Else
                 ucboFillBySort("DivisionID", "Description", "Divisions WHERE CourseID = " & cboCourse.SelectedValue, cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
             End If
-        ElseIf cboSection.SelectedValue <> (-9999) Then
-            If cboSection.SelectedValue = (-9998) Then
+        ElseIf cboSection.SelectedValue <> (gCnstAll) Then
+            If cboSection.SelectedValue = (gCnstCustom) Then
                 ucboFillBySort("DivisionID", "Divisions.Description", "Divisions INNER JOIN Courses ON Divisions.CourseID = Courses.CourseID WHERE SectionID IN (" & cboSection.Tag & ")", cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
             Else
                 ucboFillBySort("DivisionID", "Divisions.Description", "Divisions INNER JOIN Courses ON Divisions.CourseID = Courses.CourseID WHERE SectionID = " & cboSection.SelectedValue, cboDivision, conSchool, True, True, False, False, False, "2", "Asc", "", Nothing)
@@ -356,26 +356,26 @@ Public Class frmUploadAttendance
         ' -9999 means no filter and -9998 a custom pick whose ids are in the combo's Tag. For
         ' divisions, -9997 means students with no division and -9996 students with any division.
         ' Any other value is a single id.
-        If cboSection.SelectedValue <> -9999 Then
-            If cboSection.SelectedValue = (-9998) Then
+        If cboSection.SelectedValue <> gCnstAll Then
+            If cboSection.SelectedValue = (gCnstCustom) Then
                 strQuery += " AND Courses.SectionID IN (" & cboSection.Tag & ")"
             Else
                 strQuery += " AND Courses.SectionID = " & cboSection.SelectedValue
             End If
         End If
-        If cboCourse.SelectedValue <> -9999 Then
-            If cboCourse.SelectedValue = (-9998) Then
+        If cboCourse.SelectedValue <> gCnstAll Then
+            If cboCourse.SelectedValue = (gCnstCustom) Then
                 strQuery += " AND Students.CourseID IN (" & cboCourse.Tag & ")"
             Else
                 strQuery += " AND Students.CourseID = " & cboCourse.SelectedValue
             End If
         End If
-        If cboDivision.SelectedValue <> -9999 Then
-            If cboDivision.SelectedValue = (-9998) Then
+        If cboDivision.SelectedValue <> gCnstAll Then
+            If cboDivision.SelectedValue = (gCnstCustom) Then
                 strQuery += " AND Students.DivisionId IN (" & cboDivision.Tag & ")"
-            ElseIf CStr(cboDivision.SelectedValue) = CStr(-9997L) Then
+            ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstBlank) Then
                 strQuery += " AND (Students.DivisionId is Null OR Students.DivisionId = 0)"
-            ElseIf CStr(cboDivision.SelectedValue) = CStr(-9996L) Then
+            ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstNonBlank) Then
                 strQuery += " AND (Students.DivisionId is not Null AND Students.DivisionId <> 0)"
             Else
                 strQuery += " AND Students.DivisionId = " & cboDivision.SelectedValue
@@ -404,12 +404,12 @@ Public Class frmUploadAttendance
 
             ' Only the division filter is applied here, because rows are matched to the student by
             ' DivisionId.
-            If cboDivision.SelectedValue <> -9999 Then
-                If cboDivision.SelectedValue = (-9998) Then
+            If cboDivision.SelectedValue <> gCnstAll Then
+                If cboDivision.SelectedValue = (gCnstCustom) Then
                     strOthers += " AND StudentAttendanceMaster.DivisionId IN (" & cboDivision.Tag & ")"
-                ElseIf CStr(cboDivision.SelectedValue) = CStr(-9997L) Then
+                ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstBlank) Then
                     strOthers += " AND (StudentAttendanceMaster.DivisionId is Null OR StudentAttendanceMaster.DivisionId = 0)"
-                ElseIf CStr(cboDivision.SelectedValue) = CStr(-9996L) Then
+                ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstNonBlank) Then
                     strOthers += " AND (StudentAttendanceMaster.DivisionId is not Null AND StudentAttendanceMaster.DivisionId <> 0)"
                 Else
                     strOthers += " AND StudentAttendanceMaster.DivisionId = " & cboDivision.SelectedValue
@@ -424,12 +424,12 @@ Public Class frmUploadAttendance
             strAbsentOthers = " SELECT Sum(-(StudentAttendanceDetails.ForNoon='A')+(-(StudentAttendanceDetails.AfterNoon='A')))/2 AS AbsentDays, StudentAttendanceDetails.AdmissionNo, StudentAttendanceMaster.DivisionId " _
                      & " FROM StudentAttendanceMaster INNER JOIN StudentAttendanceDetails ON StudentAttendanceMaster.AttendanceId = StudentAttendanceDetails.AttendanceId WHERE  StudentAttendanceMaster.AttDate <= " & sqlDate(dtpAttendance.Value, True)
 
-            If cboDivision.SelectedValue <> -9999 Then
-                If cboDivision.SelectedValue = (-9998) Then
+            If cboDivision.SelectedValue <> gCnstAll Then
+                If cboDivision.SelectedValue = (gCnstCustom) Then
                     strAbsentOthers += " AND StudentAttendanceMaster.DivisionId IN (" & cboDivision.Tag & ")"
-                ElseIf CStr(cboDivision.SelectedValue) = CStr(-9997L) Then
+                ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstBlank) Then
                     strAbsentOthers += " AND (StudentAttendanceMaster.DivisionId is Null OR StudentAttendanceMaster.DivisionId = 0)"
-                ElseIf CStr(cboDivision.SelectedValue) = CStr(-9996L) Then
+                ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstNonBlank) Then
                     strAbsentOthers += " AND (StudentAttendanceMaster.DivisionId is not Null AND StudentAttendanceMaster.DivisionId <> 0)"
                 Else
                     strAbsentOthers += " AND StudentAttendanceMaster.DivisionId = " & cboDivision.SelectedValue
@@ -686,12 +686,12 @@ Public Class frmUploadAttendance
                      & " StudentAttendanceMaster ON Divisions.DivisionId = StudentAttendanceMaster.DivisionId) ON (Sections.SectionID = Courses.SectionID) AND (Sections.SectionId = Courses.SectionId)) INNER JOIN Students ON (Divisions.DivisionId = Students.DivisionId) AND (Divisions.DivisionID = Students.DivisionID) AND (Courses.CourseID = Students.CourseID)" _
                      & "WHERE  StudentAttendanceMaster.AttDate <= " & sqlDate(dtpAttendance.Value, True)
 
-                    If cboDivision.SelectedValue <> -9999 Then
-                        If cboDivision.SelectedValue = (-9998) Then
+                    If cboDivision.SelectedValue <> gCnstAll Then
+                        If cboDivision.SelectedValue = (gCnstCustom) Then
                             strOthers += " AND StudentAttendanceMaster.DivisionId IN (" & cboDivision.Tag & ")"
-                        ElseIf CStr(cboDivision.SelectedValue) = CStr(-9997L) Then
+                        ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstBlank) Then
                             strOthers += " AND (StudentAttendanceMaster.DivisionId is Null OR StudentAttendanceMaster.DivisionId = 0)"
-                        ElseIf CStr(cboDivision.SelectedValue) = CStr(-9996L) Then
+                        ElseIf CStr(cboDivision.SelectedValue) = CStr(gCnstNonBlank) Then
                             strOthers += " AND (StudentAttendanceMaster.DivisionId is not Null AND Students.DivisionId <> 0)"
                         Else
                             strOthers += " AND StudentAttendanceMaster.DivisionId = " & cboDivision.SelectedValue
@@ -929,9 +929,9 @@ Public Class frmUploadAttendance
         Try
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = cboSection.Name Then
-                    If cboSection.SelectedValue <> -99999 And cboSection.SelectedValue <> Nothing Then
+                    If cboSection.SelectedValue <> gCnstSelect And cboSection.SelectedValue <> Nothing Then
                         ctrl = CType(cboSection, System.Windows.Forms.ComboBox)
-                        If cboSection.SelectedValue = -9998 Then
+                        If cboSection.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             ' listCheck runs before the saved pick is deleted, so the list reopens
                             ' with the earlier ticks; OK saves the new pick again.
@@ -1049,7 +1049,7 @@ Public Class frmUploadAttendance
                 End If
 
             Else
-                ctrl.SelectedValue = -9999L
+                ctrl.SelectedValue = gCnstAll
                 If cmbString = clscustomarray.Section Then
                     contentDelete(clscustomarray.Section)
                     getSectionId()
@@ -1064,7 +1064,7 @@ Public Class frmUploadAttendance
                 End If
             End If
             If chkCustomSelectAll.Checked Then
-                ctrl.SelectedValue = -9998L
+                ctrl.SelectedValue = gCnstCustom
                 If cmbString = clscustomarray.Section Then
                     getCourseId()
                     fillCourse()
@@ -1095,9 +1095,9 @@ Public Class frmUploadAttendance
         Try
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = cboCourse.Name Then
-                    If cboCourse.SelectedValue <> -99999 And cboCourse.SelectedValue <> Nothing Then
+                    If cboCourse.SelectedValue <> gCnstSelect And cboCourse.SelectedValue <> Nothing Then
                         ctrl = cboCourse
-                        If cboCourse.SelectedValue = -9998 Then
+                        If cboCourse.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Course, cboCourse)
                             showSelectCustom(cboCourse)
@@ -1136,9 +1136,9 @@ Public Class frmUploadAttendance
         Try
             If Not IsNothing(Me.ActiveControl) Then
                 If Me.ActiveControl.Name = cboDivision.Name Then
-                    If cboDivision.SelectedValue <> -99999 And cboDivision.SelectedValue <> Nothing Then
+                    If cboDivision.SelectedValue <> gCnstSelect And cboDivision.SelectedValue <> Nothing Then
                         ctrl = cboDivision
-                        If cboDivision.SelectedValue = -9998 Then
+                        If cboDivision.SelectedValue = gCnstCustom Then
                             chkCustomSelectAll.Checked = False
                             listCheck(clscustomarray.Division, cboDivision)
                             showSelectCustom(cboDivision)
@@ -1224,7 +1224,7 @@ Public Class frmUploadAttendance
     ''' </summary>
     Private Sub getCourseId()
         cboCourse.Tag = ""
-        If cboCourse.SelectedValue = -9999 Then
+        If cboCourse.SelectedValue = gCnstAll Then
             For i = 1 To cboCourse.Items.Count - 1 Step 1
                 If i = 1 Then
                     Dim rowv As DataRowView = cboCourse.Items(i)
@@ -1235,7 +1235,7 @@ Public Class frmUploadAttendance
 
                 End If
             Next
-        ElseIf cboCourse.SelectedValue = -9998 Then
+        ElseIf cboCourse.SelectedValue = gCnstCustom Then
             cboCourse.Tag = customCourseId
         Else
 
@@ -1244,7 +1244,7 @@ Public Class frmUploadAttendance
     End Sub
     Private Sub getSectionId()
         cboSection.Tag = ""
-        If cboSection.SelectedValue = -9999 Then
+        If cboSection.SelectedValue = gCnstAll Then
             For i = 1 To cboSection.Items.Count - 1 Step 1
                 If i = 1 Then
                     Dim rowv As DataRowView = cboSection.Items(i)
@@ -1255,7 +1255,7 @@ Public Class frmUploadAttendance
 
                 End If
             Next
-        ElseIf cboSection.SelectedValue = -9998 Then
+        ElseIf cboSection.SelectedValue = gCnstCustom Then
             cboSection.Tag = customSectionId
         Else
 
@@ -1294,13 +1294,13 @@ Public Class frmUploadAttendance
                     contentDelete(clscustomarray.Division)
                 End If
             End If
-            ctrl.SelectedValue = -9999L
+            ctrl.SelectedValue = gCnstAll
         End If
         chkCustomSelectAll.Checked = False
     End Sub
     Private Sub getDivisionId()
         cboDivision.Tag = ""
-        If cboDivision.SelectedValue = -9999 Then
+        If cboDivision.SelectedValue = gCnstAll Then
             For i = 1 To cboDivision.Items.Count - 1 Step 1
                 If i = 1 Then
                     Dim rowv As DataRowView = cboDivision.Items(i)
@@ -1311,7 +1311,7 @@ Public Class frmUploadAttendance
 
                 End If
             Next
-        ElseIf cboDivision.SelectedValue = -9998 Then
+        ElseIf cboDivision.SelectedValue = gCnstCustom Then
 
             cboDivision.Tag = customDivisionId
         Else
