@@ -22,7 +22,7 @@ Partial Public Class FrmStateUploadExams
 
         dtMarkEntry = New DataTable
         dtMarkEntry = getDataTable(getMarkEntryQuery, conSchool, tranObj)
-        Dim dtTotalMarkentry, j2, SubSubject As Long
+        Dim dtTotalMarkentry, lastAdmissionNo, SubSubject As Long
         strMasterKey = ""
 
         If dtMarkEntry.Rows.Count > 0 Then
@@ -198,10 +198,9 @@ Partial Public Class FrmStateUploadExams
                                     Print(fileNum, ",")
                                     Print(fileNum, """" & strMasterKey & """:[")
                                 End If
-                                ' j2 holds the AdmissionNo of the last student written in this
-                                ' array. A non-zero value means a student object is already there,
-                                ' so a comma is needed first. It is reset to 0 after each entry.
-                                If j2 <> 0 Then
+                                ' A non-zero lastAdmissionNo means a student object is already in this
+                                ' array, so a comma is needed first. It is reset to 0 after each entry.
+                                If lastAdmissionNo <> 0 Then
                                     Print(fileNum, ",")
                                 End If
                                 Print(fileNum, "{")
@@ -321,7 +320,7 @@ Partial Public Class FrmStateUploadExams
                                     End If
                                 End If
 
-                                j2 = dtResult(0)("AdmissionNo")
+                                lastAdmissionNo = dtResult(0)("AdmissionNo")
                                 strMasterKey = ""
                             End If
                         Next
@@ -329,7 +328,7 @@ Partial Public Class FrmStateUploadExams
 
                 End If
 
-                j2 = 0
+                lastAdmissionNo = 0
                 ' An empty strMasterKey means the student array was opened for this entry. The
                 ' array is closed here and the key restored, ready for the next entry's separator
                 ' check.

@@ -16,7 +16,7 @@ Partial Public Class FrmStateUploadExams
             Dim CeMax As Long
             Dim PeMax As Long
             Dim EntryMethod As String
-            Dim txtSstring As String
+            Dim strSubSubjectCond As String
             Dim txtSstring12 As String
             ' The timestamp is taken once before the loop, so every row inserted in one run shares
             ' the same UploadDate.
@@ -26,14 +26,14 @@ Partial Public Class FrmStateUploadExams
 
                 For Record = 0 To dtTempUsers1.Rows.Count - 1
                     If uNullStr(dtTempUsers1.Rows(Record).Item("SubSubjectId")) <> "" Then
-                        txtSstring = " And SubSubjectId=" & dtTempUsers1.Rows(Record).Item("SubSubjectId") & ""
+                        strSubSubjectCond = " And SubSubjectId=" & dtTempUsers1.Rows(Record).Item("SubSubjectId") & ""
                     Else
-                        txtSstring = ""
+                        strSubSubjectCond = ""
                     End If
                     ' The match key is staff, division, course subject and the selected term.
                     ' SubSubjectId is added only when the row has one, so a blank sub-subject can
                     ' match any existing row, and Rows(0) decides which UploadId is used.
-                    Dim strQuery As String = "SELECT UploadId FROM TabUploadMarkEntryeSSOnline WHERE StaffId=" & dtTempUsers1.Rows(Record).Item("StaffId") & " And DivisionId=" & dtTempUsers1.Rows(Record).Item("DivisionId") & " And TabCourseSubjectId=" & dtTempUsers1.Rows(Record).Item("TabCourseSubjectId") & " And EvaluationId=" & cboTerm.SelectedValue & "" & txtSstring & ""
+                    Dim strQuery As String = "SELECT UploadId FROM TabUploadMarkEntryeSSOnline WHERE StaffId=" & dtTempUsers1.Rows(Record).Item("StaffId") & " And DivisionId=" & dtTempUsers1.Rows(Record).Item("DivisionId") & " And TabCourseSubjectId=" & dtTempUsers1.Rows(Record).Item("TabCourseSubjectId") & " And EvaluationId=" & cboTerm.SelectedValue & "" & strSubSubjectCond & ""
                     dtGetUploadid = New DataTable
                     dtGetUploadid = getDataTable(strQuery, conSchool, tranObj)
                     If dtGetUploadid.Rows.Count > 0 Then
@@ -183,7 +183,7 @@ Partial Public Class FrmStateUploadExams
             Dim CeMax As Long
             Dim PeMax As Long
             Dim EntryMethod As String
-            Dim txtSstring As String
+            Dim strSubSubjectCond As String
             Dim txtSstring12 As String
             Dim upDatestr As String = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
             If dtTempUsers1.Rows.Count > 0 Then
@@ -215,11 +215,11 @@ Partial Public Class FrmStateUploadExams
                     ' that already have details are skipped entirely, with no update or insert.
                     If dtMarkEntryDetails.Rows.Count = 0 Then
                         If uNullStr(dtTempUsers1.Rows(Record).Item("SubSubjectId")) <> "" Then
-                            txtSstring = " And SubSubjectId=" & dtTempUsers1.Rows(Record).Item("SubSubjectId") & ""
+                            strSubSubjectCond = " And SubSubjectId=" & dtTempUsers1.Rows(Record).Item("SubSubjectId") & ""
                         Else
-                            txtSstring = ""
+                            strSubSubjectCond = ""
                         End If
-                        Dim strQuery As String = "SELECT UploadId FROM TabUploadMarkEntryeSSOnline WHERE StaffId=" & dtTempUsers1.Rows(Record).Item("StaffId") & " And DivisionId=" & dtTempUsers1.Rows(Record).Item("DivisionId") & " And TabCourseSubjectId=" & dtTempUsers1.Rows(Record).Item("TabCourseSubjectId") & " And EvaluationId=" & cboTerm.SelectedValue & "" & txtSstring & ""
+                        Dim strQuery As String = "SELECT UploadId FROM TabUploadMarkEntryeSSOnline WHERE StaffId=" & dtTempUsers1.Rows(Record).Item("StaffId") & " And DivisionId=" & dtTempUsers1.Rows(Record).Item("DivisionId") & " And TabCourseSubjectId=" & dtTempUsers1.Rows(Record).Item("TabCourseSubjectId") & " And EvaluationId=" & cboTerm.SelectedValue & "" & strSubSubjectCond & ""
                         dtGetUploadid = New DataTable
                         dtGetUploadid = getDataTable(strQuery, conSchool, tranObj)
                         If dtGetUploadid.Rows.Count > 0 Then

@@ -353,14 +353,14 @@ Partial Public Class FrmStateUploadExams
                             generate_Json_MarkEntry(tranObj)
                             If jsonCreated > 0 Then
 
-                                Dim tableNames As String = "MARK_ENTRY"
-                                Dim Status As Boolean = uploadtoeSSOnline(tableNames)
+                                Dim strFileActionKey As String = "MARK_ENTRY"
+                                Dim Status As Boolean = uploadtoeSSOnline(strFileActionKey)
                                 Me.Cursor = Cursors.Default
                                 If Status = True Then
                                     Dim dictionary As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strOnlineResponse)
                                     Dim description As String = dictionary("description")
-                                    Dim map As String = dictionary("content")
-                                    updateIsJsonGenerated(tranObj, map)
+                                    Dim onlineBatchId As String = dictionary("content")
+                                    updateIsJsonGenerated(tranObj, onlineBatchId)
                                     UpdateParams("z†‰‰|z‹")
                                     uMsgI(" MarkEntry upload started...")
                                     startTimer()

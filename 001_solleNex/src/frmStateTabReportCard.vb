@@ -151,11 +151,11 @@ Public Class frmStateTabReportCard
             .fileActionKey = fileActionKey
             .jsonFileName = strJsonFileName
             .password = isAuthenticatedUser
-            Dim blnFileUpload As Integer = .UploadUASReportCards()
+            Dim intResult As Integer = .UploadUASReportCards()
             strOnlineResponse = .onlineResponse
             ' A zero result from UploadUASReportCards means failure; any other value counts as
             ' success.
-            Return IIf(blnFileUpload = 0, False, True)
+            Return IIf(intResult = 0, False, True)
 
         End With
     End Function

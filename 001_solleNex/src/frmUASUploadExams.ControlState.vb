@@ -9,64 +9,64 @@ Partial Public Class frmUASUploadExams
     Private Sub getDivisionId()
         Dim tblAllDivision As New DataTable
         Dim intDivisionCount As Integer
-        Dim isUserId As String = ""
-        Dim isUserId_ As String = ""
+        Dim strPowerFilter As String = ""
+        Dim strSubSubjectPowerFilter As String = ""
 
         ' Any user selection other than a single id filters by the comma list kept in cboUser.Tag.
         If cboUser.SelectedValue <> gCnstAll Then
             If cboUser.SelectedValue = gCnstCustom Then
-                isUserId = " USAUserPower.UserId IN (" & cboUser.Tag & ")"
+                strPowerFilter = " USAUserPower.UserId IN (" & cboUser.Tag & ")"
             Else
-                isUserId = " USAUserPower.UserId = " & cboUser.SelectedValue & ""
+                strPowerFilter = " USAUserPower.UserId = " & cboUser.SelectedValue & ""
             End If
         Else
-            isUserId = " USAUserPower.UserId IN (" & cboUser.Tag & ")"
+            strPowerFilter = " USAUserPower.UserId IN (" & cboUser.Tag & ")"
         End If
 
         ' The same user filter is built again for the sub-subject table, which forms the second
         ' half of the UNION.
         If cboUser.SelectedValue <> gCnstAll Then
             If cboUser.SelectedValue = gCnstCustom Then
-                isUserId_ = " USAUserPowerSubSubject.UserId IN (" & cboUser.Tag & ")"
+                strSubSubjectPowerFilter = " USAUserPowerSubSubject.UserId IN (" & cboUser.Tag & ")"
             Else
-                isUserId_ = " USAUserPowerSubSubject.UserId = " & cboUser.SelectedValue & ""
+                strSubSubjectPowerFilter = " USAUserPowerSubSubject.UserId = " & cboUser.SelectedValue & ""
             End If
         Else
-            isUserId_ = " USAUserPowerSubSubject.UserId IN (" & cboUser.Tag & ")"
+            strSubSubjectPowerFilter = " USAUserPowerSubSubject.UserId IN (" & cboUser.Tag & ")"
         End If
 
 
         If cboCourse.SelectedValue <> gCnstAll Then
             If cboCourse.SelectedValue = gCnstCustom Then
-                isUserId = isUserId & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
+                strPowerFilter = strPowerFilter & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
             Else
-                isUserId = isUserId & " AND USACoursePart.CourseID = " & cboCourse.SelectedValue & ""
+                strPowerFilter = strPowerFilter & " AND USACoursePart.CourseID = " & cboCourse.SelectedValue & ""
             End If
         Else
             ' getCourseId runs before cboCourse.Tag is read in this branch. The second course
             ' block below reads Tag again without calling it.
             getCourseId()
-            isUserId = isUserId & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
+            strPowerFilter = strPowerFilter & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
         End If
 
         If cboCourse.SelectedValue <> gCnstAll Then
             If cboCourse.SelectedValue = gCnstCustom Then
-                isUserId_ = isUserId_ & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
+                strSubSubjectPowerFilter = strSubSubjectPowerFilter & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
             Else
-                isUserId_ = isUserId_ & " AND USACoursePart.CourseID = " & cboCourse.SelectedValue & ""
+                strSubSubjectPowerFilter = strSubSubjectPowerFilter & " AND USACoursePart.CourseID = " & cboCourse.SelectedValue & ""
             End If
         Else
-            isUserId_ = isUserId_ & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
+            strSubSubjectPowerFilter = strSubSubjectPowerFilter & " AND USACoursePart.CourseID IN (" & cboCourse.Tag & ")"
         End If
 
 
         ' UNION drops division ids that appear in both halves.
         Dim strQ As String = "(SELECT DISTINCT USAUserPower.DivisionId
                         FROM (USACoursePart INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId)
-                        INNER JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId WHERE " & isUserId & ")
+                        INNER JOIN USAUserPower ON USACourseSubject.CourseSubjectId = USAUserPower.CourseSubjectId WHERE " & strPowerFilter & ")
                         UNION (SELECT DISTINCT USAUserPowerSubSubject.DivisionId
                         FROM (USACoursePart INNER JOIN USACourseSubject ON USACoursePart.CoursePartId = USACourseSubject.CoursePartId)
-                        INNER JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId WHERE " & isUserId_ & ")"
+                        INNER JOIN USAUserPowerSubSubject ON USACourseSubject.CourseSubjectId = USAUserPowerSubSubject.CourseSubjectId WHERE " & strSubSubjectPowerFilter & ")"
 
         tblAllDivision = getDataTable(strQ, Nothing, Nothing)
         ' Empty when no division matches. Otherwise it is a comma list such as "3, 7".

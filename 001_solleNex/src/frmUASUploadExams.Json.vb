@@ -67,7 +67,7 @@ Partial Public Class frmUASUploadExams
             ' Print adds no line break, so the whole file is a single line of JSON.
             Print(fileNum, "[")
 
-            Dim drStudyPlan() As DataRow
+            Dim drMarks() As DataRow
 
             For i = 0 To dtEntry.Rows.Count - 1
                 optionSubjectId = 0
@@ -150,10 +150,10 @@ Partial Public Class frmUASUploadExams
                                 ' Only the first matching mark row per student is written, and
                                 ' students without one are skipped. The filter compares
                                 ' AdmissionNo unquoted, so it expects a numeric value.
-                                drStudyPlan = dtTrialMark.Select("AdmissionNo=" & dtStud.Rows(h).Item("AdmissionNo"))
+                                drMarks = dtTrialMark.Select("AdmissionNo=" & dtStud.Rows(h).Item("AdmissionNo"))
 
-                                Dim dtRows As Long = drStudyPlan.Count
-                                If drStudyPlan.Count > 0 Then
+                                Dim dtRows As Long = drMarks.Count
+                                If drMarks.Count > 0 Then
                                     If strMasterKey <> "" Then
                                         Print(fileNum, ",")
                                         Print(fileNum, """" & strMasterKey & """:[")
@@ -168,13 +168,13 @@ Partial Public Class frmUASUploadExams
 
                                     Print(fileNum, "{")
 
-                                    masterKey = drStudyPlan(0).Item("Mark").ToString
+                                    masterKey = drMarks(0).Item("Mark").ToString
 
-                                    Print(fileNum, """OfflineStudentId"":" & txtInstllationId.Text & drStudyPlan(0).Item("AdmissionNo").ToString & ",")
-                                    Print(fileNum, """Attendance"":""" & replaceJson(drStudyPlan(0).Item("Attendance").ToString) & """,")
+                                    Print(fileNum, """OfflineStudentId"":" & txtInstllationId.Text & drMarks(0).Item("AdmissionNo").ToString & ",")
+                                    Print(fileNum, """Attendance"":""" & replaceJson(drMarks(0).Item("Attendance").ToString) & """,")
 
-                                    If drStudyPlan(0).Item("Mark").ToString <> "" Then
-                                        Print(fileNum, """TeMark"":" & drStudyPlan(0).Item("Mark").ToString & ",")
+                                    If drMarks(0).Item("Mark").ToString <> "" Then
+                                        Print(fileNum, """TeMark"":" & drMarks(0).Item("Mark").ToString & ",")
                                     Else
                                         Print(fileNum, """TeMark"":null,")
                                     End If
@@ -182,8 +182,8 @@ Partial Public Class frmUASUploadExams
                                     Print(fileNum, """PeMark"":null,")
                                     Print(fileNum, """CeMark"":null,")
 
-                                    If drStudyPlan(0).Item("GradeName").ToString <> "" Then
-                                        Print(fileNum, """TeGrade"":""" & replaceJson(drStudyPlan(0).Item("GradeName").ToString) & """,")
+                                    If drMarks(0).Item("GradeName").ToString <> "" Then
+                                        Print(fileNum, """TeGrade"":""" & replaceJson(drMarks(0).Item("GradeName").ToString) & """,")
                                     Else
                                         Print(fileNum, """TeGrade"":null,")
                                     End If
@@ -191,7 +191,7 @@ Partial Public Class frmUASUploadExams
                                     Print(fileNum, """PeGrade"":null,")
                                     Print(fileNum, """CeGrade"":null}")
 
-                                    studentId = drStudyPlan(0).Item("AdmissionNo")
+                                    studentId = drMarks(0).Item("AdmissionNo")
                                     strMasterKey = ""
                                 End If
 
@@ -215,15 +215,15 @@ Partial Public Class frmUASUploadExams
                                 ' Unlike the tool-less branch, this writes every mark row for the
                                 ' first dtTool row's trial tool, not one row per student in
                                 ' dtStud. dtTool must hold at least one row or Rows(0) throws.
-                                drStudyPlan = dtTrialMark.Select("CourseSubSubjectTrialToolId=" & dtTool.Rows(0).Item("CourseSubSubjectTrialToolId"))
+                                drMarks = dtTrialMark.Select("CourseSubSubjectTrialToolId=" & dtTool.Rows(0).Item("CourseSubSubjectTrialToolId"))
                             Else
-                                drStudyPlan = dtTrialMark.Select("CourseSubjectTrialToolId=" & dtTool.Rows(0).Item("CourseSubjectTrialToolId"))
+                                drMarks = dtTrialMark.Select("CourseSubjectTrialToolId=" & dtTool.Rows(0).Item("CourseSubjectTrialToolId"))
                             End If
 
-                            Dim dtRows As Long = drStudyPlan.Count
-                            If drStudyPlan.Count > 0 Then
+                            Dim dtRows As Long = drMarks.Count
+                            If drMarks.Count > 0 Then
 
-                                For n = 0 To drStudyPlan.Count - 1
+                                For n = 0 To drMarks.Count - 1
                                     If strMasterKey <> "" Then
                                         Print(fileNum, ",")
                                         Print(fileNum, """" & strMasterKey & """:[")
@@ -235,14 +235,14 @@ Partial Public Class frmUASUploadExams
 
                                     Print(fileNum, "{")
 
-                                    masterKey = drStudyPlan(n).Item("ToolMark").ToString
-                                    voluntary = drStudyPlan(n).Item("Attendance").ToString
+                                    masterKey = drMarks(n).Item("ToolMark").ToString
+                                    voluntary = drMarks(n).Item("Attendance").ToString
 
-                                    Print(fileNum, """OfflineStudentId"":" & txtInstllationId.Text & drStudyPlan(n).Item("AdmissionNo").ToString & ",")
-                                    Print(fileNum, """Attendance"":""" & replaceJson(drStudyPlan(n).Item("Attendance").ToString) & """,")
+                                    Print(fileNum, """OfflineStudentId"":" & txtInstllationId.Text & drMarks(n).Item("AdmissionNo").ToString & ",")
+                                    Print(fileNum, """Attendance"":""" & replaceJson(drMarks(n).Item("Attendance").ToString) & """,")
 
-                                    If drStudyPlan(n).Item("ToolMark").ToString <> "" Then
-                                        Print(fileNum, """TeMark"":" & drStudyPlan(n).Item("ToolMark").ToString & ",")
+                                    If drMarks(n).Item("ToolMark").ToString <> "" Then
+                                        Print(fileNum, """TeMark"":" & drMarks(n).Item("ToolMark").ToString & ",")
                                     Else
                                         Print(fileNum, """TeMark"":null,")
                                     End If
@@ -253,10 +253,10 @@ Partial Public Class frmUASUploadExams
 
                                     ' The grade falls back from the tool's grade to the overall
                                     ' grade, then to null.
-                                    If drStudyPlan(n).Item("ToolGradeName").ToString <> "" Then
-                                        Print(fileNum, """TeGrade"":""" & replaceJson(drStudyPlan(n).Item("ToolGradeName").ToString) & """,")
-                                    ElseIf drStudyPlan(n).Item("GradeName").ToString <> "" Then
-                                        Print(fileNum, """TeGrade"":""" & replaceJson(drStudyPlan(n).Item("GradeName").ToString) & """,")
+                                    If drMarks(n).Item("ToolGradeName").ToString <> "" Then
+                                        Print(fileNum, """TeGrade"":""" & replaceJson(drMarks(n).Item("ToolGradeName").ToString) & """,")
+                                    ElseIf drMarks(n).Item("GradeName").ToString <> "" Then
+                                        Print(fileNum, """TeGrade"":""" & replaceJson(drMarks(n).Item("GradeName").ToString) & """,")
                                     Else
                                         Print(fileNum, """TeGrade"":null,")
                                     End If
@@ -264,7 +264,7 @@ Partial Public Class frmUASUploadExams
                                     Print(fileNum, """PeGrade"":null,")
                                     Print(fileNum, """CeGrade"":null}")
 
-                                    studentId = drStudyPlan(n).Item("AdmissionNo")
+                                    studentId = drMarks(n).Item("AdmissionNo")
                                     strMasterKey = ""
                                 Next
 

@@ -28,8 +28,8 @@ Partial Public Class frmUASUploadExams
                             ' A zero count means nothing was generated, so the transaction is
                             ' rolled back and the part-specific or "No data" message is shown.
                             If jsonCreated > 0 Then
-                                Dim GUID As String = "MARK_ENTRY_NEW"
-                                Dim blnSuccess As Boolean = uploadtoeSSOnline(GUID)
+                                Dim strFileActionKey As String = "MARK_ENTRY_NEW"
+                                Dim blnSuccess As Boolean = uploadtoeSSOnline(strFileActionKey)
                                 ' The cursor is restored before any result message is shown.
                                 Me.Cursor = Cursors.Default
                                 If blnSuccess Then
@@ -38,8 +38,8 @@ Partial Public Class frmUASUploadExams
                                     ' the transaction back.
                                     Dim responseDictionary As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strOnlineResponse)
                                     Dim desc As String = responseDictionary("description")
-                                    Dim cont As String = responseDictionary("content")
-                                    updateIsJsonGenerated(tranObj, cont)
+                                    Dim onlineBatchId As String = responseDictionary("content")
+                                    updateIsJsonGenerated(tranObj, onlineBatchId)
                                     updateMarkEntry(tranObj, "COMPLETED")
                                     mdlGeneral.UpdateParams("z†‰‰|z‹")
                                     uMsgI("Uploaded Successfully")

@@ -510,21 +510,21 @@ Partial Public Class frmUASUploadExams
                                 If jsonCreated > 0 Then
 
 
-                                    Dim onlineTableName As String = "MARK_ENTRY"
-                                    Dim state As Boolean = uploadtoeSSOnline(onlineTableName)
+                                    Dim strFileActionKey As String = "MARK_ENTRY"
+                                    Dim state As Boolean = uploadtoeSSOnline(strFileActionKey)
 
                                     Cursor = Cursors.Default
                                     If state Then
                                         ' The response must hold "description" and "content" keys.
                                         ' A missing key throws KeyNotFoundException, which the
                                         ' catch below turns into a rollback.
-                                        Dim content = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strOnlineResponse)
-                                        Dim description As String = content("description")
-                                        Dim arrayContent As String = content("content")
+                                        Dim responseDictionary = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strOnlineResponse)
+                                        Dim description As String = responseDictionary("description")
+                                        Dim onlineBatchId As String = responseDictionary("content")
                                         ' The JSON-generated flags are updated inside the same
                                         ' transaction, so they are kept only if the commit below
                                         ' runs.
-                                        updateIsJsonGenerated(sqlTrans, arrayContent)
+                                        updateIsJsonGenerated(sqlTrans, onlineBatchId)
 
                                         ' This stores the same value that btnUpload_Click compares
                                         ' against, so later uploads skip the login dialog.
