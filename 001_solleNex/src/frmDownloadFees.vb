@@ -1448,7 +1448,7 @@ Public Class frmDownloadFees
     ''' <summary>
     ''' Bound through Handles MyBase.Load, so the method name plays no part.
     ''' </summary>
-    Private Sub frmDownloadAttendance_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmDownloadFees_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Me.Cursor = Cursors.WaitCursor
             init()

@@ -1,7 +1,7 @@
 Partial Public Class frmUASDownloadMarks
     Inherits System.Windows.Forms.Form
 
-    Private Sub frmUASDownloadExam_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmUASDownloadMarks_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Cursor = Cursors.WaitCursor
             init()

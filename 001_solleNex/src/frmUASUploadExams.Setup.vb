@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 Partial Public Class frmUASUploadExams
     Inherits System.Windows.Forms.Form
 
-    Private Sub frmMarkEntryToeSSOnline_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmUASUploadExams_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Me.Cursor = Cursors.WaitCursor
             init()
