@@ -49,7 +49,7 @@ Partial Public Class FrmStateUploadExams
                     Exit Sub
                 End If
                 jsonResponse = strOnlineResponse
-                Dim dict = CType(JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(jsonResponse), Dictionary(Of String, Object))
+                Dim dict = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(jsonResponse)
                 uploadedId = dict("uploadedId")
                 ' Builds a comma list with the first character of each entry removed, and entries
                 ' after the first trimmed. For example, "x12, x13" becomes "12,13".

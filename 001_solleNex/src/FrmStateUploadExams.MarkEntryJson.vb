@@ -33,7 +33,7 @@ Partial Public Class FrmStateUploadExams
             ' The random suffix makes a clash with an earlier export's file unlikely, e.g.
             ' "12_state_markentry483920175.json". Next excludes its upper bound, so the suffix
             ' always has nine digits.
-            strFileName = txtInstllationId.Text.ToString & ("_state_markentry") & rnd.Next(100000000, 999999999) & ".json"
+            strFileName = txtInstllationId.Text & "_state_markentry" & rnd.Next(100000000, 999999999) & ".json"
             fileNum = FreeFile()
             ' Print adds no line breaks, so the whole array is written on one line.
             FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
@@ -68,7 +68,7 @@ Partial Public Class FrmStateUploadExams
                 End If
                 Print(fileNum, """OfflineToolId"": null,")
                 Print(fileNum, """OfflineStaffId"":" & txtInstllationId.Text & dtMarkEntry.Rows(i)("StaffId").ToString & ",")
-                Print(fileNum, """ExamName"":""" & replaceJson(cboTerm.Text.ToString) & """,")
+                Print(fileNum, """ExamName"":""" & replaceJson(cboTerm.Text) & """,")
 
                 ' Only "S" means mark entry; any other value, including empty, is treated as grade
                 ' entry.

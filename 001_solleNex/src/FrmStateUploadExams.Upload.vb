@@ -28,7 +28,7 @@ Partial Public Class FrmStateUploadExams
             My.Computer.FileSystem.CreateDirectory(uploadFolder)
 
 
-            strFileName = Me.txtInstllationId.Text.ToString & "_state_markentry" & rnd.Next(100000000, 999999999) & ".json"
+            strFileName = Me.txtInstllationId.Text & "_state_markentry" & rnd.Next(100000000, 999999999) & ".json"
 
             fileNum = FreeFile()
 
@@ -72,7 +72,7 @@ Partial Public Class FrmStateUploadExams
                     End If
                     Print(fileNum, """" & "OfflineToolId" & """" & ":" & " null,")
                     Print(fileNum, """" & "OfflineStaffId" & """" & ":" & txtInstllationId.Text & dtExams.Rows(intRecordCount)("StaffId").ToString & ",")
-                    Print(fileNum, """" & "ExamName" & """" & ":" & """" & replaceJson(cboTerm.Text.ToString) & """" & ",")
+                    Print(fileNum, """" & "ExamName" & """" & ":" & """" & replaceJson(cboTerm.Text) & """" & ",")
                     If dtExams.Rows(intRecordCount)("EntryMethod").ToString = "S" Then
                         MarkEntry = "Mark"
                     Else

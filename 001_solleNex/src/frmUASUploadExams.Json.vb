@@ -57,7 +57,7 @@ Partial Public Class frmUASUploadExams
 
             ' The upper bound of Next is exclusive, so the suffix is a 9-digit number from
             ' 100000000 to 999999998, e.g. 12_uas_markentry482913775.json.
-            strFileName = txtInstllationId.Text.ToString + "_uas_markentry" & ranNum.Next(100000000, 999999999).ToString & ".json"
+            strFileName = txtInstllationId.Text + "_uas_markentry" & ranNum.Next(100000000, 999999999).ToString & ".json"
 
             fileNum = FreeFile()
             ' OpenMode.Output creates the file, replacing any file of the same name.
@@ -114,7 +114,7 @@ Partial Public Class frmUASUploadExams
                 End If
 
                 Print(fileNum, """OfflineStaffId"":" & txtInstllationId.Text & dtEntry.Rows(i).Item("StaffId").ToString & ",")
-                Print(fileNum, """ExamName"":""" & replaceJson(cboTerm.Text.ToString & "_" & cboTrial.Text.ToString) & """,")
+                Print(fileNum, """ExamName"":""" & replaceJson(cboTerm.Text & "_" & cboTrial.Text) & """,")
                 ' Apostrophes are removed from the caption before JSON escaping.
                 Print(fileNum, """EntryMethod"":""" & replaceJson(dtEntry.Rows(i).Item("TECaption").ToString.Replace("'", "")) & """,")
                 ' A maximum of 0 is sent as null rather than 0.
@@ -351,7 +351,7 @@ Partial Public Class frmUASUploadExams
             uploadFolder = "C:\LORRATRA\TOWEB\ESSONLINE\UPLOADS\" & txtInstllationId.Text & "\"
             My.Computer.FileSystem.CreateDirectory(uploadFolder)
 
-            strFileName = txtInstllationId.Text.ToString + "_uas_markentry" & ranNum.Next(100000000, 999999999).ToString & ".json"
+            strFileName = txtInstllationId.Text + "_uas_markentry" & ranNum.Next(100000000, 999999999).ToString & ".json"
 
             fileNum = FreeFile()
             FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
@@ -441,7 +441,7 @@ Partial Public Class frmUASUploadExams
                     End If
 
                     Print(fileNum, """OfflineStaffId"":" & txtInstllationId.Text & dtEntry.Rows(i).Item("StaffId").ToString & ",")
-                    Print(fileNum, """ExamName"":""" & replaceJson(cboTerm.Text.ToString & "_" & cboTrial.Text.ToString) & """,")
+                    Print(fileNum, """ExamName"":""" & replaceJson(cboTerm.Text & "_" & cboTrial.Text) & """,")
                     Print(fileNum, """EntryMethod"":""" & replaceJson(dtEntry.Rows(i).Item("TECaption").ToString.Replace("'", "")) & """,")
                     If dtEntry.Rows(i).Item("TEMax") = 0 Then
 
