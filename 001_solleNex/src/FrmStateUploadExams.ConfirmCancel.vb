@@ -135,7 +135,6 @@ Partial Public Class FrmStateUploadExams
     Public Sub confirm()
         Dim tran As OleDbTransaction = Nothing
         Dim blnTransaction As Boolean = False
-        Dim dtUpload As New DataTable
         Try
             If isEnableUpload() Then
                 strFileName = ""

@@ -22,7 +22,7 @@ Partial Public Class FrmStateUploadExams
 
         dtMarkEntry = New DataTable
         dtMarkEntry = getDataTable(getMarkEntryQuery, conSchool, tranObj)
-        Dim dtTotalMarkentry, lastAdmissionNo, SubSubject As Long
+        Dim lastAdmissionNo, SubSubject As Long
         strMasterKey = ""
 
         If dtMarkEntry.Rows.Count > 0 Then
@@ -188,7 +188,6 @@ Partial Public Class FrmStateUploadExams
                             ' AdmissionNo is compared unquoted, as a number. When several detail
                             ' rows match, only the first is written.
                             dtResult = dtMarkEntryDetails.Select("AdmissionNo=" & dtStudent.Rows(j)("AdmissionNo"))
-                            dtTotalMarkentry = dtResult.Count
                             If dtResult.Count > 0 Then
                                 ' The array key is written only with the first student who has
                                 ' marks, and strMasterKey is then cleared so later students join

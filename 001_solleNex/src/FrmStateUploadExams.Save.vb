@@ -17,7 +17,6 @@ Partial Public Class FrmStateUploadExams
             Dim PeMax As Long
             Dim EntryMethod As String
             Dim strSubSubjectCond As String
-            Dim txtSstring12 As String
             ' The timestamp is taken once before the loop, so every row inserted in one run shares
             ' the same UploadDate.
             Dim upDatestr As String = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
@@ -184,7 +183,6 @@ Partial Public Class FrmStateUploadExams
             Dim PeMax As Long
             Dim EntryMethod As String
             Dim strSubSubjectCond As String
-            Dim txtSstring12 As String
             Dim upDatestr As String = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
             If dtTempUsers1.Rows.Count > 0 Then
 

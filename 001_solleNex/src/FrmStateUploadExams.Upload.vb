@@ -201,7 +201,6 @@ Partial Public Class FrmStateUploadExams
     End Sub
 
     Private Sub updateFailedRecords(ByVal id As Long, ByVal TeMax As String, ByVal CeMax As String, ByVal PeMax As String, ByVal EntryType As String, ByVal status As String, ByVal tranObj As OleDb.OleDbTransaction)
-        Dim sp_AddApplicationDetail1 As New OleDb.OleDbCommand
         Dim sadaman_insert_commd2 As String = "UPDATE TabUploadMarkEntryeSSOnline SET IsJsonGenerated = 'N' ,TEMax= " & TeMax & ",CEMax=" & CeMax & ",PEMax=" & PeMax & ",EntryMethod= " & EntryType & " , UploadStatus = " & strSQL(status) & " WHERE UploadId =" & id & ""
         Dim AddGrpAppSqlCommand1 As OleDb.OleDbCommand = New OleDb.OleDbCommand(sadaman_insert_commd2, conSchool, tranObj)
 
@@ -297,7 +296,6 @@ Partial Public Class FrmStateUploadExams
     End Function
 
     Private Sub updateMarkEntry(ByVal tranObj As OleDb.OleDbTransaction, ByVal status As String)
-        Dim sp_AddApplicationDetail1 As New OleDb.OleDbCommand
         Dim sadaman_insert_commd2 As String = "UPDATE TabUploadMarkEntryeSSOnline SET UploadStatus = " & strSQL(status) & ", DownloadStatus='N' WHERE UploadStatus = 'QUEUED'"
         Dim AddGrpAppSqlCommand1 As OleDb.OleDbCommand = New OleDb.OleDbCommand(sadaman_insert_commd2, conSchool, tranObj)
 

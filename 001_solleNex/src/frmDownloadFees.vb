@@ -514,7 +514,6 @@ Public Class frmDownloadFees
     End Sub
 
     Private Function IsFineFirstPaid(admNo As Long, cn As OleDb.OleDbConnection, tranObj As OleDb.OleDbTransaction) As Boolean
-        Dim dtCollected As New DataTable
         Dim IsCollected As Boolean
         Dim qrystr As String
         If rbtFeesSchedule.Checked Then
@@ -1169,7 +1168,6 @@ Public Class frmDownloadFees
             End If
         End If
 
-        Dim dt As New DataTable
         busStopId = getBusStopId(adminNo, transObj, cn)
 
         qrystr = busFeesToPay(adminNo, busStopId, transObj, cn)

@@ -44,7 +44,6 @@ Public Class frmPatch
         ' Years are processed newest first. Each Description is turned into a database file name
         ' below.
         strCon = "SELECT AcademicYearID,Description FROM AcademicYear ORDER BY AcademicYearID DESC"
-        yearDtTable = New DataTable
         yearDtTable = getDataTable(strCon, conReg, Nothing)
 
         ' Zero rows means no year database is touched, but UpdateParams still runs.
@@ -599,7 +598,6 @@ Public Class frmPatch
     Private Function createNewField(conval As OleDbConnection, tableName As String, FieldName As String, fieldType As String, Optional fieldSize As Integer = -1) As Boolean
         On Error Resume Next
 
-        Dim dt As New DataTable
         Dim strQuery As String
         getDataTable("SELECT " & FieldName & " FROM " & tableName & " WHERE 1=2", conval, Nothing)
 
@@ -627,7 +625,6 @@ Public Class frmPatch
     Private Sub deleteField(cn As OleDbConnection, tableName As String, FieldName As String)
         On Error Resume Next
         Dim strQuery As String
-        Dim dt As New DataTable
         getDataTable("SELECT " & FieldName & " FROM " & tableName & " WHERE 1=2", cn, Nothing)
         If Err.Number <> 0 Then
             Err.Clear()
@@ -647,7 +644,6 @@ Public Class frmPatch
     ''' </summary>
     Private Function ModifyFielldType(cn As OleDbConnection, tableName As String, FieldName As String, fieldType As String) As Boolean
         On Error Resume Next
-        Dim dts As New DataSet
         Dim strQuery As String
 
         Dim cmd As New OleDbCommand

@@ -62,7 +62,6 @@ Partial Public Class frmUASDownloadMarks
     ''' </summary>
     Private Sub update(ByVal tranObj As OleDbTransaction)
         Dim Str As String
-        Dim cmd1 As New OleDbCommand
         Dim dtDet, dt1 As DataTable
         Dim i, j As Integer
         tot = 0

@@ -70,7 +70,7 @@ Partial Public Class frmUASUploadExams
 
 
     Private Sub CancelUploading()
-        Dim strFileName, strSubSubjectId As String
+        Dim strSubSubjectId As String
         Dim lngCount, lngCount1 As Long
         Dim subCount As Long = 0
         ' uploadId is cleared once here, and getUploadedId then appends to it for every row of
@@ -233,7 +233,6 @@ Partial Public Class frmUASUploadExams
 
     End Sub
     Private Sub updateUploadMarkEntryeSSOnline(id As Long, maxMark As String, tranObj As OleDbTransaction)
-        Dim dbCommand As New OleDbCommand
         Dim strUpdate As String
         Dim dbCommand1 As OleDbCommand
         ' Ids of zero or less are skipped without touching the table.
@@ -245,7 +244,6 @@ Partial Public Class frmUASUploadExams
         End If
     End Sub
     Private Sub updateFailedRecords(id As Long, maxMark As String, status As String, tranObj As OleDbTransaction)
-        Dim dbCommand As New OleDbCommand
         Dim strUpdate As String
         Dim dbCommand1 As OleDbCommand
         strUpdate = "UPDATE USAUploadMarkEntryeSSOnline SET IsJsonGenerated = 'N', UploadStatus = " & strSQL(status) & " WHERE UploadId =" & id & ""
@@ -255,7 +253,6 @@ Partial Public Class frmUASUploadExams
 
     End Sub
     Private Sub updateIsJsonGenerated(tranObj As OleDbTransaction, batchId As String)
-        Dim dbCommand As New OleDbCommand
         Dim strUpdate As String
         Dim dbCommand1 As OleDbCommand
         ' This marks every row still at IsJsonGenerated='N' as QUEUED under the given batch, not
@@ -266,7 +263,6 @@ Partial Public Class frmUASUploadExams
         dbCommand1.Dispose()
     End Sub
     Private Sub updateMarkEntry(tranObj As OleDbTransaction, status As String)
-        Dim dbCommand As New OleDbCommand
         Dim strUpdate As String
         Dim dbCommand1 As OleDbCommand
         ' Every QUEUED row gets the new status, and DownloadStatus is reset to 'N' on each of
@@ -311,12 +307,10 @@ Partial Public Class frmUASUploadExams
     ''' IsInsertedTELVILIOOnline. Returns False when there are no division ids.
     ''' </summary>
     Private Function isStudentsUploded() As Boolean
-        Dim dbCommand As New OleDbCommand
         Dim strStudentSQL As String
         Dim dbStudent As OleDbCommand
         Dim dbRead As OleDbDataReader
         Dim IsAvail As Boolean = True
-        Dim lastChrstr As String
         getDivisionId()
         If strDivisionID <> "" Then
             If cboCourse.SelectedValue <> gCnstAll Then
@@ -368,7 +362,6 @@ Partial Public Class frmUASUploadExams
     Sub confirm()
         Dim objTran As OleDbTransaction
         Dim blnTranStarted As Boolean = False
-        Dim dtAppl As New DataTable
         Dim blnSuccess As Boolean
         Try
             If isEnableUpload() Then

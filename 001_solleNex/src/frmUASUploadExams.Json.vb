@@ -152,7 +152,6 @@ Partial Public Class frmUASUploadExams
                                 ' AdmissionNo unquoted, so it expects a numeric value.
                                 drMarks = dtTrialMark.Select("AdmissionNo=" & dtStud.Rows(h).Item("AdmissionNo"))
 
-                                Dim dtRows As Long = drMarks.Count
                                 If drMarks.Count > 0 Then
                                     If strMasterKey <> "" Then
                                         Print(fileNum, ",")
@@ -220,7 +219,6 @@ Partial Public Class frmUASUploadExams
                                 drMarks = dtTrialMark.Select("CourseSubjectTrialToolId=" & dtTool.Rows(0).Item("CourseSubjectTrialToolId"))
                             End If
 
-                            Dim dtRows As Long = drMarks.Count
                             If drMarks.Count > 0 Then
 
                                 For n = 0 To drMarks.Count - 1
@@ -326,7 +324,6 @@ Partial Public Class frmUASUploadExams
         Dim dtEntry As DataTable
         Dim courseSubjectId As Long
         Dim divisionId As Long
-        Dim studentId As Long
         Dim subjectId As Long
         Dim subSubjectId As Long
         Dim optionSubjectId As Long
