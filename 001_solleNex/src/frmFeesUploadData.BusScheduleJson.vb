@@ -48,19 +48,19 @@ Partial Public Class frmFeesUploadData
         With dgvUploadData
             For i = 0 To .Rows.Count - 1
 
-                Dim administionNo As String = .Rows(i).Cells(0).Value.ToString()
+                Dim administionNo As String = .Rows(i).Cells(cxStdAdmissionNo).Value.ToString()
                 ' This loads the bus-stop assignment of every student. The row filter below
                 ' narrows it to the current student.
                 strSql = "SELECT unStopMaster.StopName, unBusMaster.BusName, unBusStop.Amount, " &
                     " unStudentBusStop.BusStopId , unStudentBusStop.AdmissionNo FROM unBusMaster INNER JOIN (unStopMaster INNER JOIN  (unBusStop INNER JOIN unStudentBusStop ON unBusStop.BusStopId =  unStudentBusStop.BusStopId) ON unStopMaster.StopId = unBusStop.StopId) ON  unBusMaster.BusId = unBusStop.BusId "
                 tblAdmnss = getDataTable(strSql)
                 ' An empty admission number ends the scan, and later grid rows are not exported.
-                If .Rows(i).Cells(0).Value.ToString() = "" Then
+                If .Rows(i).Cells(cxStdAdmissionNo).Value.ToString() = "" Then
                     Exit For
                 End If
 
                 ' Only rows whose third column is ticked are exported.
-                If dgvUploadData.Rows(i).Cells(2).Value = True Then
+                If dgvUploadData.Rows(i).Cells(cxStdSelect).Value = True Then
                     Dim dv As DataView = tblAdmnss.DefaultView
                     ' The admission number goes in unquoted, so the filter compares it as a number
                     ' and needs numeric text.
@@ -68,7 +68,7 @@ Partial Public Class frmFeesUploadData
                     tblAdmnss = dv.ToTable()
                     If tblAdmnss.Rows.Count > 0 Then
                         ' Students excluded from fees get no entry at all.
-                        If studentAvoidedFromFees(Val(.Rows(i).Cells(0).Value)) Then
+                        If studentAvoidedFromFees(Val(.Rows(i).Cells(cxStdAdmissionNo).Value)) Then
                             Continue For
                         End If
                         ' In split-payment mode each installment lists the merchant accounts that
@@ -78,7 +78,7 @@ Partial Public Class frmFeesUploadData
 
                             ' row is never changed from 0, so only the student's first bus-stop
                             ' row sets the fee query.
-                            strSql = busFeesToPay(.Rows(i).Cells(0).Value, tblAdmnss.Rows(row).Item("BusStopId"))
+                            strSql = busFeesToPay(.Rows(i).Cells(cxStdAdmissionNo).Value, tblAdmnss.Rows(row).Item("BusStopId"))
                             tblFullInstalls = getDataTable(strSql)
 
                             Dim r As Long = 0
@@ -91,19 +91,19 @@ Partial Public Class frmFeesUploadData
                                 ' rows. A change means a new student, so the previous student's
                                 ' object is closed and a new one is opened. Nothing for a Long is
                                 ' 0, so the first student gets no leading comma.
-                                If admnNo <> (Val(.Rows(i).Cells(0).Value)) Then
+                                If admnNo <> (Val(.Rows(i).Cells(cxStdAdmissionNo).Value)) Then
                                     If admnNo <> Nothing Then
                                         Print(fnum, "},")
                                     End If
                                     Print(fnum, "{")
                                     ' The student id is the installation id followed by the
                                     ' admission number, so 12 and 450 give 12450.
-                                    Print(fnum, """OfflineStudentId""" & ":" & txtInstllationId.Text & .Rows(i).Cells(0).Value & ",")
+                                    Print(fnum, """OfflineStudentId""" & ":" & txtInstllationId.Text & .Rows(i).Cells(cxStdAdmissionNo).Value & ",")
                                     Print(fnum, """Installments""" & ":")
                                     Print(fnum, "[")
                                 End If
 
-                                admnNo = (Val(.Rows(i).Cells(0).Value))
+                                admnNo = (Val(.Rows(i).Cells(cxStdAdmissionNo).Value))
                                 Challanrecord = tblFullInstalls.Rows(r).Item("Paid")
                                 InstallmentTot = tblFullInstalls.Rows(r).Item("Amount")
 
@@ -125,14 +125,14 @@ Partial Public Class frmFeesUploadData
                                     If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg) = "TRUE" Then
                                         If InstallmentParcialAmount = 0 Then
                                             If installmentNet > 0 Then
-                                                InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(7).Value)
+                                                InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(cxstdCourseId).Value)
                                                 InstallmentParcialAmount = InstalmentFine
                                                 installmentNet = InstallmentTot - Challanrecord + InstalmentFine
                                             End If
                                         End If
                                     Else
                                         If installmentNet > 0 Then
-                                            InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(7).Value)
+                                            InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(cxstdCourseId).Value)
                                             installmentNet = InstallmentTot - Challanrecord + InstalmentFine
                                         End If
                                     End If
@@ -299,7 +299,7 @@ Partial Public Class frmFeesUploadData
                         Else
 
                             Dim InstallmentParcialAmount As Double = 0
-                            strSql = busFeesToPay(Val(.Rows(i).Cells(0).Value), tblAdmnss.Rows(row).Item("BusStopId"))
+                            strSql = busFeesToPay(Val(.Rows(i).Cells(cxStdAdmissionNo).Value), tblAdmnss.Rows(row).Item("BusStopId"))
 
                             tblFullInstalls = getDataTable(strSql)
 
@@ -308,7 +308,7 @@ Partial Public Class frmFeesUploadData
                                 ' The previous student is closed here, before the fine is
                                 ' computed, and the new one is opened further down. This keeps the
                                 ' same brace order as the split branch.
-                                If admnNo <> (Val(.Rows(i).Cells(0).Value)) Then
+                                If admnNo <> (Val(.Rows(i).Cells(cxStdAdmissionNo).Value)) Then
                                     If admnNo <> Nothing Then
                                         Print(fnum, "},")
                                     End If
@@ -326,26 +326,26 @@ Partial Public Class frmFeesUploadData
                                     If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg) = "TRUE" Then
                                         If InstallmentParcialAmount = 0 Then
                                             If installmentNet > 0 Then
-                                                InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(7).Value)
+                                                InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(cxstdCourseId).Value)
                                                 InstallmentParcialAmount = InstalmentFine
                                             End If
                                             installmentNet = InstallmentTot - Challanrecord + InstalmentFine
                                         End If
                                     Else
                                         If installmentNet > 0 Then
-                                            InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(7).Value.ToString())
+                                            InstalmentFine = getBusFine(tblFullInstalls.Rows(r).Item("MonthId"), .Rows(i).Cells(cxstdCourseId).Value.ToString())
                                         End If
                                         installmentNet = InstallmentTot - Challanrecord + InstalmentFine
                                     End If
 
                                 End If
-                                If admnNo <> (Val(.Rows(i).Cells(0).Value)) Then
+                                If admnNo <> (Val(.Rows(i).Cells(cxStdAdmissionNo).Value)) Then
                                     Print(fnum, "{")
-                                    Print(fnum, """OfflineStudentId""" & ":" & txtInstllationId.Text & .Rows(i).Cells(0).Value.ToString() & ",")
+                                    Print(fnum, """OfflineStudentId""" & ":" & txtInstllationId.Text & .Rows(i).Cells(cxStdAdmissionNo).Value.ToString() & ",")
                                     Print(fnum, """Installments""" & ":")
                                     Print(fnum, "[")
                                 End If
-                                admnNo = Val(.Rows(i).Cells(0).Value.ToString())
+                                admnNo = Val(.Rows(i).Cells(cxStdAdmissionNo).Value.ToString())
                                 recordfound = True
 
                                 Print(fnum, "{")

@@ -65,13 +65,13 @@ Partial Public Class frmFeesUploadData
         Print(intFileNo, "[")
         For iCnt = 0 To dgvUploadData.Rows.Count - 1
             ' The first row with an empty id ends the scan, so rows after it are never read.
-            If dgvUploadData.Rows(iCnt).Cells(0).Value.ToString = "" Then Exit For
-            If (dgvUploadData.Rows(iCnt).Cells(2).Value = True) Then
-                If Not studentAvoidedFromFees(dgvUploadData.Rows(iCnt).Cells(0).Value) Then
+            If dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value.ToString = "" Then Exit For
+            If (dgvUploadData.Rows(iCnt).Cells(cxStdSelect).Value = True) Then
+                If Not studentAvoidedFromFees(dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value) Then
                     ' Only with split payment on is each installment's "Vendors" list filled;
                     ' otherwise it stays empty.
                     If getParams("FEESONLINE_SPLIT_PAYMENT", conReg, Nothing) = "TRUE" Then
-                        dtPaid = getDataTable(designAmountToPaidQry(dgvUploadData.Rows(iCnt).Cells(0).Value), conSchool, Nothing)
+                        dtPaid = getDataTable(designAmountToPaidQry(dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value), conSchool, Nothing)
 
                         ' TotalFine is reset for each student, so the "first installment alone"
                         ' rule applies per student.
@@ -82,19 +82,19 @@ Partial Public Class frmFeesUploadData
                             ' A student's header is written only when the id changes. The previous
                             ' student is closed here with "}," and PrevStudentId 0 means no
                             ' student has been opened yet.
-                            If PrevStudentId <> Val(dgvUploadData.Rows(iCnt).Cells(0).Value) Then
+                            If PrevStudentId <> Val(dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value) Then
                                 If PrevStudentId <> 0 Then
                                     Print(intFileNo, "},")
                                 End If
                                 Print(intFileNo, "{")
                                 ' The id is the installation id text followed by the student id,
                                 ' e.g. "12" and 345 give 12345.
-                                Print(intFileNo, ("""OfflineStudentId"":" + txtInstllationId.Text) & dgvUploadData.Rows(iCnt).Cells(0).Value & ",")
+                                Print(intFileNo, ("""OfflineStudentId"":" + txtInstllationId.Text) & dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value & ",")
                                 Print(intFileNo, """Installments"":")
                                 Print(intFileNo, "[")
                             End If
 
-                            PrevStudentId = Val(dgvUploadData.Rows(iCnt).Cells(0).Value)
+                            PrevStudentId = Val(dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value)
                             Due = (dtPaid.Rows(PpRow5)("Due"))
                             ' A negative due is written as 0, so no negative amount reaches the
                             ' file.
@@ -112,7 +112,7 @@ Partial Public Class frmFeesUploadData
                                 If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg, Nothing) = "TRUE" Then
                                     If TotalFine = 0 Then
                                         If Due > 0 Then
-                                            Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
+                                            Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(cxstdCourseId).Value)
                                             TotalFine = Fine
                                             InstallAmount = Due + Fine
                                         Else
@@ -123,7 +123,7 @@ Partial Public Class frmFeesUploadData
                                     End If
                                 Else
                                     If Due > 0 Then
-                                        Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
+                                        Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(cxstdCourseId).Value)
                                         InstallAmount = Due + Fine
                                     Else
                                         InstallAmount = Due
@@ -155,7 +155,7 @@ Partial Public Class frmFeesUploadData
                             End If
 
                             ' Returns this installment's amounts split by payee account.
-                            strQry = designAmountToPaidSplitQry(Val(dgvUploadData.Rows(iCnt).Cells(0).Value.ToString), dtPaid.Rows(PpRow5)("installmentId"))
+                            strQry = designAmountToPaidSplitQry(Val(dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value.ToString), dtPaid.Rows(PpRow5)("installmentId"))
 
                             dtVendors = getDataTable(strQry, Nothing, Nothing)
 
@@ -291,22 +291,22 @@ Partial Public Class frmFeesUploadData
                         ' Without split payment, every installment carries an empty "Vendors"
                         ' array.
                         TotalFine = 0.0
-                        dtPaid = getDataTable(designAmountToPaidQry(Val(dgvUploadData.Rows(iCnt).Cells(0).Value)), Nothing, Nothing)
+                        dtPaid = getDataTable(designAmountToPaidQry(Val(dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value)), Nothing, Nothing)
 
                         PpRow5 = 0
                         Do While PpRow5 < dtPaid.Rows.Count
                             hasRec = True
-                            If PrevStudentId <> Val(dgvUploadData.Rows(iCnt).Cells(0).Value) Then
+                            If PrevStudentId <> Val(dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value) Then
                                 If PrevStudentId <> 0 Then
                                     Print(intFileNo, "},")
                                 End If
                                 Print(intFileNo, "{")
-                                Print(intFileNo, ("""OfflineStudentId"":" + txtInstllationId.Text) & dgvUploadData.Rows(iCnt).Cells(0).Value & ",")
+                                Print(intFileNo, ("""OfflineStudentId"":" + txtInstllationId.Text) & dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value & ",")
                                 Print(intFileNo, """Installments"":")
                                 Print(intFileNo, "[")
                             End If
 
-                            PrevStudentId = Val(dgvUploadData.Rows(iCnt).Cells(0).Value)
+                            PrevStudentId = Val(dgvUploadData.Rows(iCnt).Cells(cxStdAdmissionNo).Value)
                             Due = (dtPaid.Rows(PpRow5)("Due"))
 
                             If Due < 0 Then
@@ -320,7 +320,7 @@ Partial Public Class frmFeesUploadData
                                 If getParams("CONSIDER_FIRST_INSTALLMENT_FINE_ALONE", conReg, Nothing) = "TRUE" Then
                                     If TotalFine = 0 Then
                                         If Due > 0 Then
-                                            Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
+                                            Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(cxstdCourseId).Value)
                                             TotalFine = Fine
                                             InstallAmount = Due + Fine
                                         Else
@@ -331,7 +331,7 @@ Partial Public Class frmFeesUploadData
                                     End If
                                 Else
                                     If Due > 0 Then
-                                        Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(7).Value)
+                                        Fine = getFine(dtPaid.Rows(PpRow5)("InstallmentId"), dgvUploadData.Rows(iCnt).Cells(cxstdCourseId).Value)
                                         InstallAmount = Due + Fine
                                     Else
                                         InstallAmount = Due

@@ -46,12 +46,12 @@ Partial Public Class frmFeesUploadData
         Dim dg = dgvUploadData
         If rbtMasters.Checked = False Then
             For i As Int64 = 0 To dg.Rows.Count - 1
-                If dg.Rows(i).Cells(0).Value.ToString = "" Then
+                If dg.Rows(i).Cells(cxStdAdmissionNo).Value.ToString = "" Then
                     Exit For
                 Else
                     ' Outside masters mode, at least one row must be ticked in column 2. If none
                     ' is ticked, the function returns its default, False.
-                    If dg.Rows(i).Cells(2).Value = True Then Return True
+                    If dg.Rows(i).Cells(cxStdSelect).Value = True Then Return True
                 End If
             Next
         Else
@@ -73,21 +73,21 @@ Partial Public Class frmFeesUploadData
         With dgvUploadData
             For LineNumber = 0 To .Rows.Count - 1
                 ' An empty first cell ends the list, and later rows are ignored.
-                If .Rows(LineNumber).Cells(0).Value.ToString = "" Then Exit For
+                If .Rows(LineNumber).Cells(cxMasterId).Value.ToString = "" Then Exit For
 
                 ' A row marked "*" is skipped by moving on to the next row.
-                If .Rows(LineNumber).Cells(0).Value.ToString = "*" Then Continue For
+                If .Rows(LineNumber).Cells(cxMasterId).Value.ToString = "*" Then Continue For
                 ' Rows must arrive grouped by the master name in column 6. Each change of name
                 ' closes the previous object, its array and its wrapper, then opens a new group,
                 ' so output looks like
                 ' [{"FeesInstallments":[{..},{..}]},{"BusInstallments":[{..}]}].
-                If Masters <> .Rows(LineNumber).Cells(6).Value.ToString Then
+                If Masters <> .Rows(LineNumber).Cells(cxMasterKey).Value.ToString Then
                     If Masters <> "" Then
                         Print(hFile, "}")
                         Print(hFile, "]")
                         Print(hFile, "},")
                     End If
-                    Masters = .Rows(LineNumber).Cells(6).Value.ToString
+                    Masters = .Rows(LineNumber).Cells(cxMasterKey).Value.ToString
                     Print(hFile, "{")
                     Print(hFile, """" & Masters & """:[")
                 Else
@@ -97,47 +97,47 @@ Partial Public Class frmFeesUploadData
                 End If
                 If Masters = "FeesInstallments" Then
                     Print(hFile, "{")
-                    If CDbl(.Rows(LineNumber).Cells(0).Value.ToString) < 0 Then
+                    If CDbl(.Rows(LineNumber).Cells(cxMasterId).Value.ToString) < 0 Then
                         ' Negative ids are built by string concatenation: installation id 12 and
                         ' cell value -3 give -123. Positive ids work the same way, so 12 and 5
                         ' give 125.
-                        Print(hFile, """OfflineInsallmentId"":" & -CDbl(txtInstllationId.Text) & Math.Abs(uNullNum(replaceJson(.Rows(LineNumber).Cells(0).Value.ToString))) & ",")
+                        Print(hFile, """OfflineInsallmentId"":" & -CDbl(txtInstllationId.Text) & Math.Abs(uNullNum(replaceJson(.Rows(LineNumber).Cells(cxMasterId).Value.ToString))) & ",")
                     Else
-                        Print(hFile, """OfflineInsallmentId"":" & txtInstllationId.Text & replaceJson(.Rows(LineNumber).Cells(0).Value.ToString) & ",")
+                        Print(hFile, """OfflineInsallmentId"":" & txtInstllationId.Text & replaceJson(.Rows(LineNumber).Cells(cxMasterId).Value.ToString) & ",")
                     End If
-                    Print(hFile, """InstallmentName"":""" & replaceJson(.Rows(LineNumber).Cells(2).Value.ToString) & """,")
-                    Print(hFile, """InstallmentOrder"":" & replaceJson(.Rows(LineNumber).Cells(3).Value.ToString & ","))
+                    Print(hFile, """InstallmentName"":""" & replaceJson(.Rows(LineNumber).Cells(cxInstallmentName).Value.ToString) & """,")
+                    Print(hFile, """InstallmentOrder"":" & replaceJson(.Rows(LineNumber).Cells(cxInstallmentOrder).Value.ToString & ","))
 
-                    If .Rows(LineNumber).Cells(4).Value.ToString = "" Then
+                    If .Rows(LineNumber).Cells(cxStartDate).Value.ToString = "" Then
                         Print(hFile, """StartDate"":null,")
                     Else
-                        Print(hFile, """StartDate"":""" & CDate(.Rows(LineNumber).Cells(4).Value).ToString("yyyy-MM-dd") & """,")
+                        Print(hFile, """StartDate"":""" & CDate(.Rows(LineNumber).Cells(cxStartDate).Value).ToString("yyyy-MM-dd") & """,")
                     End If
-                    If .Rows(LineNumber).Cells(5).Value.ToString = "" Then
+                    If .Rows(LineNumber).Cells(cxDueDate).Value.ToString = "" Then
                         ' DueDate is the last field, so it takes no trailing comma.
                         Print(hFile, """DueDate"":null")
                     Else
-                        Print(hFile, """DueDate"":""" & CDate(.Rows(LineNumber).Cells(5).Value).ToString("yyyy-MM-dd") & """")
+                        Print(hFile, """DueDate"":""" & CDate(.Rows(LineNumber).Cells(cxDueDate).Value).ToString("yyyy-MM-dd") & """")
                     End If
                 End If
                 If Masters = "BusInstallments" Then
                     Print(hFile, "{")
-                    If CDbl(.Rows(LineNumber).Cells(0).Value.ToString) < 0 Then
-                        Print(hFile, """OfflineInsallmentId"":" & -CDbl(txtInstllationId.Text) & Math.Abs(uNullNum(replaceJson(.Rows(LineNumber).Cells(0).Value.ToString))) & ",")
+                    If CDbl(.Rows(LineNumber).Cells(cxMasterId).Value.ToString) < 0 Then
+                        Print(hFile, """OfflineInsallmentId"":" & -CDbl(txtInstllationId.Text) & Math.Abs(uNullNum(replaceJson(.Rows(LineNumber).Cells(cxMasterId).Value.ToString))) & ",")
                     Else
-                        Print(hFile, """OfflineInsallmentId"":" & txtInstllationId.Text & replaceJson(.Rows(LineNumber).Cells(0).Value.ToString) & ",")
+                        Print(hFile, """OfflineInsallmentId"":" & txtInstllationId.Text & replaceJson(.Rows(LineNumber).Cells(cxMasterId).Value.ToString) & ",")
                     End If
-                    Print(hFile, """InstallmentName"":""" & replaceJson(.Rows(LineNumber).Cells(2).Value.ToString) & """,")
-                    Print(hFile, """InstallmentOrder"":" & replaceJson(.Rows(LineNumber).Cells(3).Value.ToString & ","))
-                    If .Rows(LineNumber).Cells(4).Value.ToString = "" Then
+                    Print(hFile, """InstallmentName"":""" & replaceJson(.Rows(LineNumber).Cells(cxInstallmentName).Value.ToString) & """,")
+                    Print(hFile, """InstallmentOrder"":" & replaceJson(.Rows(LineNumber).Cells(cxInstallmentOrder).Value.ToString & ","))
+                    If .Rows(LineNumber).Cells(cxStartDate).Value.ToString = "" Then
                         Print(hFile, """StartDate"":null,")
                     Else
-                        Print(hFile, """StartDate"":""" & CDate(.Rows(LineNumber).Cells(4).Value).ToString("yyyy-MM-dd") & """,")
+                        Print(hFile, """StartDate"":""" & CDate(.Rows(LineNumber).Cells(cxStartDate).Value).ToString("yyyy-MM-dd") & """,")
                     End If
-                    If .Rows(LineNumber).Cells(5).Value.ToString = "" Then
+                    If .Rows(LineNumber).Cells(cxDueDate).Value.ToString = "" Then
                         Print(hFile, """DueDate"":null")
                     Else
-                        Print(hFile, """DueDate"":""" & CDate(.Rows(LineNumber).Cells(5).Value).ToString("yyyy-MM-dd") & """")
+                        Print(hFile, """DueDate"":""" & CDate(.Rows(LineNumber).Cells(cxDueDate).Value).ToString("yyyy-MM-dd") & """")
                     End If
                 End If
             Next

@@ -123,7 +123,7 @@ Partial Public Class frmFeesUploadData
                 ' Inserting at index 2 shifts Admission No. and every later header one place
                 ' right, so in schedule mode each index from 2 on means a different column than in
                 ' masters mode.
-                dgvUploadData.Columns.Insert(2, newCheckboxColumn)
+                dgvUploadData.Columns.Insert(cxStdSelect, newCheckboxColumn)
 
                 newCheckboxColumn.HeaderText = ""
                 addCheckBoxToGrid()
@@ -166,7 +166,7 @@ Partial Public Class frmFeesUploadData
 
     Private Sub addCheckBoxToGrid()
         ' Get the position of the header cell for the checkbox column
-        Dim headerCell As Rectangle = dgvUploadData.GetCellDisplayRectangle(2, -1, True)
+        Dim headerCell As Rectangle = dgvUploadData.GetCellDisplayRectangle(cxStdSelect, -1, True)
 
         ' Set the size of the checkbox
         headerchkBox.Size = New Size(18, 18)

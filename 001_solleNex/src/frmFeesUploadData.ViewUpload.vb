@@ -60,27 +60,27 @@ Partial Public Class frmFeesUploadData
                 strFeesId = ""
                 ' A row is added only when the index reaches the end of the grid.
                 If i >= .Rows.Count Then .Rows.Add()
-                .Rows(i).Cells(0).Value = "*"
-                .Rows(i).Cells(2).Value = "Fees"
+                .Rows(i).Cells(cxMasterId).Value = "*"
+                .Rows(i).Cells(cxInstallmentName).Value = "Fees"
 
-                .Rows(i).Cells(2).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(i).Cells(cxInstallmentName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 i = i + 1
                 j = 0
                 Do While j < dtTemp.Rows.Count
                     If i >= .Rows.Count Then .Rows.Add()
-                    .Rows(i).Cells(1).Value = j + 1
-                    .Rows(i).Cells(2).Value = dtTemp.Rows(j).Item("InstallmentName").ToString
-                    .Rows(i).Cells(3).Value = uNullStr(dtTemp.Rows(j).Item("InstallmentOrder")).ToString
-                    .Rows(i).Cells(0).Value = dtTemp.Rows(j).Item("InstallmentId")
-                    .Rows(i).Cells(4).Value = dtTemp.Rows(j).Item("ColStartDate")
-                    .Rows(i).Cells(5).Value = dtTemp.Rows(j).Item("DueDate")
+                    .Rows(i).Cells(cxMasterSlNo).Value = j + 1
+                    .Rows(i).Cells(cxInstallmentName).Value = dtTemp.Rows(j).Item("InstallmentName").ToString
+                    .Rows(i).Cells(cxInstallmentOrder).Value = uNullStr(dtTemp.Rows(j).Item("InstallmentOrder")).ToString
+                    .Rows(i).Cells(cxMasterId).Value = dtTemp.Rows(j).Item("InstallmentId")
+                    .Rows(i).Cells(cxStartDate).Value = dtTemp.Rows(j).Item("ColStartDate")
+                    .Rows(i).Cells(cxDueDate).Value = dtTemp.Rows(j).Item("DueDate")
                     ' Columns: 0 id, 1 serial within the group, 2 name, 3 order, 4 collection
                     ' start, 5 due date, 6 target table.
-                    .Rows(i).Cells(6).Value = "FeesInstallments"
+                    .Rows(i).Cells(cxMasterKey).Value = "FeesInstallments"
                     ' Builds a comma list of the listed ids. For example, ids 3, 4 and 7 give
                     ' "3,4,7".
                     If strFeesId <> "" Then strFeesId &= ","
-                    strFeesId &= .Rows(i).Cells(0).Value
+                    strFeesId &= .Rows(i).Cells(cxMasterId).Value
                     i = i + 1
                     j = j + 1
                 Loop
@@ -98,23 +98,23 @@ Partial Public Class frmFeesUploadData
             If dtTemp2.Rows.Count > 0 Then
                 strBusId = ""
                 If i >= .Rows.Count Then .Rows.Add()
-                .Rows(i).Cells(0).Value = "*"
-                .Rows(i).Cells(2).Value = "Bus"
-                .Rows(i).Cells(2).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(i).Cells(cxMasterId).Value = "*"
+                .Rows(i).Cells(cxInstallmentName).Value = "Bus"
+                .Rows(i).Cells(cxInstallmentName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 i = i + 1
                 j = 0
                 Do While j < dtTemp2.Rows.Count
                     If i >= .Rows.Count Then .Rows.Add()
-                    .Rows(i).Cells(1).Value = j + 1
-                    .Rows(i).Cells(2).Value = dtTemp2.Rows(j).Item("BusMonthName").ToString
-                    .Rows(i).Cells(3).Value = uNullStr(dtTemp2.Rows(j).Item("BusMonthOrder")).ToString
-                    .Rows(i).Cells(0).Value = dtTemp2.Rows(j).Item("MonthId").ToString
-                    .Rows(i).Cells(4).Value = dtTemp2.Rows(j).Item("ColStartDate")
-                    .Rows(i).Cells(5).Value = dtTemp2.Rows(j).Item("DueDate")
-                    .Rows(i).Cells(6).Value = "BusInstallments"
+                    .Rows(i).Cells(cxMasterSlNo).Value = j + 1
+                    .Rows(i).Cells(cxInstallmentName).Value = dtTemp2.Rows(j).Item("BusMonthName").ToString
+                    .Rows(i).Cells(cxInstallmentOrder).Value = uNullStr(dtTemp2.Rows(j).Item("BusMonthOrder")).ToString
+                    .Rows(i).Cells(cxMasterId).Value = dtTemp2.Rows(j).Item("MonthId").ToString
+                    .Rows(i).Cells(cxStartDate).Value = dtTemp2.Rows(j).Item("ColStartDate")
+                    .Rows(i).Cells(cxDueDate).Value = dtTemp2.Rows(j).Item("DueDate")
+                    .Rows(i).Cells(cxMasterKey).Value = "BusInstallments"
                     ' Same comma list as strFeesId, built from MonthId.
                     If strBusId <> "" Then strBusId &= ","
-                    strBusId &= .Rows(i).Cells(0).Value
+                    strBusId &= .Rows(i).Cells(cxMasterId).Value
                     i = i + 1
                     j = j + 1
                 Loop
@@ -180,13 +180,13 @@ Partial Public Class frmFeesUploadData
                     If i >= .Rows.Count Then .Rows.Add()
                     ' The serial number is 1-based. Cell 0 holds AdmissionNo, the key used for the
                     ' student.
-                    .Rows(i).Cells(1).Value = i + 1
-                    .Rows(i).Cells(0).Value = dtTemp.Rows(i).Item("AdmissionNo")
-                    .Rows(i).Cells(3).Value = uNullStr(dtTemp.Rows(i).Item("AdmissionNoActual"))
-                    .Rows(i).Cells(4).Value = uNullStr(dtTemp.Rows(i).Item("ClassNo"), "")
-                    .Rows(i).Cells(5).Value = uNullStr(dtTemp.Rows(i).Item("Name"))
-                    .Rows(i).Cells(6).Value = uNullStr(dtTemp.Rows(i).Item("Description"))
-                    .Rows(i).Cells(7).Value = uNullStr(dtTemp.Rows(i).Item("CourseID"))
+                    .Rows(i).Cells(cxstdSlNo).Value = i + 1
+                    .Rows(i).Cells(cxStdAdmissionNo).Value = dtTemp.Rows(i).Item("AdmissionNo")
+                    .Rows(i).Cells(cxStdActualAdmissionNo).Value = uNullStr(dtTemp.Rows(i).Item("AdmissionNoActual"))
+                    .Rows(i).Cells(cxstdClassNo).Value = uNullStr(dtTemp.Rows(i).Item("ClassNo"), "")
+                    .Rows(i).Cells(cxStdName).Value = uNullStr(dtTemp.Rows(i).Item("Name"))
+                    .Rows(i).Cells(cxStdDivision).Value = uNullStr(dtTemp.Rows(i).Item("Description"))
+                    .Rows(i).Cells(cxstdCourseId).Value = uNullStr(dtTemp.Rows(i).Item("CourseID"))
                 Next
             End If
         End With

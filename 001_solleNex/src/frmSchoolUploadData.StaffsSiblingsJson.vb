@@ -31,16 +31,16 @@ Partial Public Class frmSchoolUploadData
         With dgvToeSSOnlineData
             For RowIndex = 0 To .Rows.Count - 1
                 'check the checkbox then takes it
-                If .Rows(RowIndex).Cells(0).Value.ToString = "" Then
+                If .Rows(RowIndex).Cells(cxStaffId).Value.ToString = "" Then
                     Exit For
-                ElseIf dgvToeSSOnlineData.Rows(RowIndex).Cells(2).Value = True Then
+                ElseIf dgvToeSSOnlineData.Rows(RowIndex).Cells(cxStaffSelect).Value = True Then
                     ' Builds a comma-separated id list such as 12,15 for the IN clause in
                     ' updateStaffs.
                     If strStaffId <> "" Then
                         strStaffId = strStaffId & ","
                     End If
 
-                    strStaffId = strStaffId & .Rows(RowIndex).Cells(0).Value.ToString
+                    strStaffId = strStaffId & .Rows(RowIndex).Cells(cxStaffId).Value.ToString
 
 
                     ' isFile stays True until the first object is written, so "}," goes before
@@ -56,13 +56,13 @@ Partial Public Class frmSchoolUploadData
                     ' The installation id text and the staff id are joined as digits and written
                     ' unquoted. For example, installation 7 and staff 42 give 742, so both must be
                     ' numeric for the value to be a JSON number.
-                    Print(intRowCount, Chr(34) & "OfflineStaffId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(0).Value.ToString & ",")
-                    Print(intRowCount, Chr(34) & "Name" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(3).Value.ToString) & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "ShortName" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(4).Value.ToString) & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "Email" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(8).Value.ToString) & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(5).Value.ToString & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "Dob" & Chr(34) & ":" & Chr(34) & Date.ParseExact(.Rows(RowIndex).Cells(6).Value, "dd-MM-yyyy", Nothing).ToString("yyyy-MM-dd") & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "SectionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(9).Value.ToString & ",")
+                    Print(intRowCount, Chr(34) & "OfflineStaffId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffId).Value.ToString & ",")
+                    Print(intRowCount, Chr(34) & "Name" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffName).Value.ToString) & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "ShortName" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffShortName).Value.ToString) & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "Email" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffEmail).Value.ToString) & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(cxStaffGender).Value.ToString & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "Dob" & Chr(34) & ":" & Chr(34) & Date.ParseExact(.Rows(RowIndex).Cells(cxStaffDOB).Value, "dd-MM-yyyy", Nothing).ToString("yyyy-MM-dd") & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "SectionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffSectionId).Value.ToString & ",")
 
                     'filtering the class teachers
                     strDivisionId = ""
@@ -70,7 +70,7 @@ Partial Public Class frmSchoolUploadData
                     ' is prefixed with the installation id, and the result is written as a JSON
                     ' array, which is empty when the staff member teaches no class.
                     dv = New DataView(dt)
-                    dv.RowFilter = "ClassTeacher = " & .Rows(RowIndex).Cells(0).Value.ToString
+                    dv.RowFilter = "ClassTeacher = " & .Rows(RowIndex).Cells(cxStaffId).Value.ToString
                     For i = 0 To dv.Count - 1
                         If strDivisionId <> "" Then
                             strDivisionId = strDivisionId & ","
@@ -79,14 +79,14 @@ Partial Public Class frmSchoolUploadData
                     Next
 
                     Print(intRowCount, Chr(34) & "DivisionId" & Chr(34) & ":" & "[" & strDivisionId & "]" & ",")
-                    Print(intRowCount, Chr(34) & "Mobile" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(7).Value.ToString) & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "DesignationId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(10).Value.ToString & ",")
-                    Print(intRowCount, Chr(34) & "StaffRole" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(11).Value.ToString & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "Mobile" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffMobile).Value.ToString) & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "DesignationId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffDesignationId).Value.ToString & ",")
+                    Print(intRowCount, Chr(34) & "StaffRole" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(cxStaffRole).Value.ToString & Chr(34) & ",")
                     ' removeEnter runs first. Any remaining CR becomes a comma and any LF becomes
                     ' a space, so no raw line break is written inside the JSON string.
-                    Print(intRowCount, Chr(34) & "Address" & Chr(34) & ":" & Chr(34) & replaceJson(Replace(Replace(removeEnter(.Rows(RowIndex).Cells(12).Value.ToString), vbCr, ","), vbLf, " ")) & Chr(34) & ",")
+                    Print(intRowCount, Chr(34) & "Address" & Chr(34) & ":" & Chr(34) & replaceJson(Replace(Replace(removeEnter(.Rows(RowIndex).Cells(cxStaffAddress).Value.ToString), vbCr, ","), vbLf, " ")) & Chr(34) & ",")
                     ' This is the last property of the object, so it has no trailing comma.
-                    Print(intRowCount, Chr(34) & "TerminationStatus" & Chr(34) & ": " & .Rows(RowIndex).Cells(13).Value.ToString)
+                    Print(intRowCount, Chr(34) & "TerminationStatus" & Chr(34) & ": " & .Rows(RowIndex).Cells(cxStaffTerminationStatus).Value.ToString)
                 End If
             Next
         End With
@@ -117,16 +117,16 @@ Partial Public Class frmSchoolUploadData
         With dgvToeSSOnlineData
 
             For RowIndex = 0 To .Rows.Count - 1
-                If .Rows(RowIndex).Cells(3).Value.ToString = "" Then Exit For
+                If .Rows(RowIndex).Cells(cxSibAdmissionNo).Value.ToString = "" Then Exit For
                 ' Siblings are grouped by column 3, so all rows of one student must be adjacent in
                 ' the grid. A row with the same column 3 value as the previous student adds
                 ' another object to that student's SiblingsDetails array, and no selection check
                 ' is made for it.
-                If strStudentOfflineId <> .Rows(RowIndex).Cells(3).Value.ToString Then
+                If strStudentOfflineId <> .Rows(RowIndex).Cells(cxSibAdmissionNo).Value.ToString Then
                     ' A new student is opened only when column 1 is filled and the row is ticked.
                     ' Otherwise strStudentOfflineId keeps the last opened student.
-                    If CStr(.Rows(RowIndex).Cells(1).Value) <> "" AndAlso dgvToeSSOnlineData.Rows(RowIndex).Cells(2).Value = True Then
-                        strStudentOfflineId = .Rows(RowIndex).Cells(3).Value.ToString
+                    If CStr(.Rows(RowIndex).Cells(cxSibSlNo).Value) <> "" AndAlso dgvToeSSOnlineData.Rows(RowIndex).Cells(cxSibSelect).Value = True Then
+                        strStudentOfflineId = .Rows(RowIndex).Cells(cxSibAdmissionNo).Value.ToString
                         ' Closes the previous student's last sibling object, its SiblingsDetails
                         ' array and the student object before the next one starts.
                         If isFile = False Then
@@ -137,24 +137,24 @@ Partial Public Class frmSchoolUploadData
 
                         isFile = False
                         Print(intRowCount, "{")
-                        Print(intRowCount, Chr(34) & "StudentOfflineId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(0).Value.ToString & ",")
-                        Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(6).Value.ToString) & Chr(34) & ",")
+                        Print(intRowCount, Chr(34) & "StudentOfflineId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibStudentAdmissionNo).Value.ToString & ",")
+                        Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibGender).Value.ToString) & Chr(34) & ",")
 
                         Print(intRowCount, Chr(34) & "SiblingsDetails" & Chr(34) & ":")
                         Print(intRowCount, "[")
                         Print(intRowCount, "{")
-                        Print(intRowCount, Chr(34) & "OfflineSiblingId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(8).Value.ToString & ",")
+                        Print(intRowCount, Chr(34) & "OfflineSiblingId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibRelativeAdmissionNo).Value.ToString & ",")
                         ' RelationId joins the installation id with gCnstsiblingId and is written
                         ' unquoted, like the other ids.
                         Print(intRowCount, Chr(34) & "RelationId" & Chr(34) & ":" & txtInstllationId.Text & gCnstsiblingId & ",")
-                        Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(11).Value.ToString) & Chr(34))
+                        Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibSibGender).Value.ToString) & Chr(34))
                     End If
                 Else
                     Print(intRowCount, "},")
                     Print(intRowCount, "{")
-                    Print(intRowCount, Chr(34) & "OfflineSiblingId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(8).Value.ToString & ",")
+                    Print(intRowCount, Chr(34) & "OfflineSiblingId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibRelativeAdmissionNo).Value.ToString & ",")
                     Print(intRowCount, Chr(34) & "RelationId" & Chr(34) & ":" & txtInstllationId.Text & gCnstsiblingId & ",")
-                    Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(11).Value.ToString) & Chr(34))
+                    Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibSibGender).Value.ToString) & Chr(34))
                 End If
 
             Next
@@ -511,7 +511,7 @@ Partial Public Class frmSchoolUploadData
     Private Sub addCheckBoxToGrid()
         ' Row -1 is the header, so this is the header cell of column 2. The 42,2 offset places the
         ' box inside that header.
-        Dim rect As Rectangle = dgvToeSSOnlineData.GetCellDisplayRectangle(2, -1, True)
+        Dim rect As Rectangle = dgvToeSSOnlineData.GetCellDisplayRectangle(cxStdSelect, -1, True)
         headerchkBox.Size = New Size(18, 18)
         rect.Offset(42, 2)
         headerchkBox.Location = rect.Location

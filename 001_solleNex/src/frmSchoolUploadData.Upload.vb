@@ -45,39 +45,39 @@ Partial Public Class frmSchoolUploadData
                 If i >= .Rows.Count Then .Rows.Add()
                 ' Column 0 holds the record key. isUploadable and isSelected treat an empty column
                 ' 0 as the end of the data.
-                .Rows(i).Cells(0).Value = tbl.Rows(i)("StaffId")
+                .Rows(i).Cells(cxStaffId).Value = tbl.Rows(i)("StaffId")
                 ' Column 1 is a 1-based serial number. isSelected skips rows where it is empty.
-                .Rows(i).Cells(1).Value = i + 1
-                .Rows(i).Cells(3).Value = tbl.Rows(i)("Name").ToString
-                .Rows(i).Cells(4).Value = uNullStr(tbl.Rows(i)("ShortName"))
+                .Rows(i).Cells(cxStaffSlNo).Value = i + 1
+                .Rows(i).Cells(cxStaffName).Value = tbl.Rows(i)("Name").ToString
+                .Rows(i).Cells(cxStaffShortName).Value = uNullStr(tbl.Rows(i)("ShortName"))
                 ' Any gender other than a trimmed "M", including a blank one, is shown as Female.
                 If tbl.Rows(i)("Gender").ToString.Trim = "M" Then
-                    .Rows(i).Cells(5).Value = "Male"
+                    .Rows(i).Cells(cxStaffGender).Value = "Male"
 
                 Else
-                    .Rows(i).Cells(5).Value = "Female"
+                    .Rows(i).Cells(cxStaffGender).Value = "Female"
 
                 End If
                 ' For example, 5 March 2010 becomes "05-03-2010".
-                .Rows(i).Cells(6).Value = Format(tbl.Rows(i)("DOB"), "dd-MM-yyyy")
-                .Rows(i).Cells(7).Value = getFirstOne(uNullStr(tbl.Rows(i)("MobileNo")))
-                .Rows(i).Cells(8).Value = getFirstOne(uNullStr(tbl.Rows(i)("Email")))
-                .Rows(i).Cells(9).Value = tbl.Rows(i)("SectionId")
-                .Rows(i).Cells(10).Value = tbl.Rows(i)("DesignationId")
+                .Rows(i).Cells(cxStaffDOB).Value = Format(tbl.Rows(i)("DOB"), "dd-MM-yyyy")
+                .Rows(i).Cells(cxStaffMobile).Value = getFirstOne(uNullStr(tbl.Rows(i)("MobileNo")))
+                .Rows(i).Cells(cxStaffEmail).Value = getFirstOne(uNullStr(tbl.Rows(i)("Email")))
+                .Rows(i).Cells(cxStaffSectionId).Value = tbl.Rows(i)("SectionId")
+                .Rows(i).Cells(cxStaffDesignationId).Value = tbl.Rows(i)("DesignationId")
                 If tbl.Rows(i)("TeachingStaff") = True Then
-                    .Rows(i).Cells(11).Value = "Teacher"
+                    .Rows(i).Cells(cxStaffRole).Value = "Teacher"
 
                 Else
-                    .Rows(i).Cells(11).Value = "NonTeachingStaff"
+                    .Rows(i).Cells(cxStaffRole).Value = "NonTeachingStaff"
 
                 End If
-                .Rows(i).Cells(12).Value = uNullStr(tbl.Rows(i)("Address"))
+                .Rows(i).Cells(cxStaffAddress).Value = uNullStr(tbl.Rows(i)("Address"))
                 ' Column 13 holds the text "true" only when a leaving date is recorded.
                 If IsDBNull(tbl.Rows(i)("DateOfLeaving")) = True Then
-                    .Rows(i).Cells(13).Value = "false"
+                    .Rows(i).Cells(cxStaffTerminationStatus).Value = "false"
 
                 Else
-                    .Rows(i).Cells(13).Value = "true"
+                    .Rows(i).Cells(cxStaffTerminationStatus).Value = "true"
 
                 End If
                 i += 1
@@ -151,29 +151,29 @@ Partial Public Class frmSchoolUploadData
 
                     strStdAdmNo = tbl.Rows(i)("StudentAdmissionNo")
 
-                    .Rows(i).Cells(1).Value = cnt
-                    .Rows(i).Cells(0).Value = strStdAdmNo
-                    .Rows(i).Cells(3).Value = strStdAdmNo
-                    .Rows(i).Cells(4).Value = tbl.Rows(i)("AdmissionNoActual")
-                    .Rows(i).Cells(5).Value = tbl.Rows(i)("Name")
-                    .Rows(i).Cells(6).Value = IIf(tbl.Rows(i)("Gender") = "M", "Male", "Female")
-                    .Rows(i).Cells(7).Value = uNullStr(tbl.Rows(i)("Description"))
+                    .Rows(i).Cells(cxSibSlNo).Value = cnt
+                    .Rows(i).Cells(cxSibStudentAdmissionNo).Value = strStdAdmNo
+                    .Rows(i).Cells(cxSibAdmissionNo).Value = strStdAdmNo
+                    .Rows(i).Cells(cxSibAdmissionNoActual).Value = tbl.Rows(i)("AdmissionNoActual")
+                    .Rows(i).Cells(cxSibName).Value = tbl.Rows(i)("Name")
+                    .Rows(i).Cells(cxSibGender).Value = IIf(tbl.Rows(i)("Gender") = "M", "Male", "Female")
+                    .Rows(i).Cells(cxSibDescription).Value = uNullStr(tbl.Rows(i)("Description"))
                 Else
                     ' The "*" keeps column 0 non-empty, so isSelected does not stop on
                     ' continuation rows.
-                    .Rows(i).Cells(0).Value = "*"
-                    .Rows(i).Cells(3).Value = tbl.Rows(i)("StudentAdmissionNo")
+                    .Rows(i).Cells(cxSibStudentAdmissionNo).Value = "*"
+                    .Rows(i).Cells(cxSibAdmissionNo).Value = tbl.Rows(i)("StudentAdmissionNo")
 
                 End If
                 ' Rows without a serial number get a read-only check cell in column 2, so only one
                 ' checkbox can be ticked per student. The cell is not replaced: Mono's cell
                 ' collection inserts on assignment and would shift the later columns.
-                .Rows(i).Cells(2).ReadOnly = .Rows(i).Cells(1).Value Is Nothing
+                .Rows(i).Cells(cxSibSelect).ReadOnly = .Rows(i).Cells(cxSibSlNo).Value Is Nothing
 
-                .Rows(i).Cells(8).Value = tbl.Rows(i)("RelativeAdmissionNo")
-                .Rows(i).Cells(9).Value = tbl.Rows(i)("SibAdmissionNO")
-                .Rows(i).Cells(10).Value = tbl.Rows(i)("SibName")
-                .Rows(i).Cells(11).Value = IIf(tbl.Rows(i)("SibGender") = "M", "Male", "Female")
+                .Rows(i).Cells(cxSibRelativeAdmissionNo).Value = tbl.Rows(i)("RelativeAdmissionNo")
+                .Rows(i).Cells(cxSibSibAdmissionNO).Value = tbl.Rows(i)("SibAdmissionNO")
+                .Rows(i).Cells(cxSibSibName).Value = tbl.Rows(i)("SibName")
+                .Rows(i).Cells(cxSibSibGender).Value = IIf(tbl.Rows(i)("SibGender") = "M", "Male", "Female")
 
                 i += 1
             End While

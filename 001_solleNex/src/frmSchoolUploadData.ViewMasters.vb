@@ -57,9 +57,9 @@ Partial Public Class frmSchoolUploadData
 
                 ' Heading rows carry "*" in column 0 and leave column 2 empty, which sets them
                 ' apart from record rows.
-                .Rows(intRow).Cells(0).Value = "*"
-                .Rows(intRow).Cells(3).Value = "Sections"
-                .Rows(intRow).Cells(3).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(intRow).Cells(cxMasterId).Value = "*"
+                .Rows(intRow).Cells(cxMasterName).Value = "Sections"
+                .Rows(intRow).Cells(cxMasterName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 intRow += 1
 
                 For i = 0 To tblSections.Rows.Count - 1
@@ -71,20 +71,20 @@ Partial Public Class frmSchoolUploadData
                     ' group), 2 group tag, 3 description, 4 short name, 5 order, 6 parent
                     ' SectionID, 7 parent CourseID, 8 color. Columns a group does not use stay
                     ' empty.
-                    .Rows(intRow).Cells(1).Value = i + 1
-                    .Rows(intRow).Cells(3).Value = tblSections.Rows(i).Item("Description")
-                    .Rows(intRow).Cells(4).Value = uNullStr(tblSections.Rows(i).Item("ShortName"))
+                    .Rows(intRow).Cells(cxMasterSlNo).Value = i + 1
+                    .Rows(intRow).Cells(cxMasterName).Value = tblSections.Rows(i).Item("Description")
+                    .Rows(intRow).Cells(cxMasterShortName).Value = uNullStr(tblSections.Rows(i).Item("ShortName"))
 
-                    .Rows(intRow).Cells(0).Value = tblSections.Rows(i).Item("SectionID")
-                    .Rows(intRow).Cells(5).Value = tblSections.Rows(i).Item("SlOrder")
-                    .Rows(intRow).Cells(2).Value = "Sections"
+                    .Rows(intRow).Cells(cxMasterId).Value = tblSections.Rows(i).Item("SectionID")
+                    .Rows(intRow).Cells(cxMasterSort).Value = tblSections.Rows(i).Item("SlOrder")
+                    .Rows(intRow).Cells(cxMasterKey).Value = "Sections"
 
                     If strSectionId <> "" Then
                         strSectionId = strSectionId & ","
                     End If
                     ' Appends the id just written, with a comma before every id except the first.
                     ' For example, SectionIDs 3, 7 and 12 give "3,7,12".
-                    strSectionId = strSectionId & .Rows(intRow).Cells(0).Value
+                    strSectionId = strSectionId & .Rows(intRow).Cells(cxMasterId).Value
                     intRow += 1
                 Next
             End If
@@ -109,26 +109,26 @@ Partial Public Class frmSchoolUploadData
                     .Rows.Add()
                 End If
 
-                .Rows(intRow).Cells(0).Value = "*"
-                .Rows(intRow).Cells(3).Value = "Courses"
-                .Rows(intRow).Cells(3).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(intRow).Cells(cxMasterId).Value = "*"
+                .Rows(intRow).Cells(cxMasterName).Value = "Courses"
+                .Rows(intRow).Cells(cxMasterName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 intRow += 1
                 For i = 0 To tblCourses.Rows.Count - 1
                     If intRow >= .Rows.Count Then
                         .Rows.Add()
                     End If
-                    .Rows(intRow).Cells(1).Value = i + 1
-                    .Rows(intRow).Cells(3).Value = tblCourses.Rows(i).Item("Description")
-                    .Rows(intRow).Cells(0).Value = tblCourses.Rows(i).Item("CourseID")
-                    .Rows(intRow).Cells(5).Value = tblCourses.Rows(i).Item("CourseOrder")
+                    .Rows(intRow).Cells(cxMasterSlNo).Value = i + 1
+                    .Rows(intRow).Cells(cxMasterName).Value = tblCourses.Rows(i).Item("Description")
+                    .Rows(intRow).Cells(cxMasterId).Value = tblCourses.Rows(i).Item("CourseID")
+                    .Rows(intRow).Cells(cxMasterSort).Value = tblCourses.Rows(i).Item("CourseOrder")
                     ' The course row keeps its parent section in column 6.
-                    .Rows(intRow).Cells(6).Value = tblCourses.Rows(i).Item("SectionID")
-                    .Rows(intRow).Cells(2).Value = "Courses"
+                    .Rows(intRow).Cells(cxMasterSectionId).Value = tblCourses.Rows(i).Item("SectionID")
+                    .Rows(intRow).Cells(cxMasterKey).Value = "Courses"
 
                     If (strCourseId <> "") Then
                         strCourseId = strCourseId & ","
                     End If
-                    strCourseId = strCourseId & .Rows(intRow).Cells(0).Value
+                    strCourseId = strCourseId & .Rows(intRow).Cells(cxMasterId).Value
                     intRow += 1
                 Next
             End If
@@ -149,27 +149,27 @@ Partial Public Class frmSchoolUploadData
                 strDivisionId = ""
                 If intRow >= .Rows.Count Then .Rows.Add()
 
-                .Rows(intRow).Cells(0).Value = "*"
-                .Rows(intRow).Cells(3).Value = "Divisions"
-                .Rows(intRow).Cells(3).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(intRow).Cells(cxMasterId).Value = "*"
+                .Rows(intRow).Cells(cxMasterName).Value = "Divisions"
+                .Rows(intRow).Cells(cxMasterName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 intRow += 1
                 For i = 0 To tblDivisions.Rows.Count - 1
                     If intRow >= .Rows.Count Then
                         .Rows.Add()
                     End If
-                    .Rows(intRow).Cells(1).Value = i + 1
-                    .Rows(intRow).Cells(3).Value = tblDivisions.Rows(i).Item("Description")
-                    .Rows(intRow).Cells(0).Value = tblDivisions.Rows(i).Item("DivisionID")
-                    .Rows(intRow).Cells(5).Value = tblDivisions.Rows(i).Item("SlOrder")
+                    .Rows(intRow).Cells(cxMasterSlNo).Value = i + 1
+                    .Rows(intRow).Cells(cxMasterName).Value = tblDivisions.Rows(i).Item("Description")
+                    .Rows(intRow).Cells(cxMasterId).Value = tblDivisions.Rows(i).Item("DivisionID")
+                    .Rows(intRow).Cells(cxMasterSort).Value = tblDivisions.Rows(i).Item("SlOrder")
                     ' The division row keeps its parent course in column 7.
-                    .Rows(intRow).Cells(7).Value = tblDivisions.Rows(i).Item("CourseID")
-                    .Rows(intRow).Cells(2).Value = "Divisions"
+                    .Rows(intRow).Cells(cxMasterCourseId).Value = tblDivisions.Rows(i).Item("CourseID")
+                    .Rows(intRow).Cells(cxMasterKey).Value = "Divisions"
 
                     If strDivisionId <> "" Then
                         strDivisionId = strDivisionId & ","
                     End If
 
-                    strDivisionId = strDivisionId & .Rows(intRow).Cells(0).Value
+                    strDivisionId = strDivisionId & .Rows(intRow).Cells(cxMasterId).Value
                     intRow += 1
                 Next
             End If
@@ -191,26 +191,26 @@ Partial Public Class frmSchoolUploadData
                     .Rows.Add()
                 End If
 
-                .Rows(intRow).Cells(0).Value = "*"
+                .Rows(intRow).Cells(cxMasterId).Value = "*"
                 ' The heading text and the column 2 tag both use the spelling "Disablities".
-                .Rows(intRow).Cells(3).Value = "Disablities"
-                .Rows(intRow).Cells(3).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(intRow).Cells(cxMasterName).Value = "Disablities"
+                .Rows(intRow).Cells(cxMasterName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 intRow += 1
                 For i = 0 To tblDisablities.Rows.Count - 1
                     If intRow >= .Rows.Count Then
                         .Rows.Add()
                     End If
-                    .Rows(intRow).Cells(1).Value = i + 1
-                    .Rows(intRow).Cells(3).Value = tblDisablities.Rows(i).Item("Disability")
-                    .Rows(intRow).Cells(0).Value = tblDisablities.Rows(i).Item("DisabilityId")
+                    .Rows(intRow).Cells(cxMasterSlNo).Value = i + 1
+                    .Rows(intRow).Cells(cxMasterName).Value = tblDisablities.Rows(i).Item("Disability")
+                    .Rows(intRow).Cells(cxMasterId).Value = tblDisablities.Rows(i).Item("DisabilityId")
 
-                    .Rows(intRow).Cells(2).Value = "Disablities"
+                    .Rows(intRow).Cells(cxMasterKey).Value = "Disablities"
 
                     If strDisabilityId <> "" Then
                         strDisabilityId = strDisabilityId & ","
                     End If
 
-                    strDisabilityId = strDisabilityId & .Rows(intRow).Cells(0).Value
+                    strDisabilityId = strDisabilityId & .Rows(intRow).Cells(cxMasterId).Value
                     intRow += 1
                 Next
             End If
@@ -231,25 +231,25 @@ Partial Public Class frmSchoolUploadData
                     .Rows.Add()
                 End If
 
-                .Rows(intRow).Cells(0).Value = "*"
-                .Rows(intRow).Cells(3).Value = "Languages"
-                .Rows(intRow).Cells(3).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(intRow).Cells(cxMasterId).Value = "*"
+                .Rows(intRow).Cells(cxMasterName).Value = "Languages"
+                .Rows(intRow).Cells(cxMasterName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 intRow += 1
                 For i = 0 To tblLanguages.Rows.Count - 1
                     If intRow >= .Rows.Count Then
                         .Rows.Add()
                     End If
-                    .Rows(intRow).Cells(1).Value = i + 1
-                    .Rows(intRow).Cells(3).Value = tblLanguages.Rows(i).Item("Description")
-                    .Rows(intRow).Cells(0).Value = tblLanguages.Rows(i).Item("LanguageID")
-                    .Rows(intRow).Cells(5).Value = tblLanguages.Rows(i).Item("SlOrder")
-                    .Rows(intRow).Cells(2).Value = "Languages"
+                    .Rows(intRow).Cells(cxMasterSlNo).Value = i + 1
+                    .Rows(intRow).Cells(cxMasterName).Value = tblLanguages.Rows(i).Item("Description")
+                    .Rows(intRow).Cells(cxMasterId).Value = tblLanguages.Rows(i).Item("LanguageID")
+                    .Rows(intRow).Cells(cxMasterSort).Value = tblLanguages.Rows(i).Item("SlOrder")
+                    .Rows(intRow).Cells(cxMasterKey).Value = "Languages"
 
                     If strLanguageId <> "" Then
                         strLanguageId = strLanguageId & ","
                     End If
 
-                    strLanguageId = strLanguageId & .Rows(intRow).Cells(0).Value
+                    strLanguageId = strLanguageId & .Rows(intRow).Cells(cxMasterId).Value
                     intRow += 1
                 Next
             End If
@@ -269,27 +269,27 @@ Partial Public Class frmSchoolUploadData
             If tblHouseGroups.Rows.Count > 0 Then
                 strHouseGroupId = ""
                 If intRow >= .Rows.Count Then .Rows.Add()
-                .Rows(intRow).Cells(0).Value = "*"
+                .Rows(intRow).Cells(cxMasterId).Value = "*"
                 ' The heading reads "House Groups", but the record tag written to column 2 is
                 ' "HouseGroups".
-                .Rows(intRow).Cells(3).Value = "House Groups"
-                .Rows(intRow).Cells(3).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(intRow).Cells(cxMasterName).Value = "House Groups"
+                .Rows(intRow).Cells(cxMasterName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 intRow += 1
                 For i = 0 To tblHouseGroups.Rows.Count - 1
                     If intRow >= .Rows.Count Then
                         .Rows.Add()
                     End If
-                    .Rows(intRow).Cells(1).Value = i + 1
-                    .Rows(intRow).Cells(3).Value = tblHouseGroups.Rows(i).Item("Description")
-                    .Rows(intRow).Cells(4).Value = tblHouseGroups.Rows(i).Item("ShortForm")
+                    .Rows(intRow).Cells(cxMasterSlNo).Value = i + 1
+                    .Rows(intRow).Cells(cxMasterName).Value = tblHouseGroups.Rows(i).Item("Description")
+                    .Rows(intRow).Cells(cxMasterShortName).Value = tblHouseGroups.Rows(i).Item("ShortForm")
                     ' Only house groups fill column 8.
-                    .Rows(intRow).Cells(8).Value = tblHouseGroups.Rows(i).Item("Color")
-                    .Rows(intRow).Cells(0).Value = tblHouseGroups.Rows(i).Item("HouseGroupID")
-                    .Rows(intRow).Cells(2).Value = "HouseGroups"
+                    .Rows(intRow).Cells(cxMasterColor).Value = tblHouseGroups.Rows(i).Item("Color")
+                    .Rows(intRow).Cells(cxMasterId).Value = tblHouseGroups.Rows(i).Item("HouseGroupID")
+                    .Rows(intRow).Cells(cxMasterKey).Value = "HouseGroups"
                     If strHouseGroupId <> "" Then
                         strHouseGroupId = strHouseGroupId & ","
                     End If
-                    strHouseGroupId = strHouseGroupId & .Rows(intRow).Cells(0).Value
+                    strHouseGroupId = strHouseGroupId & .Rows(intRow).Cells(cxMasterId).Value
                     intRow += 1
                 Next
             End If
@@ -306,22 +306,22 @@ Partial Public Class frmSchoolUploadData
             If tblRelations.Rows.Count > 0 Then
                 strRelationId = ""
                 If intRow >= .Rows.Count Then .Rows.Add()
-                .Rows(intRow).Cells(0).Value = "*"
-                .Rows(intRow).Cells(3).Value = "Relations"
-                .Rows(intRow).Cells(3).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(intRow).Cells(cxMasterId).Value = "*"
+                .Rows(intRow).Cells(cxMasterName).Value = "Relations"
+                .Rows(intRow).Cells(cxMasterName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 intRow += 1
                 For i = 0 To tblRelations.Rows.Count - 1
                     If intRow >= .Rows.Count Then
                         .Rows.Add()
                     End If
-                    .Rows(intRow).Cells(1).Value = i + 1
-                    .Rows(intRow).Cells(3).Value = tblRelations.Rows(i).Item("Description")
-                    .Rows(intRow).Cells(0).Value = tblRelations.Rows(i).Item("RelationID")
-                    .Rows(intRow).Cells(2).Value = "Relations"
+                    .Rows(intRow).Cells(cxMasterSlNo).Value = i + 1
+                    .Rows(intRow).Cells(cxMasterName).Value = tblRelations.Rows(i).Item("Description")
+                    .Rows(intRow).Cells(cxMasterId).Value = tblRelations.Rows(i).Item("RelationID")
+                    .Rows(intRow).Cells(cxMasterKey).Value = "Relations"
                     If strRelationId <> "" Then
                         strRelationId = strRelationId & ","
                     End If
-                    strRelationId = strRelationId & .Rows(intRow).Cells(0).Value
+                    strRelationId = strRelationId & .Rows(intRow).Cells(cxMasterId).Value
                     intRow += 1
                 Next
             End If
@@ -338,22 +338,22 @@ Partial Public Class frmSchoolUploadData
             If tblDesignations.Rows.Count > 0 Then
                 strDesignationId = ""
                 If intRow >= .Rows.Count Then .Rows.Add()
-                .Rows(intRow).Cells(0).Value = "*"
-                .Rows(intRow).Cells(3).Value = "Designations"
-                .Rows(intRow).Cells(3).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
+                .Rows(intRow).Cells(cxMasterId).Value = "*"
+                .Rows(intRow).Cells(cxMasterName).Value = "Designations"
+                .Rows(intRow).Cells(cxMasterName).Style.Font = New Font("Microsoft Sans Serif", 9.75, FontStyle.Bold)
                 intRow += 1
                 For i = 0 To tblDesignations.Rows.Count - 1
                     If intRow >= .Rows.Count Then
                         .Rows.Add()
                     End If
-                    .Rows(intRow).Cells(1).Value = i + 1
-                    .Rows(intRow).Cells(3).Value = tblDesignations.Rows(i).Item("Description")
-                    .Rows(intRow).Cells(0).Value = tblDesignations.Rows(i).Item("DesignationID")
-                    .Rows(intRow).Cells(2).Value = "Designations"
+                    .Rows(intRow).Cells(cxMasterSlNo).Value = i + 1
+                    .Rows(intRow).Cells(cxMasterName).Value = tblDesignations.Rows(i).Item("Description")
+                    .Rows(intRow).Cells(cxMasterId).Value = tblDesignations.Rows(i).Item("DesignationID")
+                    .Rows(intRow).Cells(cxMasterKey).Value = "Designations"
                     If strDesignationId <> "" Then
                         strDesignationId = strDesignationId & ","
                     End If
-                    strDesignationId = strDesignationId & .Rows(intRow).Cells(0).Value
+                    strDesignationId = strDesignationId & .Rows(intRow).Cells(cxMasterId).Value
                     intRow += 1
                 Next
             End If

@@ -217,61 +217,61 @@ Partial Public Class frmSchoolUploadData
                         ' Cell numbers are fixed positions in the grid's column order; moving a
                         ' column means renumbering these. Column 1 is a 1-based serial, column 0
                         ' the internal AdmissionNo, column 3 the displayed one.
-                        .Rows(iRow).Cells(1).Value = iRow + 1
-                        .Rows(iRow).Cells(0).Value = dt.Rows(iRow)("AdmissionNo")
-                        .Rows(iRow).Cells(13).Value = uNullStr(dt.Rows(iRow)("Address"))
-                        .Rows(iRow).Cells(3).Value = dt.Rows(iRow)("AdmissionNoActual")
-                        .Rows(iRow).Cells(33).Value = uNullStr(dt.Rows(iRow)("Ailment"))
-                        .Rows(iRow).Cells(14).Value = uNullStr(dt.Rows(iRow)("Area"))
-                        .Rows(iRow).Cells(11).Value = uNullStr(dt.Rows(iRow)("BloodGroup"))
+                        .Rows(iRow).Cells(cxStdSlNo).Value = iRow + 1
+                        .Rows(iRow).Cells(cxStdAdmissionNo).Value = dt.Rows(iRow)("AdmissionNo")
+                        .Rows(iRow).Cells(cxStdAddress).Value = uNullStr(dt.Rows(iRow)("Address"))
+                        .Rows(iRow).Cells(cxStdAdmissionNoActual).Value = dt.Rows(iRow)("AdmissionNoActual")
+                        .Rows(iRow).Cells(cxStdAilment).Value = uNullStr(dt.Rows(iRow)("Ailment"))
+                        .Rows(iRow).Cells(cxStdArea).Value = uNullStr(dt.Rows(iRow)("Area"))
+                        .Rows(iRow).Cells(cxStdBloodGroup).Value = uNullStr(dt.Rows(iRow)("BloodGroup"))
 
-                        .Rows(iRow).Cells(4).Value = uNullStr(dt.Rows(iRow)("ClassNo"))
-                        .Rows(iRow).Cells(9).Value = dt.Rows(iRow)("CourseId")
-                        .Rows(iRow).Cells(26).Value = uNullStr(dt.Rows(iRow)("DisabilityId"))
-                        .Rows(iRow).Cells(10).Value = uNullStr(dt.Rows(iRow)("DivisionId"))
+                        .Rows(iRow).Cells(cxStdClassNo).Value = uNullStr(dt.Rows(iRow)("ClassNo"))
+                        .Rows(iRow).Cells(cxStdCourseId).Value = dt.Rows(iRow)("CourseId")
+                        .Rows(iRow).Cells(cxStdDisabilityId).Value = uNullStr(dt.Rows(iRow)("DisabilityId"))
+                        .Rows(iRow).Cells(cxStdDivisionId).Value = uNullStr(dt.Rows(iRow)("DivisionId"))
                         ' A null DOB leaves the cell empty. A date of 7
                         ' March 2010 shows as "07-03-2010".
                         If IsDBNull(dt.Rows(iRow)("DOB")) Then
-                            .Rows(iRow).Cells(8).Value = ""
+                            .Rows(iRow).Cells(cxStdDOB).Value = ""
                         Else
-                            .Rows(iRow).Cells(8).Value = CDate(dt.Rows(iRow)("DOB")).ToString("dd-MM-yyyy")
+                            .Rows(iRow).Cells(cxStdDOB).Value = CDate(dt.Rows(iRow)("DOB")).ToString("dd-MM-yyyy")
                         End If
 
-                        .Rows(iRow).Cells(6).Value = uNullStr(dt.Rows(iRow)("Description"))
+                        .Rows(iRow).Cells(cxStdDivision).Value = uNullStr(dt.Rows(iRow)("Description"))
 
                         ' Only the first of several comma-separated contacts is sent, so "111,
                         ' 222" becomes "111".
-                        .Rows(iRow).Cells(21).Value = getFirstOne(uNullStr(dt.Rows(iRow)("FatherEmail")))
-                        .Rows(iRow).Cells(22).Value = getFirstOne(uNullStr(dt.Rows(iRow)("FatherMobile")))
-                        .Rows(iRow).Cells(20).Value = uNullStr(dt.Rows(iRow)("FatherName"))
-                        .Rows(iRow).Cells(18).Value = getFirstOne(uNullStr(dt.Rows(iRow)("GEmail")))
+                        .Rows(iRow).Cells(cxStdFatherEmail).Value = getFirstOne(uNullStr(dt.Rows(iRow)("FatherEmail")))
+                        .Rows(iRow).Cells(cxStdFatherMobile).Value = getFirstOne(uNullStr(dt.Rows(iRow)("FatherMobile")))
+                        .Rows(iRow).Cells(cxStdFatherName).Value = uNullStr(dt.Rows(iRow)("FatherName"))
+                        .Rows(iRow).Cells(cxStdGEmail).Value = getFirstOne(uNullStr(dt.Rows(iRow)("GEmail")))
                         ' Any value other than an exact "M", including "m", is shown as Female.
-                        .Rows(iRow).Cells(7).Value = IIf(dt.Rows(iRow)("Gender") = "M", "Male", "Female")
-                        .Rows(iRow).Cells(19).Value = getFirstOne(uNullStr(dt.Rows(iRow)("GMobileNo")))
-                        .Rows(iRow).Cells(17).Value = uNullStr(dt.Rows(iRow)("GName"))
-                        .Rows(iRow).Cells(35).Value = uNullStr(dt.Rows(iRow)("GRelationId"))
-                        .Rows(iRow).Cells(27).Value = uNullStr(dt.Rows(iRow)("Height"))
-                        .Rows(iRow).Cells(12).Value = uNullStr(dt.Rows(iRow)("HouseGroupId"))
-                        .Rows(iRow).Cells(24).Value = getFirstOne(uNullStr(dt.Rows(iRow)("MotherEmail")))
-                        .Rows(iRow).Cells(25).Value = getFirstOne(uNullStr(dt.Rows(iRow)("MotherMobile")))
-                        .Rows(iRow).Cells(23).Value = uNullStr(dt.Rows(iRow)("MotherName"))
-                        .Rows(iRow).Cells(5).Value = uNullStr(dt.Rows(iRow)("Name"))
+                        .Rows(iRow).Cells(cxStdGender).Value = IIf(dt.Rows(iRow)("Gender") = "M", "Male", "Female")
+                        .Rows(iRow).Cells(cxStdGMobileNo).Value = getFirstOne(uNullStr(dt.Rows(iRow)("GMobileNo")))
+                        .Rows(iRow).Cells(cxStdGName).Value = uNullStr(dt.Rows(iRow)("GName"))
+                        .Rows(iRow).Cells(cxStdGRelationId).Value = uNullStr(dt.Rows(iRow)("GRelationId"))
+                        .Rows(iRow).Cells(cxStdHeight).Value = uNullStr(dt.Rows(iRow)("Height"))
+                        .Rows(iRow).Cells(cxStdHouseGroupId).Value = uNullStr(dt.Rows(iRow)("HouseGroupId"))
+                        .Rows(iRow).Cells(cxStdMotherEmail).Value = getFirstOne(uNullStr(dt.Rows(iRow)("MotherEmail")))
+                        .Rows(iRow).Cells(cxStdMotherMobile).Value = getFirstOne(uNullStr(dt.Rows(iRow)("MotherMobile")))
+                        .Rows(iRow).Cells(cxStdMotherName).Value = uNullStr(dt.Rows(iRow)("MotherName"))
+                        .Rows(iRow).Cells(cxStdName).Value = uNullStr(dt.Rows(iRow)("Name"))
 
-                        .Rows(iRow).Cells(32).Value = uNullStr(dt.Rows(iRow)("OralHygiene"))
-                        .Rows(iRow).Cells(31).Value = uNullStr(dt.Rows(iRow)("Teeth"))
+                        .Rows(iRow).Cells(cxStdOralHygiene).Value = uNullStr(dt.Rows(iRow)("OralHygiene"))
+                        .Rows(iRow).Cells(cxStdTeeth).Value = uNullStr(dt.Rows(iRow)("Teeth"))
 
                         ' A non-empty LeaveCourse marks the student as left whatever
                         ' TerminationStatus says. A null LeaveCourse gives an empty string here,
                         ' so it counts as not left.
                         If Not String.IsNullOrEmpty(dt.Rows(iRow)("LeaveCourse").ToString()) Then
-                            .Rows(iRow).Cells(34).Value = True
+                            .Rows(iRow).Cells(cxStdTerminationStatus).Value = True
                         Else
-                            .Rows(iRow).Cells(34).Value = dt.Rows(iRow)("TerminationStatus")
+                            .Rows(iRow).Cells(cxStdTerminationStatus).Value = dt.Rows(iRow)("TerminationStatus")
                         End If
 
-                        .Rows(iRow).Cells(29).Value = uNullStr(dt.Rows(iRow)("VisionL"))
-                        .Rows(iRow).Cells(30).Value = uNullStr(dt.Rows(iRow)("VisionR"))
-                        .Rows(iRow).Cells(28).Value = uNullStr(dt.Rows(iRow)("Weight"))
+                        .Rows(iRow).Cells(cxStdVisionL).Value = uNullStr(dt.Rows(iRow)("VisionL"))
+                        .Rows(iRow).Cells(cxStdVisionR).Value = uNullStr(dt.Rows(iRow)("VisionR"))
+                        .Rows(iRow).Cells(cxStdWeight).Value = uNullStr(dt.Rows(iRow)("Weight"))
 
                         ' The login name goes into column 36 as plain text and the password into
                         ' column 37 base64-encrypted. If either is null, both are copied through
@@ -279,19 +279,19 @@ Partial Public Class frmSchoolUploadData
                         If Not IsDBNull(dt.Rows(iRow)("UserId")) And Not IsDBNull(dt.Rows(iRow)("UserPwd")) Then
                             Dim strUserId As String = encryptBase64(dt.Rows(iRow)("UserId").ToString())
                             Dim strUserPwd As String = encryptBase64(dt.Rows(iRow)("UserPwd").ToString())
-                            .Rows(iRow).Cells(36).Value = dt.Rows(iRow)("UserId").ToString()
-                            .Rows(iRow).Cells(37).Value = encryptBase64(dt.Rows(iRow)("UserPwd").ToString())
+                            .Rows(iRow).Cells(cxStdUserId).Value = dt.Rows(iRow)("UserId").ToString()
+                            .Rows(iRow).Cells(cxStdUserPwd).Value = encryptBase64(dt.Rows(iRow)("UserPwd").ToString())
                         Else
-                            .Rows(iRow).Cells(36).Value = uNullStr(dt.Rows(iRow)("UserId"))
-                            .Rows(iRow).Cells(37).Value = uNullStr(dt.Rows(iRow)("UserPwd"))
+                            .Rows(iRow).Cells(cxStdUserId).Value = uNullStr(dt.Rows(iRow)("UserId"))
+                            .Rows(iRow).Cells(cxStdUserPwd).Value = uNullStr(dt.Rows(iRow)("UserPwd"))
                         End If
 
                         ' BusName and StopName exist only in the fees-module queries. Reading them
                         ' otherwise would throw, since DataRow raises an error for an unknown
                         ' column name.
                         If gIsFeesModule Then
-                            .Rows(iRow).Cells(15).Value = uNullStr(dt.Rows(iRow)("BusName"))
-                            .Rows(iRow).Cells(16).Value = uNullStr(dt.Rows(iRow)("StopName"))
+                            .Rows(iRow).Cells(cxStdBusName).Value = uNullStr(dt.Rows(iRow)("BusName"))
+                            .Rows(iRow).Cells(cxStdStopName).Value = uNullStr(dt.Rows(iRow)("StopName"))
                         End If
 
                         iRow = iRow + 1

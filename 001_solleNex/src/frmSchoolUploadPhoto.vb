@@ -149,7 +149,7 @@ Public Class frmSchoolUploadPhoto
         checkcolumn.Name = "checkBoxColumn"
         ' Inserting at index 2 shifts every later header one place right. The cx constants and the
         ' header check box offsets depend on this position.
-        dgvToeSSOnlineData.Columns.Insert(2, checkcolumn)
+        dgvToeSSOnlineData.Columns.Insert(cxSelect, checkcolumn)
         checkcolumn.HeaderText = ""
         addCheckBoxToGrid()
         headerchkBox.Visible = True

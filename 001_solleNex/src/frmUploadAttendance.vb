@@ -205,18 +205,18 @@ Public Class frmUploadAttendance
             headerchkBox.Visible = True
             ' Inserting at 2 shifts every later header one place right; the cx constants assume
             ' this position.
-            dgvToUploadAttendance.Columns.Insert(2, checkBoxmark)
-            dgvToUploadAttendance.Columns(2).Width = 50
-            .Columns(1).ReadOnly = True
-            .Columns(2).Frozen = True
-            .Columns(3).ReadOnly = True
-            .Columns(4).ReadOnly = True
-            .Columns(5).ReadOnly = True
-            .Columns(6).ReadOnly = True
-            .Columns(7).ReadOnly = True
-            .Columns(8).ReadOnly = True
-            .Columns(9).ReadOnly = True
-            .Columns(10).ReadOnly = True
+            dgvToUploadAttendance.Columns.Insert(cxSelect, checkBoxmark)
+            dgvToUploadAttendance.Columns(cxSelect).Width = 50
+            .Columns(cxSlNo).ReadOnly = True
+            .Columns(cxSelect).Frozen = True
+            .Columns(cxAdmissionNoActual).ReadOnly = True
+            .Columns(cxClassNo).ReadOnly = True
+            .Columns(cxName).ReadOnly = True
+            .Columns(cxDivision).ReadOnly = True
+            .Columns(cxTotal).ReadOnly = True
+            .Columns(cxAbsent).ReadOnly = True
+            .Columns(cxPresent).ReadOnly = True
+            .Columns(cxPerc).ReadOnly = True
         End With
     End Sub
     ''' <summary>
@@ -224,7 +224,7 @@ Public Class frmUploadAttendance
     ''' </summary>
     Private Sub addCheckBoxToGrid()
         Dim rect As Rectangle
-        rect = dgvToUploadAttendance.GetCellDisplayRectangle(2, -1, True)
+        rect = dgvToUploadAttendance.GetCellDisplayRectangle(cxSelect, -1, True)
         headerchkBox.Size = New Size(18, 18)
         rect.Offset(18, 3)
         headerchkBox.Location = rect.Location
@@ -612,7 +612,7 @@ Public Class frmUploadAttendance
     Private Function isUploadable() As Boolean
         With dgvToUploadAttendance
             If dgvToUploadAttendance.Rows.Count > 0 Then
-                If dgvToUploadAttendance.Rows(0).Cells(0).Value.ToString = "" Then
+                If dgvToUploadAttendance.Rows(0).Cells(cxAdmissionNo).Value.ToString = "" Then
                     uMsgI("No Data")
                 ElseIf Not isSelected() Then
                     uMsgE("Select any one of the data")
@@ -629,7 +629,7 @@ Public Class frmUploadAttendance
         Dim recno As Long
         With dgvToUploadAttendance
             For recno = 0 To .Rows.Count - 1 Step 1
-                If .Rows(recno).Cells(0).Value.ToString = "" Then Exit For
+                If .Rows(recno).Cells(cxAdmissionNo).Value.ToString = "" Then Exit For
                 If .Rows(recno).Cells(cxSelect).Value = True Then
                     isSelected = True
                     Exit Function
@@ -669,15 +669,15 @@ Public Class frmUploadAttendance
         Print(filenum, "[")
         With dgvToUploadAttendance
             For recno = 0 To .Rows.Count - 1 Step 1
-                If .Rows(recno).Cells(0).Value.ToString = "" Then Exit For
-                Dim admissionNo As Long = .Rows(recno).Cells(0).Value
+                If .Rows(recno).Cells(cxAdmissionNo).Value.ToString = "" Then Exit For
+                Dim admissionNo As Long = .Rows(recno).Cells(cxAdmissionNo).Value
                 If dgvToUploadAttendance.Rows(recno).Cells(cxSelect).Value = True Then
                     ' strStudentId collects the AdmissionNo of every ticked row, comma-separated,
                     ' for updateStudents after a successful upload.
                     If strStudentId <> "" Then
                         strStudentId += ","
                     End If
-                    strStudentId &= .Rows(recno).Cells(0).Value
+                    strStudentId &= .Rows(recno).Cells(cxAdmissionNo).Value
                     ' MinOfAttDate is the earliest attendance date, up to the as-on date, of the
                     ' division the student belongs to, not of the student's own entries. The join
                     ' on Students only ties the student to that division.

@@ -266,12 +266,12 @@ Public Class frmUploadFeesSummary
                 uDgdSetColumnWidthAuto(dgvUploadFeesSummary, New Double() {0, 0.5, 1, 0.8, 2.2, 1.5, 0})
                 udgdColumnAlign(dgvUploadFeesSummary, DataGridViewContentAlignment.BottomLeft, New Integer() {1, 2, 4, 3})
                 udgdColumnAlign(dgvUploadFeesSummary, DataGridViewContentAlignment.BottomCenter, New Integer() {1})
-                dgvUploadFeesSummary.Columns(0).ReadOnly = True
-                dgvUploadFeesSummary.Columns(1).ReadOnly = True
-                dgvUploadFeesSummary.Columns(2).ReadOnly = True
-                dgvUploadFeesSummary.Columns(3).ReadOnly = True
-                dgvUploadFeesSummary.Columns(4).ReadOnly = True
-                dgvUploadFeesSummary.Columns(5).ReadOnly = True
+                dgvUploadFeesSummary.Columns(cxStdAdmissionNo).ReadOnly = True
+                dgvUploadFeesSummary.Columns(cxStdSlNo).ReadOnly = True
+                dgvUploadFeesSummary.Columns(cxStdAdmissionNoActual).ReadOnly = True
+                dgvUploadFeesSummary.Columns(cxStdClassNo).ReadOnly = True
+                dgvUploadFeesSummary.Columns(cxStdName).ReadOnly = True
+                dgvUploadFeesSummary.Columns(cxStdDivision).ReadOnly = True
             End If
 
         End With
@@ -299,7 +299,7 @@ Public Class frmUploadFeesSummary
         Dim row As DataGridViewRow
         dgvUploadFeesSummary.EndEdit()
         For Each row In dgvUploadFeesSummary.Rows
-            If (CStr(row.Cells(1).Value) <> "") Then
+            If (CStr(row.Cells(cxStdSlNo).Value) <> "") Then
                 TryCast(row.Cells("checkBoxColumn"), DataGridViewCheckBoxCell).Value = headerchkBox.Checked
             End If
         Next
@@ -435,13 +435,13 @@ Public Class frmUploadFeesSummary
                 If cnt >= dgv.Rows.Count Then dgv.Rows.Add()
                 ' Column 1 is the 1-based serial. Column 0 gets AdmissionNo, the key every later
                 ' step uses, and column 2 shows AdmissionNoActual.
-                dgv.Rows(cnt).Cells(1).Value = cnt + 1 'SlNo
-                dgv.Rows(cnt).Cells(0).Value = dt.Rows(cnt)("AdmissionNo") 'Admission No.
-                dgv.Rows(cnt).Cells(2).Value = dt.Rows(cnt)("AdmissionNoActual") 'Admission No.
-                dgv.Rows(cnt).Cells(3).Value = uNullStr(dt.Rows(cnt)("ClassNo")) 'Class nO.
-                dgv.Rows(cnt).Cells(4).Value = uNullStr(dt.Rows(cnt)("Name")) 'Name
-                dgv.Rows(cnt).Cells(5).Value = uNullStr(dt.Rows(cnt)("Division")) 'Division
-                dgv.Rows(cnt).Cells(6).Value = uNullStr(dt.Rows(cnt)("DivisionID")) 'DivisionID
+                dgv.Rows(cnt).Cells(cxStdSlNo).Value = cnt + 1 'SlNo
+                dgv.Rows(cnt).Cells(cxStdAdmissionNo).Value = dt.Rows(cnt)("AdmissionNo") 'Admission No.
+                dgv.Rows(cnt).Cells(cxStdAdmissionNoActual).Value = dt.Rows(cnt)("AdmissionNoActual") 'Admission No.
+                dgv.Rows(cnt).Cells(cxStdClassNo).Value = uNullStr(dt.Rows(cnt)("ClassNo")) 'Class nO.
+                dgv.Rows(cnt).Cells(cxStdName).Value = uNullStr(dt.Rows(cnt)("Name")) 'Name
+                dgv.Rows(cnt).Cells(cxStdDivision).Value = uNullStr(dt.Rows(cnt)("Division")) 'Division
+                dgv.Rows(cnt).Cells(cxStdDivisionId).Value = uNullStr(dt.Rows(cnt)("DivisionID")) 'DivisionID
                 cnt = cnt + 1
             Loop
         End If
@@ -547,7 +547,7 @@ Public Class frmUploadFeesSummary
         Dim blnRtn As Boolean
         With dgvUploadFeesSummary
             If dgvUploadFeesSummary.Rows.Count > 0 Then
-                If dgvUploadFeesSummary.Rows(0).Cells(0).Value.ToString = "" Then
+                If dgvUploadFeesSummary.Rows(0).Cells(cxStdAdmissionNo).Value.ToString = "" Then
                     uMsgI("No Data")
                 Else
                     blnRtn = True
@@ -946,16 +946,16 @@ Public Class frmUploadFeesSummary
 
                         ' The first row with a blank admission number ends the scan; later rows
                         ' are not written.
-                        If .Rows(intRowIndx).Cells(0).Value.ToString = "" Then
+                        If .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString = "" Then
                             Exit For
                         Else
                             ' Every student in the grid up to the first blank row is added,
                             ' including one with no receipts, so all of them get the flag after a
                             ' successful upload.
                             If strStudentId <> "" Then strStudentId += ","
-                            strStudentId &= .Rows(intRowIndx).Cells(0).Value
+                            strStudentId &= .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value
                             dvBillDetails = New DataView(dtGeneralFees)
-                            Dim strAdmissionNo As Object = .Rows(intRowIndx).Cells(0).Value
+                            Dim strAdmissionNo As Object = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value
                             ' The filter compares AdmissionNo as a number, so the grid value must
                             ' be numeric. dtGeneralFees holds all students' receipts, newest
                             ' first, and the view keeps that order.
@@ -977,12 +977,12 @@ Public Class frmUploadFeesSummary
 
                                     'Id
                                     '.Rows(intRowIndx).Cells(0).Value - Admission Number
-                                    Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(0).Value.ToString & ",")
+                                    Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString & ",")
 
-                                    If .Rows(intRowIndx).Cells(6).Value.ToString = "" Then
+                                    If .Rows(intRowIndx).Cells(cxStdDivisionId).Value.ToString = "" Then
                                         Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":null,")
                                     Else
-                                        Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(6).Value.ToString & ",")
+                                        Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(cxStdDivisionId).Value.ToString & ",")
                                     End If
 
                                     ' In a custom format string "/" stands for the current
@@ -1060,7 +1060,7 @@ Public Class frmUploadFeesSummary
                                         ' strDeletedAdmissionNo, once per receipt, so repeats are
                                         ' possible.
                                         strDeletedAdmisionNo = CStr(getDeletedBills(strBillNo, tranObj))
-                                        If .Rows(intRowIndx).Cells(0).Value.ToString <> strDeletedAdmisionNo Then
+                                        If .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString <> strDeletedAdmisionNo Then
                                             If strDeletedAdmisionNo <> "" Then
                                                 If strDeletedAdmissionNo = "" Then
                                                     strDeletedAdmissionNo = strDeletedAdmisionNo
@@ -1075,7 +1075,7 @@ Public Class frmUploadFeesSummary
                                     End If
                                     ' Set after every receipt so the next object, or the closing
                                     ' block, knows an object is open.
-                                    strPrvBillNo = .Rows(intRowIndx).Cells(0).Value.ToString
+                                    strPrvBillNo = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString
                                 Next
                                 isJsonGenerated = True
                             End If
@@ -1185,13 +1185,13 @@ Public Class frmUploadFeesSummary
                 Print(fileNum, "[")
                 For intRowIndx = 0 To .Rows.Count - 1
 
-                    If .Rows(intRowIndx).Cells(0).Value.ToString = "" Then
+                    If .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString = "" Then
                         Exit For
                     Else
                         ' A student with a row in unStudentsAvoided gets no object and is left out
                         ' of strStudentId, so that student's flag is not set.
-                        If studentAvoidedFromFees(CLng(.Rows(intRowIndx).Cells(0).Value), tranObj) = False Then
-                            Dim strqry As String = designQry(CLng(.Rows(intRowIndx).Cells(0).Value), tranObj)
+                        If studentAvoidedFromFees(CLng(.Rows(intRowIndx).Cells(cxStdAdmissionNo).Value), tranObj) = False Then
+                            Dim strqry As String = designQry(CLng(.Rows(intRowIndx).Cells(cxStdAdmissionNo).Value), tranObj)
                             Dim dt As New DataTable
                             dt = getDataTable(strqry, conSchool, tranObj)
                             If dt.Rows.Count > 0 Then
@@ -1206,7 +1206,7 @@ Public Class frmUploadFeesSummary
 
                                 'Id
                                 '.Rows(intRowIndx).Cells(0).Value - Admission Number
-                                Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(0).Value.ToString & ",")
+                                Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString & ",")
 
                                 'Generate current Date.
                                 Print(fileNum, Chr(34) & "UploadedDate" & Chr(34) & ":" & Chr(34) & Date.Now.ToString("yyyy/MM/dd HH:mm:ss") & Chr(34) & ",")
@@ -1214,7 +1214,7 @@ Public Class frmUploadFeesSummary
                                 ' Only students that produced an object are added, and
                                 ' updateStudents marks exactly this list.
                                 If strStudentId <> "" Then strStudentId += ","
-                                strStudentId &= .Rows(intRowIndx).Cells(0).Value
+                                strStudentId &= .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value
 
                                 Print(fileNum, Chr(34) & "InstallmentDetails" & Chr(34) & ":[")
                                 For intCol = 0 To dt.Rows.Count - 1
@@ -1239,7 +1239,7 @@ Public Class frmUploadFeesSummary
                                         Print(fileNum, "{")
                                         Print(fileNum, Chr(34) & "FeeName" & Chr(34) & ":" & Chr(34) & replaceJson(dt.Rows(intCol)("FeesName").ToString) & Chr(34) & ",")
 
-                                        Print(fileNum, Chr(34) & "FineStarts" & Chr(34) & ":" & Chr(34) & Format(getFirstFineDate(CLng(.Rows(intRowIndx).Cells(0).Value), CLng(dt.Rows(intCol)("InstallmentId")), tranObj), "dd/MMM/yyyy") & Chr(34) & ",")
+                                        Print(fileNum, Chr(34) & "FineStarts" & Chr(34) & ":" & Chr(34) & Format(getFirstFineDate(CLng(.Rows(intRowIndx).Cells(cxStdAdmissionNo).Value), CLng(dt.Rows(intCol)("InstallmentId")), tranObj), "dd/MMM/yyyy") & Chr(34) & ",")
                                         ' FeesDue and Balance both carry the query's Balance, and
                                         ' TotalAmount carries the allotted Amount. Concession is
                                         ' always written as 0 here.
@@ -1280,7 +1280,7 @@ Public Class frmUploadFeesSummary
                                     intCol = intCol - 1
                                 Next
 
-                                strPrv = .Rows(intRowIndx).Cells(0).Value.ToString
+                                strPrv = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString
                                 ' Closes the last installment object and the InstallmentDetails
                                 ' array. The student object stays open until the next student's
                                 ' "}," or the final "}" after the loop.
@@ -1353,15 +1353,15 @@ Public Class frmUploadFeesSummary
                 Print(fileNum, "[")
                 For intRowIndx = 0 To .Rows.Count - 1
 
-                    If .Rows(intRowIndx).Cells(0).Value.ToString = "" Then
+                    If .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString = "" Then
                         Exit For
                     Else
                         Dim dvFeesDetails As New DataView(dtBusStopNme)
-                        Dim strAdmissionNo As Object = .Rows(intRowIndx).Cells(0).Value
+                        Dim strAdmissionNo As Object = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value
                         dvFeesDetails.RowFilter = "AdmissionNo=" & strAdmissionNo & ""
                         Dim busStopId As Long
 
-                        If studentAvoidedFromFees(CLng(.Rows(intRowIndx).Cells(0).Value), tranObj) = False Then
+                        If studentAvoidedFromFees(CLng(.Rows(intRowIndx).Cells(cxStdAdmissionNo).Value), tranObj) = False Then
                             ' Takes the student's first row in dtBusStopNme. For the bus options
                             ' viewStudents lists only students with a unStudentBusStop row, and
                             ' switching options clears the grid through initGrid. A stop with no
@@ -1371,7 +1371,7 @@ Public Class frmUploadFeesSummary
 
                             ' busFeesToPay only builds the SQL text, running one helper query
                             ' along the way. The built query runs on the next lines.
-                            strFeesQry = busFeesToPay(CLng(.Rows(intRowIndx).Cells(0).Value), busStopId, tranObj)
+                            strFeesQry = busFeesToPay(CLng(.Rows(intRowIndx).Cells(cxStdAdmissionNo).Value), busStopId, tranObj)
 
 
                             dtBusFees = New DataTable
@@ -1396,7 +1396,7 @@ Public Class frmUploadFeesSummary
 
                                     'Id
                                     '.Rows(intRowIndx).Cells(0).Value - Admission Number
-                                    Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(0).Value.ToString & ",")
+                                    Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString & ",")
 
                                     'Generate current Date.
                                     Print(fileNum, Chr(34) & "UploadedDate" & Chr(34) & ":" & Chr(34) & Date.Now.ToString("yyyy/MM/dd HH:mm:ss") & Chr(34) & ",")
@@ -1405,14 +1405,14 @@ Public Class frmUploadFeesSummary
                                     ' appears three times. The repeated numbers do not change the
                                     ' result of the IN list in updateStudents.
                                     If strStudentId <> "" Then strStudentId += ","
-                                    strStudentId &= .Rows(intRowIndx).Cells(0).Value
+                                    strStudentId &= .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value
                                     Print(fileNum, Chr(34) & "InstallmentName" & Chr(34) & ":" & Chr(34) & replaceJson(dtBusFees.Rows(fees)("BusMonthName").ToString.Trim) & Chr(34) & ",")
 
                                     Print(fileNum, Chr(34) & "BusName" & Chr(34) & ":" & Chr(34) & replaceJson(dvFeesDetails(0)("BusName").ToString.Trim) & Chr(34) & ",")
                                     Print(fileNum, Chr(34) & "BusStop" & Chr(34) & ":" & Chr(34) & replaceJson(dvFeesDetails(0)("StopName").ToString.Trim) & Chr(34) & ",")
                                     ' An empty string when no fine setting exists for the
                                     ' student's course and month.
-                                    Print(fileNum, Chr(34) & "FineStarts" & Chr(34) & ":" & Chr(34) & getFirstFineDateofBusFees(CLng(.Rows(intRowIndx).Cells(0).Value), CLng(dtBusFees.Rows(fees)("MonthId")), tranObj) & Chr(34) & ",")
+                                    Print(fileNum, Chr(34) & "FineStarts" & Chr(34) & ":" & Chr(34) & getFirstFineDateofBusFees(CLng(.Rows(intRowIndx).Cells(cxStdAdmissionNo).Value), CLng(dtBusFees.Rows(fees)("MonthId")), tranObj) & Chr(34) & ",")
 
                                     Print(fileNum, Chr(34) & "FeesDue" & Chr(34) & ":" & dblBalanceAmt & ",")
 
@@ -1428,7 +1428,7 @@ Public Class frmUploadFeesSummary
                                     Print(fileNum, Chr(34) & "Balance" & Chr(34) & ":" & dblBalanceAmt _
                                     )
 
-                                    strPrv = .Rows(intRowIndx).Cells(0).Value.ToString
+                                    strPrv = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString
 
                                 Next
 
@@ -1486,13 +1486,13 @@ Public Class frmUploadFeesSummary
                     Print(fileNum, "[")
                     For intRowIndx = 0 To .Rows.Count - 1
 
-                        If .Rows(intRowIndx).Cells(0).Value.ToString = "" Then
+                        If .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString = "" Then
                             Exit For
                         Else
                             If strStudentId <> "" Then strStudentId += ","
-                            strStudentId &= .Rows(intRowIndx).Cells(0).Value
+                            strStudentId &= .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value
                             dvBillDetails = New DataView(dtBusFees)
-                            Dim strAdmissionNo As Object = .Rows(intRowIndx).Cells(0).Value
+                            Dim strAdmissionNo As Object = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value
                             dvBillDetails.RowFilter = "AdmissionNo=" & strAdmissionNo & ""
 
                             If dvBillDetails.Count > 0 Then
@@ -1506,12 +1506,12 @@ Public Class frmUploadFeesSummary
 
                                     'Id
                                     '.Rows(intRowIndx).Cells(0).Value - Admission Number
-                                    Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(0).Value.ToString & ",")
+                                    Print(fileNum, Chr(34) & "OfflineStudentId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString & ",")
 
-                                    If .Rows(intRowIndx).Cells(6).Value.ToString = "" Then
+                                    If .Rows(intRowIndx).Cells(cxStdDivisionId).Value.ToString = "" Then
                                         Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":null,")
                                     Else
-                                        Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(6).Value.ToString & ",")
+                                        Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(intRowIndx).Cells(cxStdDivisionId).Value.ToString & ",")
                                     End If
 
                                     Print(fileNum, Chr(34) & "UploadedDate" & Chr(34) & ":" & Chr(34) & Date.Now.ToString("yyyy/MM/dd HH:mm:ss") & Chr(34) & ",")
@@ -1560,7 +1560,7 @@ Public Class frmUploadFeesSummary
                                         Next
                                         Dim strDeletedAdmisionNo As String 'Deleted Bill Admission Number
                                         strDeletedAdmisionNo = CStr(getDeletedBusBills(strBillNo, tranObj))
-                                        If .Rows(intRowIndx).Cells(0).Value.ToString <> strDeletedAdmisionNo Then
+                                        If .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString <> strDeletedAdmisionNo Then
                                             If strDeletedAdmisionNo <> "" Then
                                                 If strDeletedAdmissionNo = "" Then
                                                     strDeletedAdmissionNo = strDeletedAdmisionNo
@@ -1573,7 +1573,7 @@ Public Class frmUploadFeesSummary
                                         Print(fileNum, "]")
 
                                     End If
-                                    strPrvBillNo = .Rows(intRowIndx).Cells(0).Value.ToString
+                                    strPrvBillNo = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString
                                 Next
                                 isJsonGenerated = True
                             End If
