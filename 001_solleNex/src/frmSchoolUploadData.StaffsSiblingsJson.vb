@@ -8,25 +8,24 @@ Partial Public Class frmSchoolUploadData
 
     Private Sub generate_Json_Staffs()
         Dim RowIndex As Long
-        Dim intRowCount As Integer = 0
+        Dim fileNum As Integer = 0
         Dim i As Long
         Const strDivisionSQL As String = "SELECT DivisionId, ClassTeacher FROM Divisions"
         Dim dt As DataTable = getDataTable(strDivisionSQL, Nothing, Nothing)
         Dim dv As DataView
         Dim strDivisionId As String
         Dim strJSON As String
-        Dim isFile As Boolean
+        Dim blnFirstPass As Boolean
 
         ' Rnd() is in [0, 1), so the suffix runs from 1 to 100000000. For example, 0.25 gives
         ' 25000001.
         strFileName = txtInstllationId.Text & "_staff" & Int((100000000 * Rnd()) + 1) & ".json"
         strStaffId = ""
-        isFile = True
-        ' intRowCount holds the file number from FreeFile here, not a row count.
-        intRowCount = FreeFile()
-        FileOpen(intRowCount, uploadFolder & strFileName, OpenMode.Output)
+        blnFirstPass = True
+        fileNum = FreeFile()
+        FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
         Try
-        Print(intRowCount, "[")
+        Print(fileNum, "[")
 
         With dgvToeSSOnlineData
             For RowIndex = 0 To .Rows.Count - 1
@@ -43,26 +42,26 @@ Partial Public Class frmSchoolUploadData
                     strStaffId = strStaffId & .Rows(RowIndex).Cells(cxStaffId).Value.ToString
 
 
-                    ' isFile stays True until the first object is written, so "}," goes before
+                    ' blnFirstPass stays True until the first object is written, so "}," goes before
                     ' every object but the first. The last object is closed by the "}" after the
                     ' loop.
-                    If isFile = False Then
-                        Print(intRowCount, "},")
+                    If blnFirstPass = False Then
+                        Print(fileNum, "},")
                     End If
 
-                    isFile = False
-                    Print(intRowCount, "{")
+                    blnFirstPass = False
+                    Print(fileNum, "{")
 
                     ' The installation id text and the staff id are joined as digits and written
                     ' unquoted. For example, installation 7 and staff 42 give 742, so both must be
                     ' numeric for the value to be a JSON number.
-                    Print(intRowCount, Chr(34) & "OfflineStaffId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffId).Value.ToString & ",")
-                    Print(intRowCount, Chr(34) & "Name" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffName).Value.ToString) & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "ShortName" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffShortName).Value.ToString) & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "Email" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffEmail).Value.ToString) & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(cxStaffGender).Value.ToString & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "Dob" & Chr(34) & ":" & Chr(34) & Date.ParseExact(.Rows(RowIndex).Cells(cxStaffDOB).Value, "dd-MM-yyyy", Nothing).ToString("yyyy-MM-dd") & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "SectionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffSectionId).Value.ToString & ",")
+                    Print(fileNum, Chr(34) & "OfflineStaffId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffId).Value.ToString & ",")
+                    Print(fileNum, Chr(34) & "Name" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffName).Value.ToString) & Chr(34) & ",")
+                    Print(fileNum, Chr(34) & "ShortName" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffShortName).Value.ToString) & Chr(34) & ",")
+                    Print(fileNum, Chr(34) & "Email" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffEmail).Value.ToString) & Chr(34) & ",")
+                    Print(fileNum, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(cxStaffGender).Value.ToString & Chr(34) & ",")
+                    Print(fileNum, Chr(34) & "Dob" & Chr(34) & ":" & Chr(34) & Date.ParseExact(.Rows(RowIndex).Cells(cxStaffDOB).Value, "dd-MM-yyyy", Nothing).ToString("yyyy-MM-dd") & Chr(34) & ",")
+                    Print(fileNum, Chr(34) & "SectionId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffSectionId).Value.ToString & ",")
 
                     'filtering the class teachers
                     strDivisionId = ""
@@ -78,41 +77,41 @@ Partial Public Class frmSchoolUploadData
                         strDivisionId = strDivisionId & txtInstllationId.Text & dv(i)("DivisionId").ToString
                     Next
 
-                    Print(intRowCount, Chr(34) & "DivisionId" & Chr(34) & ":" & "[" & strDivisionId & "]" & ",")
-                    Print(intRowCount, Chr(34) & "Mobile" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffMobile).Value.ToString) & Chr(34) & ",")
-                    Print(intRowCount, Chr(34) & "DesignationId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffDesignationId).Value.ToString & ",")
-                    Print(intRowCount, Chr(34) & "StaffRole" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(cxStaffRole).Value.ToString & Chr(34) & ",")
+                    Print(fileNum, Chr(34) & "DivisionId" & Chr(34) & ":" & "[" & strDivisionId & "]" & ",")
+                    Print(fileNum, Chr(34) & "Mobile" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxStaffMobile).Value.ToString) & Chr(34) & ",")
+                    Print(fileNum, Chr(34) & "DesignationId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxStaffDesignationId).Value.ToString & ",")
+                    Print(fileNum, Chr(34) & "StaffRole" & Chr(34) & ":" & Chr(34) & .Rows(RowIndex).Cells(cxStaffRole).Value.ToString & Chr(34) & ",")
                     ' removeEnter runs first. Any remaining CR becomes a comma and any LF becomes
                     ' a space, so no raw line break is written inside the JSON string.
-                    Print(intRowCount, Chr(34) & "Address" & Chr(34) & ":" & Chr(34) & replaceJson(Replace(Replace(removeEnter(.Rows(RowIndex).Cells(cxStaffAddress).Value.ToString), vbCr, ","), vbLf, " ")) & Chr(34) & ",")
+                    Print(fileNum, Chr(34) & "Address" & Chr(34) & ":" & Chr(34) & replaceJson(Replace(Replace(removeEnter(.Rows(RowIndex).Cells(cxStaffAddress).Value.ToString), vbCr, ","), vbLf, " ")) & Chr(34) & ",")
                     ' This is the last property of the object, so it has no trailing comma.
-                    Print(intRowCount, Chr(34) & "TerminationStatus" & Chr(34) & ": " & .Rows(RowIndex).Cells(cxStaffTerminationStatus).Value.ToString)
+                    Print(fileNum, Chr(34) & "TerminationStatus" & Chr(34) & ": " & .Rows(RowIndex).Cells(cxStaffTerminationStatus).Value.ToString)
                 End If
             Next
         End With
 
-        If isFile = False Then
-            Print(intRowCount, "}")
+        If blnFirstPass = False Then
+            Print(fileNum, "}")
         End If
-        Print(intRowCount, "]")
+        Print(fileNum, "]")
         Finally
-        FileClose(intRowCount)
+        FileClose(fileNum)
         End Try
     End Sub
 
     Private Sub generate_Json_Siblings()
-        Dim intRowCount As Integer
+        Dim fileNum As Integer
         Dim RowIndex As Long
         Dim strStudentOfflineId As Long
-        Dim isFile As Boolean
+        Dim blnFirstPass As Boolean
 
         strFileName = txtInstllationId.Text & "_siblings" & Int((100000000 * Rnd()) + 1) & ".json"
         strStudentId = ""
-        isFile = True
-        intRowCount = FreeFile()
-        FileOpen(intRowCount, uploadFolder & strFileName, OpenMode.Output)
+        blnFirstPass = True
+        fileNum = FreeFile()
+        FileOpen(fileNum, uploadFolder & strFileName, OpenMode.Output)
         Try
-        Print(intRowCount, "[")
+        Print(fileNum, "[")
 
         With dgvToeSSOnlineData
 
@@ -129,32 +128,32 @@ Partial Public Class frmSchoolUploadData
                         strStudentOfflineId = .Rows(RowIndex).Cells(cxSibAdmissionNo).Value.ToString
                         ' Closes the previous student's last sibling object, its SiblingsDetails
                         ' array and the student object before the next one starts.
-                        If isFile = False Then
-                            Print(intRowCount, "}")
-                            Print(intRowCount, "]")
-                            Print(intRowCount, "},")
+                        If blnFirstPass = False Then
+                            Print(fileNum, "}")
+                            Print(fileNum, "]")
+                            Print(fileNum, "},")
                         End If
 
-                        isFile = False
-                        Print(intRowCount, "{")
-                        Print(intRowCount, Chr(34) & "StudentOfflineId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibStudentAdmissionNo).Value.ToString & ",")
-                        Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibGender).Value.ToString) & Chr(34) & ",")
+                        blnFirstPass = False
+                        Print(fileNum, "{")
+                        Print(fileNum, Chr(34) & "StudentOfflineId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibStudentAdmissionNo).Value.ToString & ",")
+                        Print(fileNum, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibGender).Value.ToString) & Chr(34) & ",")
 
-                        Print(intRowCount, Chr(34) & "SiblingsDetails" & Chr(34) & ":")
-                        Print(intRowCount, "[")
-                        Print(intRowCount, "{")
-                        Print(intRowCount, Chr(34) & "OfflineSiblingId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibRelativeAdmissionNo).Value.ToString & ",")
+                        Print(fileNum, Chr(34) & "SiblingsDetails" & Chr(34) & ":")
+                        Print(fileNum, "[")
+                        Print(fileNum, "{")
+                        Print(fileNum, Chr(34) & "OfflineSiblingId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibRelativeAdmissionNo).Value.ToString & ",")
                         ' RelationId joins the installation id with gCnstsiblingId and is written
                         ' unquoted, like the other ids.
-                        Print(intRowCount, Chr(34) & "RelationId" & Chr(34) & ":" & txtInstllationId.Text & gCnstsiblingId & ",")
-                        Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibSibGender).Value.ToString) & Chr(34))
+                        Print(fileNum, Chr(34) & "RelationId" & Chr(34) & ":" & txtInstllationId.Text & gCnstsiblingId & ",")
+                        Print(fileNum, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibSibGender).Value.ToString) & Chr(34))
                     End If
                 Else
-                    Print(intRowCount, "},")
-                    Print(intRowCount, "{")
-                    Print(intRowCount, Chr(34) & "OfflineSiblingId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibRelativeAdmissionNo).Value.ToString & ",")
-                    Print(intRowCount, Chr(34) & "RelationId" & Chr(34) & ":" & txtInstllationId.Text & gCnstsiblingId & ",")
-                    Print(intRowCount, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibSibGender).Value.ToString) & Chr(34))
+                    Print(fileNum, "},")
+                    Print(fileNum, "{")
+                    Print(fileNum, Chr(34) & "OfflineSiblingId" & Chr(34) & ":" & txtInstllationId.Text & .Rows(RowIndex).Cells(cxSibRelativeAdmissionNo).Value.ToString & ",")
+                    Print(fileNum, Chr(34) & "RelationId" & Chr(34) & ":" & txtInstllationId.Text & gCnstsiblingId & ",")
+                    Print(fileNum, Chr(34) & "Gender" & Chr(34) & ":" & Chr(34) & replaceJson(.Rows(RowIndex).Cells(cxSibSibGender).Value.ToString) & Chr(34))
                 End If
 
             Next
@@ -162,14 +161,14 @@ Partial Public Class frmSchoolUploadData
 
         ' These four lines close the last sibling, its array, the last student and the outer
         ' array, in that order.
-        If isFile = False Then
-            Print(intRowCount, "}") 'close Siblings
-            Print(intRowCount, "]") 'close Siblings
-            Print(intRowCount, "}") ' Close Json Student
+        If blnFirstPass = False Then
+            Print(fileNum, "}") 'close Siblings
+            Print(fileNum, "]") 'close Siblings
+            Print(fileNum, "}") ' Close Json Student
         End If
-        Print(intRowCount, "]") ' close Json Student
+        Print(fileNum, "]") ' close Json Student
         Finally
-        FileClose(intRowCount)
+        FileClose(fileNum)
         End Try
     End Sub
 

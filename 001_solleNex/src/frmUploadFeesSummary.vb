@@ -919,7 +919,7 @@ Public Class frmUploadFeesSummary
         Dim dblTotalAmt As Double
         Dim dvBillDetails As DataView
         Dim dvFeesDetails As DataView
-        Dim strPrvBillNo As String
+        Dim strPrvAdmissionNo As String
         Try
             Dim strBillNo As String
 
@@ -933,7 +933,7 @@ Public Class frmUploadFeesSummary
             ' the option just generated.
             uploadFolder = "C:\LORRATRA\TOWEB\ESSONLINE\UPLOADS\" & txtInstllationId.Text & "\"
             My.Computer.FileSystem.CreateDirectory(uploadFolder)
-            strFileName = txtInstllationId.Text.ToString & "_detailed_fees_summary.json"
+            strFileName = txtInstllationId.Text & "_detailed_fees_summary.json"
 
             With dgvUploadFeesSummary
 
@@ -963,10 +963,10 @@ Public Class frmUploadFeesSummary
 
                             If dvBillDetails.Count > 0 Then
                                 For intB = 0 To dvBillDetails.Count - 1
-                                    ' strPrvBillNo holds the admission number of the last object
+                                    ' strPrvAdmissionNo holds the admission number of the last object
                                     ' written. Once it is set, an object is open and gets "},"
                                     ' before the next "{".
-                                    If strPrvBillNo <> "" Then Print(fileNum, "},")
+                                    If strPrvAdmissionNo <> "" Then Print(fileNum, "},")
 
                                     ' OfflineStudentId is the installation id text followed
                                     ' directly by the admission number, written as a bare JSON
@@ -1075,7 +1075,7 @@ Public Class frmUploadFeesSummary
                                     End If
                                     ' Set after every receipt so the next object, or the closing
                                     ' block, knows an object is open.
-                                    strPrvBillNo = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString
+                                    strPrvAdmissionNo = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString
                                 Next
                                 isJsonGenerated = True
                             End If
@@ -1092,11 +1092,11 @@ Public Class frmUploadFeesSummary
                         For intLoop = 0 To strDeltedAdmission.Length - 1
                             dvBillDetails = New DataView(dtGeneralFees)
                             Dim deletedAdmission As String = strDeltedAdmission(intLoop).ToString
-                            If deletedAdmission <> strPrvBillNo Then
+                            If deletedAdmission <> strPrvAdmissionNo Then
                                 If deletedAdmission <> "" Then
                                     dvBillDetails.RowFilter = "AdmissionNo=" & deletedAdmission & ""
                                 End If
-                                If strPrvBillNo <> "" Then Print(fileNum, "},")
+                                If strPrvAdmissionNo <> "" Then Print(fileNum, "},")
                                 Dim dtDivisionDetails As DataTable
                                 ' DivisionID is fetched inside the transaction because these
                                 ' students may not be in the grid. An empty or missing value is
@@ -1127,12 +1127,12 @@ Public Class frmUploadFeesSummary
                                 Print(fileNum, "]")
                                 isJsonGenerated = True
                             End If
-                            strPrvBillNo = strDeltedAdmission(intLoop).ToString
+                            strPrvAdmissionNo = strDeltedAdmission(intLoop).ToString
                         Next
                     End If
-                    ' strPrvBillNo stays empty only when no object was written. The file then
+                    ' strPrvAdmissionNo stays empty only when no object was written. The file then
                     ' holds just "[", and isJsonGenerated is cleared so nothing is uploaded.
-                    If strPrvBillNo <> "" Then
+                    If strPrvAdmissionNo <> "" Then
 
                         Print(fileNum, "}")
                         Print(fileNum, "]")
@@ -1456,7 +1456,7 @@ Public Class frmUploadFeesSummary
     ''' <summary>
     ''' Same shape as the detailed fees summary, but built from dtBusFees and dtBusFeesDetails, with
     ''' BusMonthName sent as InstallmentName and deleted bills looked up in
-    ''' unBusFeesCollectionDelete. Here strBillNo, not strPrvBillNo, marks whether an object is
+    ''' unBusFeesCollectionDelete. Here strBillNo, not strPrvAdmissionNo, marks whether an object is
     ''' open.
     ''' </summary>
     Private Sub generate_Json_DetailedBusFeesSummary(ByVal tranObj As OleDb.OleDbTransaction)
@@ -1465,7 +1465,7 @@ Public Class frmUploadFeesSummary
             Dim dvFeesDetails As DataView
             Dim dvBillDetails As DataView
             Dim strBillNo As String
-            Dim strPrvBillNo As String
+            Dim strPrvAdmissionNo As String
             Dim dblTotalAmt As Double
 
 
@@ -1475,7 +1475,7 @@ Public Class frmUploadFeesSummary
 
             uploadFolder = "C:\LORRATRA\TOWEB\ESSONLINE\UPLOADS\" & txtInstllationId.Text & "\"
             My.Computer.FileSystem.CreateDirectory(uploadFolder)
-            strFileName = txtInstllationId.Text.ToString & "_busfees_detailed.json"
+            strFileName = txtInstllationId.Text & "_busfees_detailed.json"
 
             With dgvUploadFeesSummary
 
@@ -1498,7 +1498,7 @@ Public Class frmUploadFeesSummary
                             If dvBillDetails.Count > 0 Then
                                 For intB = 0 To dvBillDetails.Count - 1
                                     ' strBillNo holds the last receipt number written. Once it is
-                                    ' set, an object is open. strPrvBillNo here only feeds the
+                                    ' set, an object is open. strPrvAdmissionNo here only feeds the
                                     ' repeat check for the deleted admissions below.
                                     If strBillNo <> "" Then Print(fileNum, "},")
 
@@ -1573,7 +1573,7 @@ Public Class frmUploadFeesSummary
                                         Print(fileNum, "]")
 
                                     End If
-                                    strPrvBillNo = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString
+                                    strPrvAdmissionNo = .Rows(intRowIndx).Cells(cxStdAdmissionNo).Value.ToString
                                 Next
                                 isJsonGenerated = True
                             End If
@@ -1586,7 +1586,7 @@ Public Class frmUploadFeesSummary
                         For intLoop = 0 To strDeltedAdmission.Length - 1
                             dvBillDetails = New DataView(dtGeneralFees)
                             Dim deletedAdmission As String = strDeltedAdmission(intLoop).ToString
-                            If deletedAdmission <> strPrvBillNo Then
+                            If deletedAdmission <> strPrvAdmissionNo Then
                                 If deletedAdmission <> "" Then
                                     dvBillDetails.RowFilter = "AdmissionNo=" & deletedAdmission & ""
                                 End If
@@ -1626,7 +1626,7 @@ Public Class frmUploadFeesSummary
                                 Print(fileNum, "]")
                                 isJsonGenerated = True
                             End If
-                            strPrvBillNo = strDeltedAdmission(intLoop).ToString
+                            strPrvAdmissionNo = strDeltedAdmission(intLoop).ToString
                         Next
                     End If
                     ' Same end check as the detailed fees summary, keyed on strBillNo.
