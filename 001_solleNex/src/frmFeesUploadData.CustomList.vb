@@ -3,7 +3,7 @@ Partial Public Class frmFeesUploadData
     Inherits System.Windows.Forms.Form
 
 
-    Private Sub btnCustomOK_Click_1(sender As Object, e As EventArgs) Handles btnCustomOK.Click
+    Private Sub btnCustomOK_Click(sender As Object, e As EventArgs) Handles btnCustomOK.Click
         Try
             'PURPOSE: To save items
             customOKk() 'call customOKk

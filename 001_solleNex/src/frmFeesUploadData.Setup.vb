@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 Partial Public Class frmFeesUploadData
     Inherits System.Windows.Forms.Form
 
-    Private Sub frmUploadData_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmFeesUploadData_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Cursor = Cursors.WaitCursor
             init()

@@ -53,7 +53,7 @@ Public Class frmSchoolUploadPhoto
     Dim strAdmissionNo As String
     Dim strStaffId As String
 
-    Private Sub frmToeSSOnlinePhoto_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmSchoolUploadPhoto_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Cursor = Cursors.WaitCursor
             init()

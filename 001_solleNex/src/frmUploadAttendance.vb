@@ -70,7 +70,7 @@ Public Class frmUploadAttendance
     ''' Set once a month object is written to the file; upload sends the file only when it is True.
     ''' </summary>
     Dim isJsonGenerated As Boolean = False
-    Private Sub frmToeSSOnlineAttendance_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmUploadAttendance_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Me.Cursor = Cursors.WaitCursor
             init()
