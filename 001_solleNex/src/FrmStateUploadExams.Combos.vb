@@ -354,18 +354,18 @@ Partial Public Class FrmStateUploadExams
 #Region "Custom"
 
 
-    Private Sub customOKk()
-        ' strarray is first sized to the list, so every checked item has a slot.
-        ReDim strarray(lstCustom.Items.Count - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+    Private Sub collectCheckedIds()
+        ' checkedIds is first sized to the list, so every checked item has a slot.
+        ReDim checkedIds(lstCustom.Items.Count - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
         ' Index ends as the number of checked items, and the slots from Index onward stay 0.
         Index = 0
         For a As Integer = 0 To lstCustom.Items.Count - 1
             If lstCustom.Items.Item(a).Checked = True Then
                 ' The text is converted to Integer on assignment, so non-numeric text throws. For
-                ' example, checked items "14" and "27" give strarray(0)=14, strarray(1)=27 and
+                ' example, checked items "14" and "27" give checkedIds(0)=14, checkedIds(1)=27 and
                 ' Index=2.
-                strarray(Index) = lstCustom.Items.Item(a).SubItems(1).Text
+                checkedIds(Index) = lstCustom.Items.Item(a).SubItems(1).Text
                 Index += 1
             End If
         Next

@@ -294,18 +294,18 @@ Partial Public Class FrmStateUploadExams
 
     Private Sub btnCustomOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCustomOK.Click
         Try
-            customOKk()
+            collectCheckedIds()
             ' Index > 0 means at least one item was picked in the custom panel. The picked ids
             ' replace the stored list for that combo before the dependent combos are refilled.
             If Index > 0 Then
                 If cmbString = clscustomarray.Staff Then
                     clscustomarray.contentDelete(clscustomarray.Staff)
-                    customAdd(clscustomarray.Staff, strarray)
+                    customAdd(clscustomarray.Staff, checkedIds)
                     getStaffId()
                     fillCourse()
                 ElseIf cmbString = clscustomarray.Course Then
                     clscustomarray.contentDelete(clscustomarray.Course)
-                    customAdd(clscustomarray.Course, strarray)
+                    customAdd(clscustomarray.Course, checkedIds)
                     getCourseId()
                     fillPart()
                     fillTerm()

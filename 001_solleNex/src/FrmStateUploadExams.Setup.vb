@@ -11,7 +11,7 @@ Partial Public Class FrmStateUploadExams
     Private cnstFormCaption As String = "Mark Entry Upload To telviLioOnline"
     Private clscustomarray As New clsCustomArray
     Private ds As New DataSet
-    Private strarray(50) As Integer
+    Private checkedIds(50) As Integer
     Private isKeyAll As Boolean = False
     Private dtStudent As New DataTable
     Private dtMaxMark As New DataTable

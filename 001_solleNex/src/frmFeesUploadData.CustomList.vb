@@ -6,13 +6,13 @@ Partial Public Class frmFeesUploadData
     Private Sub btnCustomOK_Click(sender As Object, e As EventArgs) Handles btnCustomOK.Click
         Try
             'PURPOSE: To save items
-            customOKk() 'call customOKk
+            collectCheckedIds() 'call collectCheckedIds
             If Index > 0 Then ''Which means if its not from View
                 If cmbString = clscustomarray.Section Then
                     ' Earlier picks for this name are deleted before the new ones are added, so
                     ' the list is replaced instead of growing.
                     contentDelete(clscustomarray.Section) 'call contentDelete
-                    customAdd(clscustomarray.Section, strarray) 'call customAdd
+                    customAdd(clscustomarray.Section, checkedIds) 'call customAdd
                     ' Ids are refreshed before the next combo is filled, so the course list
                     ' follows the chosen sections and the division list follows the chosen
                     ' courses.
@@ -20,12 +20,12 @@ Partial Public Class frmFeesUploadData
                     fillCourse()
                 ElseIf cmbString = clscustomarray.Course Then
                     contentDelete(clscustomarray.Course) 'call contentDelete
-                    customAdd(clscustomarray.Course, strarray) 'call customAdd
+                    customAdd(clscustomarray.Course, checkedIds) 'call customAdd
                     getCourseId() 'call getcourseId
                     fillDivision()
                 ElseIf cmbString = clscustomarray.Division Then
                     contentDelete(clscustomarray.Division) 'call contentDelete
-                    customAdd(clscustomarray.Division, strarray) 'call customAdd
+                    customAdd(clscustomarray.Division, checkedIds) 'call customAdd
                     getDivisionId() 'call getDivisionId
                 End If
             Else

@@ -441,7 +441,7 @@ Partial Public Class frmFeesUploadData
         Dim strCondition As String
         Dim intCount As Integer
         If cmbString = clscustomarray.Division Then
-            ' Index comes from customOKk. If it is 0 these loops do not run and the previous
+            ' Index comes from collectCheckedIds. If it is 0 these loops do not run and the previous
             ' custom id string is reused. Example: value {4,7,9} with Index 3 gives "4,7,9" and a
             ' condition of "Name IN(4,7,9) ".
             For i = 0 To Index - 1 Step 1
@@ -491,18 +491,18 @@ Partial Public Class frmFeesUploadData
         Me.ResumeLayout(False)
     End Sub
 
-    Private Sub customOKk()
-        ' strarray is first sized to the list, so every ticked row has a slot. Index ends as the
+    Private Sub collectCheckedIds()
+        ' checkedIds is first sized to the list, so every ticked row has a slot. Index ends as the
         ' count of ticked rows, and customAdd reads it.
-        ReDim strarray(lstCustom.Items.Count - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+        ReDim checkedIds(lstCustom.Items.Count - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
         Index = 0
         Dim i As Integer
         For i = 0 To lstCustom.Items.Count - 1
             If lstCustom.Items(i).Checked = True Then
                 ' SubItems(1) holds column 0 of the combo row, which listCheck also matches saved
                 ' ids against.
-                strarray(Index) = lstCustom.Items(i).SubItems(1).Text
+                checkedIds(Index) = lstCustom.Items(i).SubItems(1).Text
                 Index = Index + 1
             End If
         Next

@@ -51,7 +51,7 @@ Partial Public Class frmFeesUploadData
     ''' <summary>
     ''' VB array bounds are inclusive, so this holds 51 entries, indexes 0 to 50.
     ''' </summary>
-    Dim strarray(50) As Integer
+    Dim checkedIds(50) As Integer
     Dim Index As Integer
     Dim strQry As String = String.Empty
     ''' <summary>

@@ -2,29 +2,29 @@ Partial Public Class frmSchoolUploadData
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Index counts the entries of strarray to store. Above zero, the checked Ids become the custom
+    ''' Index counts the entries of checkedIds to store. Above zero, the checked Ids become the custom
     ''' entry for cmbString. At zero nothing is stored and the combo drops back to -9999.
     ''' </summary>
     Private Sub btnCustomOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCustomOK.Click
         Try
-            customOKk()
+            collectCheckedIds()
             ' In each branch, contentDelete runs before customAdd, and the parent's Tag is rebuilt
             ' before the dependent list is refilled.
             If Index > 0 Then
                 selectedIndex = 0
                 If cmbString = clscustomarray.Section Then
                     contentDelete(clscustomarray.Section)
-                    customAdd(clscustomarray.Section, strarray)
+                    customAdd(clscustomarray.Section, checkedIds)
                     getSectionId()
                     fillCourse()
                 ElseIf cmbString = clscustomarray.Course Then
                     contentDelete(clscustomarray.Course)
-                    customAdd(clscustomarray.Course, strarray)
+                    customAdd(clscustomarray.Course, checkedIds)
                     getCourseId()
                     fillDivision()
                 ElseIf cmbString = clscustomarray.Division Then
                     contentDelete(clscustomarray.Division)
-                    customAdd(clscustomarray.Division, strarray)
+                    customAdd(clscustomarray.Division, checkedIds)
                     getDivisionId()
                 End If
             Else

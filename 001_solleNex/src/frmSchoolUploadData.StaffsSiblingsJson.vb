@@ -493,15 +493,15 @@ Partial Public Class frmSchoolUploadData
         pnlCustom.BringToFront()
     End Sub
 
-    Private Sub customOKk()
-        ' After the loop, Index holds the number of checked items. strarray is first sized to the
+    Private Sub collectCheckedIds()
+        ' After the loop, Index holds the number of checked items. checkedIds is first sized to the
         ' list, and a non-numeric second sub-item makes CInt throw.
-        ReDim strarray(lstCustom.Items.Count - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+        ReDim checkedIds(lstCustom.Items.Count - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
         Index = 0
         For i As Integer = 0 To lstCustom.Items.Count - 1
             If lstCustom.Items(i).Checked = True Then
-                strarray(Index) = CInt(lstCustom.Items(i).SubItems(1).Text)
+                checkedIds(Index) = CInt(lstCustom.Items(i).SubItems(1).Text)
                 Index = Index + 1
             End If
         Next

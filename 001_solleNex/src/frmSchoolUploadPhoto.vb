@@ -43,7 +43,7 @@ Public Class frmSchoolUploadPhoto
     Dim customDivisionId As String
     Public dt As New DataTable
     Dim headerchkBox As New CheckBox
-    Dim strarray(50) As Integer
+    Dim checkedIds(50) As Integer
     Dim Index As Integer
     ''' <summary>
     ''' chkLod is set to 1 while lstCustom_ItemCheck changes the Select All box. CheckedChanged then
@@ -822,21 +822,21 @@ Public Class frmSchoolUploadPhoto
     ''' </summary>
     Private Sub btnCustomOK_Click(sender As Object, e As EventArgs) Handles btnCustomOK.Click
         Try
-            customOKk()
+            collectCheckedIds()
             If Index > 0 Then
                 If cmbString = clscustomarray.Section Then
                     contentDelete(clscustomarray.Section)
-                    customAdd(clscustomarray.Section, strarray)
+                    customAdd(clscustomarray.Section, checkedIds)
                     getSectionId()
                     fillCourse()
                 ElseIf cmbString = clscustomarray.Course Then
                     contentDelete(clscustomarray.Course)
-                    customAdd(clscustomarray.Course, strarray)
+                    customAdd(clscustomarray.Course, checkedIds)
                     getCourseId()
                     fillDivision()
                 ElseIf cmbString = clscustomarray.Division Then
                     contentDelete(clscustomarray.Division)
-                    customAdd(clscustomarray.Division, strarray)
+                    customAdd(clscustomarray.Division, checkedIds)
                     getDivisionId()
                 End If
             Else
@@ -886,17 +886,17 @@ Public Class frmSchoolUploadPhoto
     End Sub
 
     ''' <summary>
-    ''' Collects the Ids of the ticked list items into strarray, which is first sized to the list.
+    ''' Collects the Ids of the ticked list items into checkedIds, which is first sized to the list.
     ''' Index ends as the number of Ids collected.
     ''' </summary>
-    Private Sub customOKk()
-        ReDim strarray(lstCustom.Items.Count - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+    Private Sub collectCheckedIds()
+        ReDim checkedIds(lstCustom.Items.Count - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
         Index = 0
         For n As Integer = 0 To lstCustom.Items.Count - 1
             If lstCustom.Items(n).Checked Then
 
-                strarray(Index) = lstCustom.Items(n).SubItems.Item(1).Text
+                checkedIds(Index) = lstCustom.Items(n).SubItems.Item(1).Text
                 Index += 1
 
             End If
@@ -906,7 +906,7 @@ Public Class frmSchoolUploadPhoto
     ''' <summary>
     ''' Joins the first Index values into a comma list, e.g. 3 and 5 give "3,5". It then appends a
     ''' row whose Condition is "Name IN(3,5) " and whose Id is "3,5". It relies on Index set by
-    ''' customOKk.
+    ''' collectCheckedIds.
     ''' </summary>
     Private Sub customAdd(ByVal Name As String, ByVal value() As Integer)
         Dim str As String

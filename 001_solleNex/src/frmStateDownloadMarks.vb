@@ -30,10 +30,10 @@ Public Class frmStateDownloadMarks
     'VARIABLES FOR CUSTOM
     Dim Index As Integer
     ''' <summary>
-    ''' There are 51 slots (0 to 50) at first. customOKk enlarges the array when the list holds more
+    ''' There are 51 slots (0 to 50) at first. collectCheckedIds enlarges the array when the list holds more
     ''' items.
     ''' </summary>
-    Dim strarray(50) As Integer
+    Dim checkedIds(50) As Integer
     Dim chkCustomSelectAllStatus As Integer
 
     'Variables for OnlineUpload
@@ -467,28 +467,28 @@ Public Class frmStateDownloadMarks
 
 
     ''' <summary>
-    ''' This fills strarray with the checked ids in list order and leaves their count in Index.
+    ''' This fills checkedIds with the checked ids in list order and leaves their count in Index.
     ''' customAdd relies on both.
     ''' </summary>
-    Private Sub customOKk()
+    Private Sub collectCheckedIds()
 
         Dim ctr As Integer
         Dim boolCheck As Boolean
 
-        ReDim strarray(Math.Max(lstCustom.Items.Count, strarray.Length) - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+        ReDim checkedIds(Math.Max(lstCustom.Items.Count, checkedIds.Length) - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
         Index = 0
         For ctr = 0 To lstCustom.Items.Count - 1
             boolCheck = lstCustom.Items(ctr).Checked
             If boolCheck = True Then
-                strarray(Index) = lstCustom.Items(ctr).SubItems(1).Text
+                checkedIds(Index) = lstCustom.Items(ctr).SubItems(1).Text
                 Index = Index + 1
             End If
         Next ctr
 
     End Sub
     ''' <summary>
-    ''' This must run after customOKk, because it reads the module-level Index. For example, picks 4
+    ''' This must run after collectCheckedIds, because it reads the module-level Index. For example, picks 4
     ''' and 9 store Id "4,9" and Condition "Name IN(4,9) ".
     ''' </summary>
     Private Sub customAdd(ByVal Name As String, ByVal value() As Integer)
@@ -570,14 +570,14 @@ Public Class frmStateDownloadMarks
 
     Private Sub btnCustomOK_Click(sender As Object, e As EventArgs) Handles btnCustomOK.Click
         Try
-            customOKk()
+            collectCheckedIds()
 
 
             ' With no item checked, the combo falls back to -9999, which means all.
             If Index > 0 Then
                 If cmbString = clscustomarray.Staff Then
                     clscustomarray.contentDelete(clscustomarray.Staff)
-                    customAdd(clscustomarray.Staff, strarray)
+                    customAdd(clscustomarray.Staff, checkedIds)
 
                     getStaffId()
                     fillCourse()
@@ -585,7 +585,7 @@ Public Class frmStateDownloadMarks
 
                 ElseIf cmbString = clscustomarray.Course Then
                     clscustomarray.contentDelete(clscustomarray.Course)
-                    customAdd(clscustomarray.Course, strarray)
+                    customAdd(clscustomarray.Course, checkedIds)
                     getCourseId()
                     fillPart()
                     fillTerm()

@@ -158,7 +158,7 @@ Partial Public Class frmUASDownloadMarks
     Private Sub btnCustomOK_Click(sender As Object, e As EventArgs) Handles btnCustomOK.Click
 
         Try
-            Call customOKk()
+            Call collectCheckedIds()
             ' When nothing is checked, the combo is reset to -9999 and the stored condition for
             ' that combo is removed.
             If Index > 0 Then
@@ -169,7 +169,7 @@ Partial Public Class frmUASDownloadMarks
                     Call clscustomarray.contentDelete(clscustomarray.Staff)
 
                     'Add Staff Details from Custom Class
-                    Call customAdd(clscustomarray.Staff, strarray)
+                    Call customAdd(clscustomarray.Staff, checkedIds)
 
                     'Get Class Details for PassValue and Filter
                     Call getStaffId()
@@ -177,7 +177,7 @@ Partial Public Class frmUASDownloadMarks
 
                     Call clscustomarray.contentDelete(clscustomarray.Course)
 
-                    Call customAdd(clscustomarray.Course, strarray)
+                    Call customAdd(clscustomarray.Course, checkedIds)
 
                     Call getCourseId()
 
@@ -241,11 +241,11 @@ Partial Public Class frmUASDownloadMarks
     ''' </summary>
     ''' <remarks></remarks>
 
-    Private Sub customOKk()
+    Private Sub collectCheckedIds()
 
-        ' strarray is first sized to hold as many slots as lstCustom has items.
-        ReDim strarray(lstCustom.Items.Count - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+        ' checkedIds is first sized to hold as many slots as lstCustom has items.
+        ReDim checkedIds(lstCustom.Items.Count - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
 
         Index = 0
 
@@ -254,7 +254,7 @@ Partial Public Class frmUASDownloadMarks
             If lstCustom.Items(i).Checked = True Then
                 ' SubItems(1) holds the id. Assigning it to an Integer slot throws if the text is
                 ' not numeric.
-                strarray(Index) = lstCustom.Items(i).SubItems(1).Text
+                checkedIds(Index) = lstCustom.Items(i).SubItems(1).Text
                 ' After the loop, Index is the number of checked items, and zero means none were
                 ' checked.
                 Index = Index + 1

@@ -18,7 +18,7 @@ Partial Public Class frmUASDownloadMarks
     ''' <summary>
     ''' Visual Basic array bounds are inclusive, so this holds 51 integers, indexes 0 through 50.
     ''' </summary>
-    Dim strarray(50) As Integer
+    Dim checkedIds(50) As Integer
     Dim chkCustomSelectAllStatus As Integer
 
     Dim strBaseAddress As String

@@ -168,19 +168,19 @@ Partial Public Class frmUASUploadExams
     'Custom Select OK Button Clicked
     Private Sub btnCustomOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCustomOK.Click
         Try
-            customOKk()
+            collectCheckedIds()
 
             ' Index 0 means nothing was checked, so the combo falls back to all (-9999).
             If Index > 0 Then
                 If cmbString = clscustomarray.Staff Then
                     clscustomarray.contentDelete(clscustomarray.Staff)
-                    customAdd(clscustomarray.Staff, strarray)
+                    customAdd(clscustomarray.Staff, checkedIds)
 
                     getStaffId()
                     fillCourse()
                 ElseIf cmbString = clscustomarray.Course Then
                     clscustomarray.contentDelete(clscustomarray.Course)
-                    customAdd(clscustomarray.Course, strarray)
+                    customAdd(clscustomarray.Course, checkedIds)
 
                     getCourseId()
                     fillPart()
@@ -293,16 +293,16 @@ Partial Public Class frmUASUploadExams
 
     ''' <summary>
     ''' Collects the Id from column 1 of every checked row. Index ends as the count of checked rows.
-    ''' strarray is first sized with room for every row.
+    ''' checkedIds is first sized with room for every row.
     ''' </summary>
-    Private Sub customOKk()
-        ReDim strarray(lstCustom.Items.Count - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+    Private Sub collectCheckedIds()
+        ReDim checkedIds(lstCustom.Items.Count - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
         Index = 0
 
         For x As Integer = 0 To lstCustom.Items.Count - 1
             If lstCustom.Items(x).Checked Then
-                strarray(Index) = CInt(lstCustom.Items(x).SubItems(1).Text)
+                checkedIds(Index) = CInt(lstCustom.Items(x).SubItems(1).Text)
                 Index = Index + 1
             End If
         Next

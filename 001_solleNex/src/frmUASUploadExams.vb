@@ -47,7 +47,7 @@ Partial Public Class frmUASUploadExams
     ''' <summary>
     ''' VB array bounds are inclusive, so this holds 51 integers, indexed 0 to 50.
     ''' </summary>
-    Private strarray(50) As Integer
+    Private checkedIds(50) As Integer
     ''' <summary>
     ''' These tables start as Nothing until assigned, so check them before reading rows.
     ''' </summary>

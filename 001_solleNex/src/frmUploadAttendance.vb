@@ -49,7 +49,7 @@ Public Class frmUploadAttendance
     ''' <summary>
     ''' Ids ticked in the pick list, with Index entries in use; 51 slots.
     ''' </summary>
-    Dim strarray(50) As Integer
+    Dim checkedIds(50) As Integer
     Dim Index As Integer
     Dim ctrl As ComboBox
     Dim cmbString As String
@@ -1013,38 +1013,38 @@ Public Class frmUploadAttendance
         pnlCustom.BringToFront()
     End Sub
     ''' <summary>
-    ''' Copies the ids of ticked entries into strarray and counts them in Index. strarray is first
+    ''' Copies the ids of ticked entries into checkedIds and counts them in Index. checkedIds is first
     ''' sized to the list.
     ''' </summary>
-    Private Sub customOKk()
-        ReDim strarray(lstCustom.Items.Count - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+    Private Sub collectCheckedIds()
+        ReDim checkedIds(lstCustom.Items.Count - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
         Index = 0
         For i = 0 To lstCustom.Items.Count - 1 Step 1
             If lstCustom.Items(i).Checked Then
-                strarray(Index) = lstCustom.Items(i).SubItems(1).Text
+                checkedIds(Index) = lstCustom.Items(i).SubItems(1).Text
                 Index = Index + 1
             End If
         Next
     End Sub
     Private Sub btnCustomOK_Click(sender As Object, e As EventArgs) Handles btnCustomOK.Click
         Try
-            customOKk()
+            collectCheckedIds()
             ' With no entry ticked, the combo goes back to -9999 and its saved pick is removed.
             If Index > 0 Then
                 If cmbString = clscustomarray.Section Then
                     contentDelete(clscustomarray.Section)
-                    customAdd(clscustomarray.Section, strarray)
+                    customAdd(clscustomarray.Section, checkedIds)
                     getSectionId()
                     fillCourse()
                 ElseIf cmbString = clscustomarray.Course Then
                     contentDelete(clscustomarray.Course)
-                    customAdd(clscustomarray.Course, strarray)
+                    customAdd(clscustomarray.Course, checkedIds)
                     getCourseId()
                     fillDivision()
                 ElseIf cmbString = clscustomarray.Division Then
                     contentDelete(clscustomarray.Division)
-                    customAdd(clscustomarray.Division, strarray)
+                    customAdd(clscustomarray.Division, checkedIds)
                     getDivisionId()
                 End If
 

@@ -79,7 +79,7 @@ Public Class frmUploadFeesSummary
         lstCustom.CheckBoxes = True
         lstCustom.Columns.Add("Select", 18)
         ' The Id column has width 0, so it is hidden, but SubItems(1) still carries the id that
-        ' customOKk reads.
+        ' collectCheckedIds reads.
         lstCustom.Columns.Add("Id", 0)
         lstCustom.Columns.Add("Name", 180)
         lstCustom.GridLines = False
@@ -310,21 +310,21 @@ Public Class frmUploadFeesSummary
     ''' unchecking all of them.
     ''' </summary>
     Private chkLod As Integer
-    Private strarray(50) As Integer
+    Private checkedIds(50) As Integer
     Private Index As Integer
     ''' <summary>
-    ''' Collects the Id sub-item of each checked item into strarray and counts them in Index. The
+    ''' Collects the Id sub-item of each checked item into checkedIds and counts them in Index. The
     ''' array is first sized to the list, and SubItems(1) must be numeric text for the Integer
     ''' assignment.
     ''' </summary>
-    Private Sub customOKk()
-        ReDim strarray(lstCustom.Items.Count - 1)
-        Array.Clear(strarray, 0, strarray.Length)
+    Private Sub collectCheckedIds()
+        ReDim checkedIds(lstCustom.Items.Count - 1)
+        Array.Clear(checkedIds, 0, checkedIds.Length)
         Index = 0
         Dim intI As Integer
         For intI = 0 To lstCustom.Items.Count - 1
             If lstCustom.Items(intI).Checked = True Then
-                strarray(Index) = lstCustom.Items(intI).SubItems(1).Text
+                checkedIds(Index) = lstCustom.Items(intI).SubItems(1).Text
                 Index = Index + 1
             End If
         Next
