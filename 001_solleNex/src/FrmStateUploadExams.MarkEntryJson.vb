@@ -20,7 +20,6 @@ Partial Public Class FrmStateUploadExams
         FROM TabCourseSubject INNER JOIN TabUploadMarkEntryeSSOnline ON TabCourseSubject.TabCourseSubjectId = TabUploadMarkEntryeSSOnline.TabCourseSubjectId
                 WHERE (((TabUploadMarkEntryeSSOnline.[IsJsonGenerated])='N'))"
 
-        dtMarkEntry = New DataTable
         dtMarkEntry = getDataTable(getMarkEntryQuery, conSchool, tranObj)
         Dim lastAdmissionNo, SubSubject As Long
         strMasterKey = ""

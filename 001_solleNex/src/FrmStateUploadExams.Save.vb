@@ -33,7 +33,6 @@ Partial Public Class FrmStateUploadExams
                     ' SubSubjectId is added only when the row has one, so a blank sub-subject can
                     ' match any existing row, and Rows(0) decides which UploadId is used.
                     Dim strQuery As String = "SELECT UploadId FROM TabUploadMarkEntryeSSOnline WHERE StaffId=" & dtTempUsers1.Rows(Record).Item("StaffId") & " And DivisionId=" & dtTempUsers1.Rows(Record).Item("DivisionId") & " And TabCourseSubjectId=" & dtTempUsers1.Rows(Record).Item("TabCourseSubjectId") & " And EvaluationId=" & cboTerm.SelectedValue & "" & strSubSubjectCond & ""
-                    dtGetUploadid = New DataTable
                     dtGetUploadid = getDataTable(strQuery, conSchool, tranObj)
                     If dtGetUploadid.Rows.Count > 0 Then
 
@@ -218,7 +217,6 @@ Partial Public Class FrmStateUploadExams
                             strSubSubjectCond = ""
                         End If
                         Dim strQuery As String = "SELECT UploadId FROM TabUploadMarkEntryeSSOnline WHERE StaffId=" & dtTempUsers1.Rows(Record).Item("StaffId") & " And DivisionId=" & dtTempUsers1.Rows(Record).Item("DivisionId") & " And TabCourseSubjectId=" & dtTempUsers1.Rows(Record).Item("TabCourseSubjectId") & " And EvaluationId=" & cboTerm.SelectedValue & "" & strSubSubjectCond & ""
-                        dtGetUploadid = New DataTable
                         dtGetUploadid = getDataTable(strQuery, conSchool, tranObj)
                         If dtGetUploadid.Rows.Count > 0 Then
 

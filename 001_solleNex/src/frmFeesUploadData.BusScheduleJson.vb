@@ -11,14 +11,9 @@ Partial Public Class frmFeesUploadData
     ''' array, and each installment carries its id, due, fine, net due and a Vendors list.
     ''' </summary>
     Private Sub generate_Json_busschedule()
-        Dim tblCheck As New DataTable
-        Dim installmentId As Long
         Dim admnNo As Long
-        Dim dr As DataRow
         Dim i As Long
-        Dim incr As Long
         Dim row As Long
-        Dim Params As String()
         Dim strSql As String
         Dim tblAdmnss As New DataTable
         Dim tblFullInstalls As New DataTable
@@ -33,7 +28,6 @@ Partial Public Class frmFeesUploadData
         Dim totvehicle As Integer
         Dim InstlmentFineRcd As Double
         Dim InstalmentFine As Double
-        Dim admn As Long
 
         'open text file 
         strFileName = txtInstllationId.Text + "_bus_schedule" + CStr(Int(100000000.0 * Rnd() + 1)) + ".json"

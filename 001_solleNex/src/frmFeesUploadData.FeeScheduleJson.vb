@@ -16,18 +16,12 @@ Partial Public Class frmFeesUploadData
     ''' </summary>
     Private Sub generate_Json_feeschedule()
         Dim iCnt As Long
-        Dim iInstallCnt As Long
         Dim SubRow As Long
         Dim PpRow As Long
-        Dim SubRow5 As Long
         Dim PpRow5 As Long
         Dim PrevStudentId As Long
-        Dim PrevAcaCount As Long
-        Dim strSectionIdsN() As String, iCntSec As Integer
         Dim dtPaid As New DataTable
         Dim dtVendors As New DataTable
-        Dim dtVendors5 As New DataTable
-        Dim dtExcludeFine As DataTable
         Dim dtMerchants As New DataTable
         Dim strQry As String
         Dim strQry1 As String
@@ -37,21 +31,9 @@ Partial Public Class frmFeesUploadData
         Dim Fine As Double
         Dim InstallAmount As Double
         Dim vVendorAmount As Double
-        Dim TempFine As Double
-        Dim StatusId As Integer
-        Dim strbody As String
-        Dim CheckExternal As Integer
-        Dim KNetInstallmentId As Long
-        Dim allvendorsum As Double
         Dim TotalCount As Integer
-        Dim MerchantCount As Integer
         Dim intFileNo As Integer
-        Dim FeeHeadId As Long
-        Dim dtFineHead As DataTable
-        Dim valcnt As Integer = 1
-        Dim TotVendorAmount As Double
         Dim TotalFine As Double
-        Dim VendorDetails As Double
         Dim hasRec As Boolean = False
 
         ' The random suffix keeps one installation's uploads from sharing a name. Output mode

@@ -14,9 +14,6 @@ Partial Public Class frmFeesUploadData
         ' " WHERE 1=1" lets every later condition be appended with " AND " without checking
         ' whether it is the first one.
         Dim commonWhereString As String = " WHERE 1=1"
-        Dim dtFees As New DataTable
-        Dim dtAct As New DataTable
-        Dim dtFine As New DataTable
 
         If mdlDatabase.getParams("FEESONLINE_SPLIT_PAYMENT", mdlConnection.conReg, Nothing) = "TRUE" Then
             Dim feeCount As Integer

@@ -368,9 +368,7 @@ Partial Public Class frmFeesUploadData
     Private Function SectionIds() As String
         Dim strQry As String
         Dim i As Integer
-        Dim strlist As String
         Dim strWhere As String = " WHERE 1 = 1"
-        Dim dtSectionID As New DataTable
 
 
         ' With every filter at All, dtSection is filled with each section that has at least one

@@ -14,7 +14,6 @@ Partial Public Class frmSchoolUploadData
         Dim dt As DataTable = getDataTable(strDivisionSQL, Nothing, Nothing)
         Dim dv As DataView
         Dim strDivisionId As String
-        Dim strJSON As String
         Dim blnFirstPass As Boolean
 
         ' Rnd() is in [0, 1), so the suffix runs from 1 to 100000000. For example, 0.25 gives

@@ -1249,8 +1249,6 @@ Public Class frmSchoolUploadPhoto
 
         Dim i As Long
         Dim photoPath, destinationPath As String
-        Dim SQL As String
-        Dim cmd As OleDbCommand
         Dim destinationDir As String = "C:\SCPRN\TOWEB\ESSONLINE\UPLOADS\" & txtInstllationId.Text & "\PHOTO\STAFF\"
 
         strStaffId = ""

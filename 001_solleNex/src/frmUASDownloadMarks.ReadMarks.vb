@@ -271,7 +271,6 @@ Partial Public Class frmUASDownloadMarks
                                         ' student. An existing row is updated, and a row is
                                         ' inserted only when none is found.
                                         strQuery = "SELECT TrialEntryDetId,Mark FROM USATrialMarkEntryDet WHERE TrialEntryId=" & trialEntryId & " AND AdmissionNo=" & Long.Parse(admissionNo) & ""
-                                        dtIds = New DataTable
                                         dtIds = getDataTable(strQuery, conSchool, tranObj)
 
                                         If dtIds.Rows.Count > 0 Then
@@ -470,7 +469,6 @@ Partial Public Class frmUASDownloadMarks
                                             strMax = 0
                                         End If
                                         strQuery = "SELECT SubSubjectTrialEntryDetId,Mark FROM USASubSubjectTrialMarkEntryDet WHERE SubSubjectTrialEntryId=" & SubSubjectTrialEntryId & " AND AdmissionNo=" & Long.Parse(admissionNo) & ""
-                                        dtIds = New DataTable
                                         dtIds = getDataTable(strQuery, conSchool, tranObj)
 
                                         If dtIds.Rows.Count > 0 Then

@@ -124,7 +124,6 @@ Partial Public Class frmUASDownloadMarks
                         If dtDetails.Rows.Count > 0 Then
                             For k = 0 To dtDetails.Rows.Count - 1
                                 strQuery = "SELECT TrialEntryDetId FROM USATrialMarkEntryDet WHERE TrialEntryId=" & trialEntryId & " AND AdmissionNo=" & dtDetails.Rows(k).Item("AdmissionNo") & ""
-                                dtTrialEntryDet = New DataTable
                                 dtTrialEntryDet = getDataTable(strQuery, conSchool, tranObj)
                                 If dtTrialEntryDet.Rows.Count > 0 Then
                                     trialEntryDetId = CLng(dtTrialEntryDet.Rows(0).Item("TrialEntryDetId"))

@@ -88,12 +88,10 @@ Partial Public Class frmUASDownloadMarks
                     ' the list is processed again. A first id of 0 is skipped too.
                     If trialEntryId <> trialEntryIdArray(k) Then
                         Str = "SELECT TrialEntryDetId,GradeId,Mark FROM USATrialMarkEntryDet WHERE TrialEntryId=" & trialEntryIdArray(k) & ""
-                        dtDet = New DataTable
                         dtDet = getDataTable(Str, conSchool, tranObj)
                         If dtDet.Rows.Count > 0 Then
                             For i = 0 To dtDet.Rows.Count - 1
                                 Str = "SELECT ToolEntryDetId,GradeId,Mark FROM USAToolMarkEntryDet WHERE TrialEntryDetId=" & dtDet.Rows(i).Item("TrialEntryDetId") & ""
-                                dt1 = New DataTable
                                 dt1 = getDataTable(Str, conSchool, tranObj)
                                 If dt1.Rows.Count > 0 Then
                                     ' tot must restart for each detail row because getOverAllGrade
@@ -165,12 +163,10 @@ Partial Public Class frmUASDownloadMarks
                 For k = 0 To subSubjectTrailEntryIdArray.Length - 1
                     If trialEntryId <> subSubjectTrailEntryIdArray(k) Then
                         Str = "SELECT SubSubjectTrialEntryDetId,GradeId,Mark FROM USASubSubjectTrialMarkEntryDet WHERE SubSubjectTrialEntryId=" & subSubjectTrailEntryIdArray(k) & ""
-                        dtDet = New DataTable
                         dtDet = getDataTable(Str, conSchool, tranObj)
                         If dtDet.Rows.Count > 0 Then
                             For i = 0 To dtDet.Rows.Count - 1
                                 Str = "SELECT SubSubjectToolEntryDetId,GradeId,Mark FROM USASubSubjectToolMarkEntryDet WHERE SubSubjectTrialEntryDetId=" & dtDet.Rows(i).Item("SubSubjectTrialEntryDetId") & ""
-                                dt1 = New DataTable
                                 dt1 = getDataTable(Str, conSchool, tranObj)
                                 If dt1.Rows.Count > 0 Then
                                     tot = 0

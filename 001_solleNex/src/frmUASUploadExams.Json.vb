@@ -48,7 +48,6 @@ Partial Public Class frmUASUploadExams
                 "        FROM USACourseSubject INNER JOIN USAUploadMarkEntryeSSOnline ON USACourseSubject.Cou" &
                 "rseSubjectId = USAUploadMarkEntryeSSOnline.CourseSubjectId" & vbCrLf &
                 "                WHERE (((USAUploadMarkEntryeSSOnline.[IsJsonGenerated])='N'))"
-        dtEntry = New DataTable
         dtEntry = getDataTable(strUasEntry, conSchool, tranObj)
         If dtEntry.Rows.Count > 0 Then
 
@@ -342,7 +341,6 @@ Partial Public Class frmUASUploadExams
                 "        FROM USACourseSubject INNER JOIN USAUploadMarkEntryeSSOnline ON USACourseSubject.Cou" &
                 "rseSubjectId = USAUploadMarkEntryeSSOnline.CourseSubjectId" & vbCrLf &
                 "                WHERE (((USAUploadMarkEntryeSSOnline.[IsJsonGenerated])='N'))"
-        dtEntry = New DataTable
         dtEntry = getDataTable(strUasEntry, conSchool, tranObj)
         If dtEntry.Rows.Count > 0 Then
             uploadFolder = "C:\LORRATRA\TOWEB\ESSONLINE\UPLOADS\" & txtInstllationId.Text & "\"

@@ -156,7 +156,6 @@ Partial Public Class frmUASUploadExams
                                 AND CourseSubjectId=" & dtTempUsers1.Rows(CountRows)("CourseSubjectId") & "
                                 AND TermId=" & cboTerm.SelectedValue & "
                                 AND TrialId=" & cboTrial.SelectedValue & "" & strWhereCnd
-                    dtRecord = New DataTable
                     dtRecord = getDataTable(strSelStmt, conSchool, tranObj)
                     ' The fallback lookup runs only when the exact lookup finds no record.
                     If dtRecord.Rows.Count = 0 Then
@@ -165,7 +164,6 @@ Partial Public Class frmUASUploadExams
                                 AND CourseSubjectId=" & dtTempUsers1.Rows(CountRows)("CourseSubjectId") & "
                                 AND TermId=" & cboTerm.SelectedValue & "
                                 AND TrialId=" & cboTrial.SelectedValue & "" & strWhereCnd1
-                        dtRecord = New DataTable
                         dtRecord = getDataTable(strSelStmt1, conSchool, tranObj)
                     End If
                     If dtRecord.Rows.Count > 0 Then

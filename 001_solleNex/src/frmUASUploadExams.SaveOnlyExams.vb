@@ -111,7 +111,6 @@ Partial Public Class frmUASUploadExams
                                 AND TermId=" & cboTerm.SelectedValue & "
                                 AND TrialId=" & cboTrial.SelectedValue & "" & strGetUploadMark
 
-                        dtUploadId = New DataTable
                         dtUploadId = getDataTable(strQueryString, conSchool, tranObj)
 
                         ' Fallback lookup, used only when the first filter finds no upload record.
@@ -121,7 +120,6 @@ Partial Public Class frmUASUploadExams
                                 AND CourseSubjectId=" & dtTempUsers1.Rows(s).Item("CourseSubjectId") & "
                                 AND TermId=" & cboTerm.SelectedValue & "
                                 AND TrialId=" & cboTrial.SelectedValue & "" & strWithToolIdCheck
-                            dtUploadId = New DataTable
                             dtUploadId = getDataTable(strQueryString, conSchool, tranObj)
 
                         End If

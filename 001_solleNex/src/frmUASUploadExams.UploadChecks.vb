@@ -193,7 +193,6 @@ Partial Public Class frmUASUploadExams
                 If IsDBNull(dtUsers.Rows(I).Item("ToolId")) = False Then
                     strQuery = "SELECT DISTINCT reg.UserID as UserId,reg.Name as Name   FROM (USAUserPower INNER Join(SELECT *  FROM " & strSourcePath & ") AS reg ON USAUserPower.UserId=reg.UserId) INNER JOIN Staffs ON Staffs.StaffID=reg.StaffID
                     WHERE Staffs.IsInsertedTELVILIOOnline Is Not Null AND Staffs.StaffID=" & dtUsers.Rows(I).Item("StaffID") & ""
-                    dtStaff = New DataTable
                     dtStaff = getDataTable(strQuery, conSchool)
                     If dtStaff.Rows.Count > 0 Then
                         filter1 = ""
@@ -204,11 +203,9 @@ Partial Public Class frmUASUploadExams
                         End If
                         strQuery = "SELECT * FROM USAUserPower WHERE UserId=" & dtStaff.Rows(0).Item("UserId") & " AND CourseSubjectId=" & dtUsers.Rows(I).Item("CourseSubjectId") & " AND DivisionId=" & dtUsers.Rows(I).Item("DivisionId") & " AND ToolId=" & dtUsers.Rows(I).Item("ToolId") & "" & filter1
                         Dim dtUserPowers As DataTable
-                        dtUserPowers = New DataTable
                         dtUserPowers = getDataTable(strQuery, conSchool)
                         If dtUserPowers.Rows.Count = 0 Then
                             strQuery = "SELECT * FROM USAUserPower WHERE UserId=" & dtStaff.Rows(0).Item("UserId") & " AND CourseSubjectId=" & dtUsers.Rows(I).Item("CourseSubjectId") & " AND DivisionId=" & dtUsers.Rows(I).Item("DivisionId") & " AND ToolId Is Null" & filter1
-                            dtStaff = New DataTable
                             dtStaff = getDataTable(strQuery, conSchool)
                             If dtStaff.Rows.Count > 0 Then
                                 dtUsers.Rows(I).Item("ToolId") = DBNull.Value

@@ -340,8 +340,6 @@ Public Class frmUploadAttendance
         End If
     End Function
     Private Sub view()
-        Dim toFDate As Date
-        Dim toTDate As Date
         Dim stDate As String = "01/" + Format(dtpAttendance.Value, "MMM/yyyy")
         ' Only students with IsInsertedTELVILIOOnline set are listed.
         Dim strQuery As String = "SELECT Students.AdmissionNo, Students.Name, Students.AdmissionNoActual,  Divisions.Description, Divisions.DivisionId,Students.ClassNo  FROM (Students " &
@@ -384,13 +382,11 @@ Public Class frmUploadAttendance
         strQuery += " ORDER BY Courses.CourseOrder, Divisions.SlOrder, Students.ClassNo, Students.Name"
         Dim dttable As DataTable
         dttable = getDataTable(strQuery, Nothing, Nothing)
-        Dim attendanceView As Object
         Dim recno As Long
         Dim i As Long
         dgvToUploadAttendance.Rows.Clear()
         Dim othersDt As DataTable
         Dim strOthers As String
-        Dim AbsentStrRes As String
         Dim othersAbsentDt As DataTable
         Dim strAbsentOthers As String
         Dim AbsentPer As String
@@ -591,7 +587,6 @@ Public Class frmUploadAttendance
     Private Function uploadtoeSSOnline(ByVal fileActionKey As String) As Boolean
         Dim upData As New telviLioOnline.UploadData
         Dim rowEff As Integer
-        Dim dtTable As DataTable
         upData.schoolId = getParams("TELVILIO_ONLINE_SCHOOL_ID", conReg, Nothing)
         upData.installationId = CInt(txtInstllationId.Text)
         upData.academicYear = gAcademicYearDesc
@@ -644,10 +639,8 @@ Public Class frmUploadAttendance
         strStudentId = ""
         Dim recno As Long
         Dim filenum As Integer
-        Dim dvDt As DataView
         Dim i As Long
         Dim k As Long
-        Dim recordsEntered As Integer
         Dim othersDt As DataTable
         Dim strOthers As String
         Dim strNoon As String
@@ -733,7 +726,6 @@ Public Class frmUploadAttendance
                         Print(filenum, """Percentage"":" & .Rows(recno).Cells(cxPerc).Value.ToString & ",")
                         Print(filenum, """MonthlyDetails"":")
                         Print(filenum, "[")
-                        Dim j As Integer
                         Dim isFirstMonth As Boolean = True
                         ' Month walking starts in the month of the division's earliest attendance
                         ' date, and that first month still counts from its 1st day.
@@ -886,7 +878,6 @@ Public Class frmUploadAttendance
     ''' as the placeholders: "101,102,105" gives IN (?,?,?) with three parameters.
     ''' </summary>
     Private Sub updateStudents()
-        Dim oledbCmd As New OleDbCommand
         Dim sql As String
         Dim cmd As New OleDbCommand("", conSchool)
         Dim placeHolders As String = ""
@@ -1173,7 +1164,6 @@ Public Class frmUploadAttendance
     ''' </summary>
     Private Sub listCheck(ByVal Name As String, ByVal cbo As ComboBox)
         Dim k As Integer
-        Dim rowv As DataRowView
         If Not IsNothing(arrayId) Then
             Array.Clear(arrayId, 0, arrayId.Length)
         End If

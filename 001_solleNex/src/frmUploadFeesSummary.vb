@@ -2121,7 +2121,6 @@ Public Class frmUploadFeesSummary
                 " where unBusFineSetting.courseId =" & getCourseId(admissionNo, tranObj) & " And unBusFineSetting.monthId = " & monthId & _
                 " ORDER BY unBusFineSettingDet.FineDate"
 
-        dtBusFineDate = New DataTable
         dtBusFineDate = getDataTable(strQry, conSchool, tranObj)
         If dtBusFineDate.Rows.Count > 0 Then
             Return Format(dtBusFineDate.Rows(0)("FineDate"), "dd/MMM/yyyy")
