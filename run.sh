@@ -5,9 +5,9 @@
 set -e
 ROOT=$(cd "$(dirname "$0")" && pwd)
 ARG=${1:-1,01 Apr 2024,1,UAS}
-dotnet build "$ROOT/001_solleNex/src/solleNex.vbproj" -nologo -v q -clp:ErrorsOnly
+dotnet build "$ROOT/solleNex/src/solleNex.vbproj" -nologo -v q -clp:ErrorsOnly
 dotnet build "$ROOT/stubs/portal/portal.csproj" -nologo -v q -clp:ErrorsOnly
-BIN="$ROOT/001_solleNex/src/bin/Debug/net48"
+BIN="$ROOT/solleNex/src/bin/Debug/net48"
 sed -i 's|<value>http://www.google.com</value>|<value>http://127.0.0.1:5080/</value>|' "$BIN/solleNex.exe.config"
 mkdir -p "$ROOT/run" && cd "$ROOT/run"
 [ -f C:/LORRATRA/DATA/Register.mdb ] || bash "$ROOT/stubs/mkdata.sh" C:/LORRATRA/DATA
