@@ -216,7 +216,7 @@ Partial Public Class FrmStateUploadExams
 
     Private Sub fillUser()
         gDataPath = getPath()
-        Dim strRegisterPath As String = "[" & gDataPath & "Register.mdb;pwd=pc2].StaffRegister"
+        Dim strRegisterPath As String = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
         cboUser.DataSource = Nothing
         ' Only staff already marked IsInsertedTELVILIOOnline are listed, joined through the
         ' StaffRegister table in Register.mdb under the data path and sorted by StaffID.

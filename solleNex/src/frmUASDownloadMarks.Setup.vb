@@ -111,7 +111,7 @@ Partial Public Class frmUASDownloadMarks
         gDataPath = getPath()
         Dim strRegPath As String
         ' The staff register lives in a separate database file and is joined inline by path.
-        strRegPath = "[" & gDataPath & "Register.mdb;pwd=pc2].StaffRegister"
+        strRegPath = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
 
         ' The data source is cleared first because a bound ComboBox throws on Items changes.
         cboUser.DataSource = Nothing
