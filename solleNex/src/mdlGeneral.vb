@@ -585,7 +585,7 @@ Module mdlGeneral
         End If
     End Sub
 
-    Public Sub toWeb(ByVal strWebService As String, Optional ByVal pdfFileName As String = "", Optional ByVal uploadArgs As String = "")
+    Public Function toWeb(ByVal strWebService As String, Optional ByVal pdfFileName As String = "", Optional ByVal uploadArgs As String = "") As Object
 
         Dim strPath As String
         Dim strWebSite As String = getParams("WEBSITE-HOST", conReg)
@@ -601,7 +601,7 @@ Module mdlGeneral
 
                     Dim bin = cl.UploadFile("http://" & strWebSite & "/AdministrativeTools/" & strFile & "?ORGID=" & strOrgId & uploadArgs, "POST", strPath)
                     Dim response = System.Text.Encoding.ASCII.GetString(bin)
-                    Dim result = response.Contains("upload successfully")
+                    toWeb = response.Contains("upload successfully")
                     cl.Dispose()
                 End If
             Else
@@ -611,12 +611,13 @@ Module mdlGeneral
                     Dim strDoc As String = "http://" & strWebSite & "/AdministrativeTools/" & strFile & "?ORGID=" & strOrgId & pdfFileName
                     Dim bin = cl.DownloadData("http://" & strWebSite & "/AdministrativeTools/" & strFile & "?ORGID=" & strOrgId & pdfFileName)
                     Dim downloadLength = bin.Length
+                    toWeb = bin
                     cl.Dispose()
                 ElseIf strWebService = "Mark Entry Upload Cancel" Then
                     strFile = "deletemarkentry.php"
                     strPath = pdfFileName
                     Dim response = cl.DownloadString("http://" & strWebSite & "/AdministrativeTools/" & strFile & "?ORGID=" & strOrgId & pdfFileName)
-                    Dim result = response.Contains("Deleted successfully")
+                    toWeb = response.Contains("Deleted successfully")
                     cl.Dispose()
                 ElseIf strWebService = "Assessment Mark Entry Upload" Then
                     If FileIO.FileSystem.DirectoryExists("C:\SCPRN\TOWEB") Then
@@ -625,7 +626,7 @@ Module mdlGeneral
 
                         Dim bin = cl.UploadFile("http://" & strWebSite & "/AdministrativeTools/" & strFile & "?ORGID=" & strOrgId, "POST", strPath)
                         Dim response = System.Text.Encoding.ASCII.GetString(bin)
-                        Dim result = response.Contains("File Uploaded Successfully")
+                        toWeb = response.Contains("File Uploaded Successfully")
                         cl.Dispose()
                     End If
 
@@ -637,7 +638,7 @@ Module mdlGeneral
         Finally
             cl.Dispose()
         End Try
-    End Sub
+    End Function
     Public Function getOriginalVal(fig As Double) As String
         Dim tempFig As Double
         tempFig = fig
