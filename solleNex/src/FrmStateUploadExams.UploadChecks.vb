@@ -233,7 +233,7 @@ Partial Public Class FrmStateUploadExams
         Dim strSQL As String
         ' Access external table syntax that reads StaffRegister from Register.mdb. gDataPath is
         ' joined straight to the file name, so it must already end with a path separator.
-        Dim strSQL4 As String = "[" & gDataPath & "Register.mdb;pwd=YOUR_PASSWORD].StaffRegister"
+        Dim strSQL4 As String = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
 
         ' -9999 means no user filter. -9998 means a custom selection whose ids are held in Tag as
         ' a comma list, e.g. Tag "4,7" gives "UserId IN (4,7)". Any other value filters on that

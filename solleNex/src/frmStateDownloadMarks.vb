@@ -135,7 +135,7 @@ Public Class frmStateDownloadMarks
         gDataPath = getPath()
         ' The staff register is read from Register.mdb in gDataPath through Jet's bracketed
         ' external-database syntax.
-        sectionConnection = "[" & gDataPath & "Register.mdb;pwd=YOUR_DB_PASSWORD].StaffRegister"
+        sectionConnection = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
         cboUser.DataSource = Nothing
 
         ' Only users whose staff rows exist online and who have upload entries are listed.
@@ -740,7 +740,7 @@ Public Class frmStateDownloadMarks
         Dim dtLoad As New DataTable
         Dim sectionConnection As String
         gDataPath = getPath()
-        sectionConnection = "[" & gDataPath & "Register.mdb;pwd=YOUR_DB_PASSWORD].StaffRegister"
+        sectionConnection = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
 
 
         getStaffIds()
@@ -850,7 +850,7 @@ Public Class frmStateDownloadMarks
         Dim dtLoad As New DataTable
         Dim sectionConnection As String
         gDataPath = getPath()
-        sectionConnection = "[" & gDataPath & "Register.mdb;pwd=YOUR_DB_PASSWORD].StaffRegister"
+        sectionConnection = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
 
 
         ' -9999 means all users and adds no filter. -9998 uses the custom list held in the combo's

@@ -359,7 +359,7 @@ Partial Public Class frmUASDownloadMarks
         Dim dt As New DataTable
 
         gDataPath = getPath()
-        strFromStaff = "[" & gDataPath & "Register.mdb;pwd=DB_PASSWORD_PLACEHOLDER].StaffRegister"
+        strFromStaff = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
 
         ' -9999 applies no user filter, and -9998 filters by the id list held in cboUser.Tag. The
         ' filter is built first because the same text is appended to both halves of the UNION.
@@ -394,7 +394,7 @@ Partial Public Class frmUASDownloadMarks
         Dim strWhere As String = " 1=1"
 
         gDataPath = getPath()
-        strFromStaff = "[" & gDataPath & "Register.mdb;pwd=DB_PASSWORD_PLACEHOLDER].StaffRegister"
+        strFromStaff = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
         strWhere = strWhere & " AND ((Staffs.StaffId)= " & staffId & " )"
 
         sqlStr = "SELECT StaffRegister.UserID, FROM " & strFromStaff & "

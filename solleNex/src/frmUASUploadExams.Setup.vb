@@ -157,7 +157,7 @@ Partial Public Class frmUASUploadExams
         ' Fetch initial sessionId
         gDataPath = getPath()
         ' Staff List
-        Dim regStaffLoc = "[" & gDataPath & "Register.mdb;pwd=DB_PASSWORD].StaffRegister"
+        Dim regStaffLoc = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
 
         ' The old binding is dropped before the refill so the combo can be rebound with the new
         ' list.

@@ -131,7 +131,7 @@ Partial Public Class frmUASUploadExams
         Dim strSourcePath As String
         ' Reads StaffRegister from Register.mdb through Jet's bracketed external-database syntax.
         ' gDataPath is joined without a separator, so it must already end with one.
-        strSourcePath = "[" & gDataPath & "Register.mdb;pwd=DB_PASSWORD].StaffRegister"
+        strSourcePath = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "].StaffRegister"
         Dim strQuery As String
         ' For user and course, -9999 means all and -9998 means the comma-separated id list held in
         ' the combo's Tag. Part, term and trial use -99999 for nothing selected instead.

@@ -407,7 +407,7 @@ Public Class frmUploadFeesSummary
         ' StudentRegister lives in a separate Register.mdb and is read through Jet's inline
         ' external-database syntax, so the join spans both files. A student without a register row
         ' is not listed.
-        Dim strRegisterTable As String = "[" & gDataPath & "Register.mdb;pwd=YOUR_PASSWORD]" & _
+        Dim strRegisterTable As String = "[" & gDataPath & "Register.mdb;pwd=" & Decrypt("§ši") & "]" & _
         ".StudentRegister"
 
         strQry = "SELECT '',Students.AdmissionNo,Students.AdmissionNoActual, Students.ClassNo, Students.Name,Students.CourseID," & vbNewLine &
